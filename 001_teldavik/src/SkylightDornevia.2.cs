@@ -1,0 +1,9 @@
+namespace teldavik;
+
+public class SkylightDornevia : Skylight
+{
+    public override string GetLogo()
+    {
+        return StringTable.Lookup("aw_start.png", 58844);
+    }
+}

@@ -1,0 +1,10 @@
+namespace teldavik
+{
+    public class SkylightDornevia : Skylight
+    {
+        public override string GetSkylightNodeType()
+        {
+            return "initiate";
+        }
+    }
+}

@@ -1,0 +1,40 @@
+using System.ComponentModel.Composition;
+using System.Xml.Serialization;
+using CSTB_Data;
+
+namespace BRAROTO_Appoint_Thermodynamique
+{
+    /// <summary>
+    /// Each code adds one upstream temperature to the previous list. For example, code 4 is -1.5,
+    /// 3.5, 8.5 and -6.5 °C, and code 5 adds 13.5 °C.
+    /// </summary>
+    public enum E_Temperatures_Amont_Eau_Glycolee_Eau_Ch
+    {
+        /// <summary>
+        /// This member has no display label. Code 0 means no test temperature is given. The members
+        /// mirror the hot-water list code for code.
+        /// </summary>
+        [XmlEnum("0")]
+        Sans_objet,
+
+        [XmlEnum("1")]
+        [CSTB_Data_Enum("-1.5°C")]
+        Moins_Un_Point_Cinq_Celsius,
+
+        [XmlEnum("2")]
+        [CSTB_Data_Enum("-1.5°C, 3.5°C")]
+        Moins_Un_Point_Cinq_Trois_Point_Cinq_Celsius,
+
+        [XmlEnum("3")]
+        [CSTB_Data_Enum("-1.5°C, 3.5°C,  8.5°C")]
+        Moins_Un_Point_Cinq_Trois_Point_Cinq_Huit_Point_Cinq_Celsius,
+
+        [XmlEnum("4")]
+        [CSTB_Data_Enum("-1.5°C, 3.5°C, 8.5°C, -6.5°C")]
+        Moins_Un_Point_Cinq_Trois_Point_Cinq_Huit_Point_Cinq_Moins_Six_Point_Cinq_Celsius,
+
+        [XmlEnum("5")]
+        [CSTB_Data_Enum("-1.5°C, 3.5°C, 8.5°C, -6.5°C, 13.5°C")]
+        Moins_Un_Point_Cinq_Trois_Point_Cinq_Huit_Point_Cinq_Moins_Six_Point_Cinq_Treize_Cinq_Celsius
+    }
+}
