@@ -4,8 +4,6 @@ namespace teldavik
 {
     public abstract partial class Skylight
     {
-		private static string cachedSkylightFolder = "";
-
 		protected Skylight()
 		{
 		}

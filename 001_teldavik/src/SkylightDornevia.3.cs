@@ -1,6 +1,6 @@
 namespace teldavik
 {
-    public class SkylightDornevia : Skylight
+    public partial class SkylightDornevia : Skylight
     {
         public override string GetSkylightNodeType()
         {

@@ -7,42 +7,8 @@ using System.Text;
 
 namespace teldavik;
 
-public class SkylightDornevia : Skylight
+public partial class SkylightDornevia : Skylight
 { 
-    private static string EmptyValue = "";
-    private static readonly IList<string> ParameterNamesA = new List<string>
-    {
-         "4160",
-         "4150"
-    }.AsReadOnly();
-    private static readonly IList<string> ParameterNamesB = new List<string>
-    {
-         "4060",
-        "4050"
-    }.AsReadOnly();
-    private static readonly IList<string> ParameterNamesC = new List<string>
-    {
-        
-    }.AsReadOnly();
-    private static readonly IList<string> ParameterNamesD = new List<string>
-    {
-        "4180"
-      
-    }.AsReadOnly();
-    private static readonly IList<string> ParameterNamesE = new List<string>
-    {
-         "4150"
-    }.AsReadOnly();
-    private static readonly IList<string> ParameterNamesF = new List<string>
-    {
-          "4160"
-    }.AsReadOnly();
-    private static readonly IList<string> ParameterNamesG = new List<string>
-    {
-         "2695",
-         "3695"
-    }.AsReadOnly();
-
     public override string GetSkylightGlassFile(string id)
     {
         var name = $"{id}.gdl";

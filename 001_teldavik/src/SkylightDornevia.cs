@@ -6,7 +6,7 @@ using AWLink.Revit.Document;
 namespace teldavik;
 
 
-public class SkylightDornevia : Skylight
+public partial class SkylightDornevia : Skylight
 {
      private static string? EmptyValue;
 

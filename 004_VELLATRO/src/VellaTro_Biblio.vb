@@ -20,7 +20,7 @@ Module VELLATRO_BIBLIO
     ''' Elements are stored from index 1, so index 0 of the returned array is always unused. A slash
     ''' that is the last character ends the loop, so a trailing slash adds no empty element.
     ''' </summary>
-    Public Function Chaine2matrice(ByVal Chaine As String, ByVal Typed) As Object
+    Public Function Chaine2matrice(ByVal Chaine As String, ByVal Typed%) As Object
 
         Dim XX() As String = {}
         Dim YY() As Double

@@ -76,7 +76,7 @@ public partial class Watcher
 		var parameters = process.StandardOutput.ReadLine().Trim()
 			?.Split(';');
 
-		process.WaitForInputIdle();
+		process.WaitForExit();
 		if (parameters != null && parameters.Length == 3)
 		{
 			client.UserId = parameters[0];

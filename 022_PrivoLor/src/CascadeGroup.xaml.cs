@@ -90,7 +90,7 @@ namespace PrivoLor
                 var tb = new TextButton(this);
                 if (ImagePath == null)
                 {
-                    ImagePath = @"/PrivoLor;component/Images/defaultButton.png";
+                    ImagePath = @"/PrivoLor.v2;component/Images/defaultButton.png";
                 }
                 var kk = new Image();
                 
@@ -125,7 +125,7 @@ namespace PrivoLor
                 TextButton bt = new TextButton(this);
                 if (ImagePath == null)
                 {
-                    ImagePath = @"/PrivoLor;component/Images/defaultButton.png";
+                    ImagePath = @"/PrivoLor.v2;component/Images/defaultButton.png";
                 }
                 var img = new Image();
                 img.Stretch = System.Windows.Media.Stretch.Uniform;
