@@ -38,7 +38,7 @@ namespace teldavik
                 return;
             }
 
-            if( Aw_Application.AW_transfer_class.GetHowManyObject( "Transfer.Include.ACV", "", "" ) == 0 )
+            if( Aw_Application.AW_transfer_class.GetNodeCount( "Transfer.Include.ACV", "", "" ) == 0 )
             {
                 return;
             }
@@ -46,7 +46,7 @@ namespace teldavik
 
             //Iterate through apertures, each named after the zone it belongs to...
             node = "Transfer.Include.ACV.Building.SolRadExt.ApertureExt";
-            c = Aw_Application.AW_transfer_class.GetHowManyObject( node, "", "" );
+            c = Aw_Application.AW_transfer_class.GetNodeCount( node, "", "" );
             for( int i = 0; i < c; i++ )
             {
                 Aw_Application.AW_transfer_class.GetObject( node, "AW_UID", ref uuid, "", "", i );

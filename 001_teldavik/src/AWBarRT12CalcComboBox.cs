@@ -37,7 +37,7 @@ namespace teldavik
                 return;
             }
 
-            if( Aw_Application.AW_transfer_class.GetHowManyObject( "Transfer.Include.RT12", "", "" ) == 0 )
+            if( Aw_Application.AW_transfer_class.GetNodeCount( "Transfer.Include.RT12", "", "" ) == 0 )
             {
                 return;
             }
@@ -59,7 +59,7 @@ namespace teldavik
 
             //Iterate through shell zones
             node = "Transfer.Include.RT12.Buildings.Building.ShellZones";
-            c = Aw_Application.AW_transfer_class.GetHowManyObject( node, "", "" );
+            c = Aw_Application.AW_transfer_class.GetNodeCount( node, "", "" );
             for( int i = 0; i < c; i++ )
             {
                 Aw_Application.AW_transfer_class.GetObject( node, "Name", ref name, "", "", i );
@@ -74,7 +74,7 @@ namespace teldavik
 
             //Iterate through zones
             node = "Transfer.Include.RT12.Building.Zone";
-            c = Aw_Application.AW_transfer_class.GetHowManyObject( node, "", "" );
+            c = Aw_Application.AW_transfer_class.GetNodeCount( node, "", "" );
             for( int i = 0; i < c; i++ )
             {
                 Aw_Application.AW_transfer_class.GetObject( node, "Name", ref name, "", "", i );

@@ -122,7 +122,7 @@ namespace teldavik
 
             //Iterate through main zones...
             transferPath = "Transfer.Include.RT5.Building.Building.Zone";
-            int c = Aw_Application.AW_transfer_class.GetHowManyObject( transferPath, "", "" );
+            int c = Aw_Application.AW_transfer_class.GetNodeCount( transferPath, "", "" );
             for( int i = 0; i < c; i++ )
             {
                 Aw_Application.AW_transfer_class.GetObject( transferPath, "Name", ref name, "", "", i );

@@ -134,7 +134,7 @@ namespace teldavik
             {
                 if(Aw_Application.AW_transfer_class != null)
                 {
-                    return Aw_Application.AW_transfer_class.AirWalker_HasFocus();
+                    return Aw_Application.AW_transfer_class.HasFocus();
                 }
                 else
                 {
@@ -161,7 +161,7 @@ namespace teldavik
             //set aw window to front
             if (Aw_Application.AW_transfer_class != null)
             {
-                Aw_Application.AW_transfer_class.AirWalker_Flash();
+                Aw_Application.AW_transfer_class.FocusWindow();
             }
         }
 
@@ -200,7 +200,7 @@ namespace teldavik
         {
             if (m_instance != null && Aw_Application.AW_transfer_class != null)
             {
-                awH = Aw_Application.AW_transfer_class.AirWalker_GetHandle();
+                awH = Aw_Application.AW_transfer_class.GetMainWindowHandle();
             }
         }
 
@@ -425,7 +425,7 @@ namespace teldavik
 
             if (Aw_Application.AW_transfer_class != null)
             {
-                Aw_Application.AW_transfer_class.AirWalker_SetHandle(ribbonH);
+                Aw_Application.AW_transfer_class.ReparentWindow(ribbonH);
                 Aw_Application.AW_transfer_class.RestoreMouse();
                 Aw_Application.AW_transfer_class.ResizeMainWindow();
             }
@@ -477,7 +477,7 @@ namespace teldavik
                 return false;
             }
 
-            Aw_Application.AW_transfer_class.AirWalker_SetHandle(GetWindowHandle(ribbonH));
+            Aw_Application.AW_transfer_class.ReparentWindow(GetWindowHandle(ribbonH));
 
             //start conversation
             Aw_Application.InitConnection();
@@ -703,7 +703,7 @@ namespace teldavik
                     int iWidth, iHegith;
                     GetPixelWH(revitControl, actualWidth, actualHeight, out iWidth, out iHegith);
 
-                    Aw_Application.AW_transfer_class.ResizeAW(iWidth, iHegith);
+                    Aw_Application.AW_transfer_class.ResizeWindow(iWidth, iHegith);
                 }
             }
         }

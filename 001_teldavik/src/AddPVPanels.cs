@@ -24,7 +24,7 @@ namespace teldavik
                 return Result.Failed;
             }
 
-            if (Aw_Application.AW_transfer_class.IsRevitDemo() || !Aw_Application.AW_transfer_class.IsProfessionalAW())
+            if (Aw_Application.AW_transfer_class.IsDemo() || !Aw_Application.AW_transfer_class.IsProfessionalAW())
             {
                 AW_Functions.InformUser("Bu özellik, Profesyonel lisans aboneliğiniz için kullanılabilir.\nLütfen OBNORIX Teknik Destek ile irtibata geçiniz.");
                 return Result.Succeeded;
@@ -187,7 +187,7 @@ namespace teldavik
                 {
                     uids = uids.Remove(0, 1);
                 }
-                Aw_Application.AW_transfer_class.AW_savePVPanelsToFile(ids.ToString(), uids.ToString());
+                Aw_Application.AW_transfer_class.SetPanelUids(ids.ToString(), uids.ToString());
                 Aw_Application._global_progress_bar.Finish();
                 Aw_Application._global_progress_bar.Close();
                 trans.Commit();

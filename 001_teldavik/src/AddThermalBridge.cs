@@ -118,7 +118,7 @@ public class AddThermalBridge : IExternalCommand
                 uids = uids.Remove(0, 1);
             }
 
-            Aw_Application.AW_transfer_class.SetThermalBridgeIds(ids.ToString(), uids.ToString());
+            Aw_Application.AW_transfer_class.SetThermalBridgeUids(ids.ToString(), uids.ToString());
 
             Aw_Application._global_progress_bar.Complete();
             Aw_Application._global_progress_bar.Hide();

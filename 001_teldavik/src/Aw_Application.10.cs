@@ -176,9 +176,9 @@ namespace teldavik
                 _icon = Icon.FromHandle(icon.GetHicon());
             }
 
-            this._hook_keyboard(application, ref result);
+            this.InstallKeyboardHook();
 
-            this.CreateSharedParameters(application, ref result);
+            this.InitializePlugin(application, ref result);
 
             this.CreateRibbonPanel(application, ref result);
 
@@ -188,13 +188,13 @@ namespace teldavik
         public Result OnShutdown(UIControlledApplication application)
         {
             Result result = Result.Succeeded;
-            this._unhook_keyboard(application, ref result);
+            this.StopMouseHook();
             return result;
         }
 
         public void CreateRibbonPanel(UIControlledApplication application, ref Result result)
         {
-            return;
+            CreateRibbon(application, ref result);
         }
 
         public void application_DocumentOpening(object sender, DocumentOpeningEventArgs args)

@@ -196,11 +196,11 @@ namespace teldavik
 						{
 							if (key == Keys.Z && keyDown)
 							{
-								AW_transfer_class.Undo_trigger();
+								AW_transfer_class.Undo();
 							}
 							else if (key == Keys.Y && keyDown)
 							{
-								AW_transfer_class.Redo_trigger();
+								AW_transfer_class.Redo();
 							}
 							else if (key == Keys.D && keyDown)
 							{

@@ -299,9 +299,9 @@ namespace teldavik
                             Aw_Application._aw_view_visible = false;
                             Aw_Application._model_path = "";
                             Aw_Application._model_title = "";
-                            Aw_Application._btn_aw_selection_list.Items[0].IsChecked = true;
-                            Aw_Application._btn_aw_selection_list.Items[1].IsChecked = false;
-                            Aw_Application._btn_aw_selection_list.Items[2].IsChecked = false;
+                            Aw_Application._btn_aw_selection_list[0].IsChecked = true;
+                            Aw_Application._btn_aw_selection_list[1].IsChecked = false;
+                            Aw_Application._btn_aw_selection_list[2].IsChecked = false;
                             Aw_Application.AW_transfer_class = null;
                             ViewController.SetVisible(false);
                             ResultsBarController.SetState(false, true);

@@ -877,8 +877,8 @@ namespace teldavik
             }
             catch (Exception exception)
             {
-                ErrorReporter.AdWindowsDialog(LanguageManager.GetLang.Language.strDefinitionSharedParameterError + ExceptionDescriber.GetExceptionStackTrace(exception));
-                ErrorLogger.LogStackSpace(LanguageManager.GetLang.Language.strtitleerror, ExceptionDescriber.GetExceptionStackTrace(exception));
+                ErrorReporter.AdWindowsDialog(LanguageManager.GetLang.Language.strDefinitionSharedParameterError + teldavik.ExceptionDescriber.GetExceptionStackTrace(exception));
+                ErrorLogger.LogStackSpace(LanguageManager.GetLang.Language.strtitleerror, teldavik.ExceptionDescriber.GetExceptionStackTrace(exception));
             }
         }
 

@@ -153,19 +153,19 @@ public partial class Aw_Application : Autodesk.Revit.UI.IExternalApplication
             }
             else
             {
-                _aw_re2020_available = AW_transfer_class.CheckArch("re2020") && (AW_transfer_class.CheckPremiumVersion() || AW_transfer_class.CheckPROVersion());
-                _aw_acv2020_available = AW_transfer_class.CheckArch("re2020") && AW_transfer_class.CheckPremiumVersion() && !AW_transfer_class.CheckPROVersion();
-                _aw_rt2012_available = AW_transfer_class.CheckArch("rt2012") && (AW_transfer_class.CheckPremiumVersion() || AW_transfer_class.CheckPROVersion());
-                _aw_acv_available = AW_transfer_class.CheckArch("rt2012") && AW_transfer_class.CheckPremiumVersion() && !AW_transfer_class.CheckPROVersion();
+                _aw_re2020_available = AW_transfer_class.CheckArch("re2020") && (AW_transfer_class.IsPremiumVersion() || AW_transfer_class.IsProfessionalVersion());
+                _aw_acv2020_available = AW_transfer_class.CheckArch("re2020") && AW_transfer_class.IsPremiumVersion() && !AW_transfer_class.IsProfessionalVersion();
+                _aw_rt2012_available = AW_transfer_class.CheckArch("rt2012") && (AW_transfer_class.IsPremiumVersion() || AW_transfer_class.IsProfessionalVersion());
+                _aw_acv_available = AW_transfer_class.CheckArch("rt2012") && AW_transfer_class.IsPremiumVersion() && !AW_transfer_class.IsProfessionalVersion();
                 _aw_rtex_available = true;
             }
 
-            _aw_step_available = AW_transfer_class.CheckArch("step") && AW_transfer_class.CheckPremiumVersion();
+            _aw_step_available = AW_transfer_class.CheckArch("step") && AW_transfer_class.IsPremiumVersion();
             _aw_stl_available = AW_transfer_class.CheckArch("stl");
-            _aw_en12831_available = AW_transfer_class.CheckArch("en12831") && AW_transfer_class.CheckPremiumVersion();
-            _aw_premium_version = AW_transfer_class.CheckPremiumVersion();
-            _aw_pro_version = AW_transfer_class.CheckPROVersion();
-            _aw_dev_version = AW_transfer_class.CheckDevVersion();
+            _aw_en12831_available = AW_transfer_class.CheckArch("en12831") && AW_transfer_class.IsPremiumVersion();
+            _aw_premium_version = AW_transfer_class.IsPremiumVersion();
+            _aw_pro_version = AW_transfer_class.IsProfessionalVersion();
+            _aw_dev_version = AW_transfer_class.IsDev();
 
             if (!_aw_dev_version)
                 InitVisualisation(doc_path(uidoc));
@@ -327,7 +327,7 @@ public partial class Aw_Application : Autodesk.Revit.UI.IExternalApplication
     {
         //invokes revit event
 
-        _update_aw_events_handler.SetEvent(event_name, event_data);
+        _update_aw_events_handler.AddEventToUpdate(event_name, event_data);
 
         _update_aw_events_event.Raise();
     }
@@ -389,9 +389,9 @@ public partial class Aw_Application : Autodesk.Revit.UI.IExternalApplication
                 try
                 {
                     if (SaveAs) //save as
-                        AW_transfer_class.SaveAWModelAs(model_path);
+                        AW_transfer_class.SaveAsAWFile(model_path);
                     else
-                        AW_transfer_class.SaveAWModel(model_path);
+                        AW_transfer_class.SaveAWFile(model_path);
                 }
                 catch (Exception ex)
                 {

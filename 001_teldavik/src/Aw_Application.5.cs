@@ -179,7 +179,7 @@ namespace teldavik
 					return;
 				}
 
-				if (AW_transfer_class.is_the_view_visible())
+				if (AW_transfer_class.IsVisible())
 				{
 					_show_hide_AW_view.IsChecked = true;
 					_aw_view_visible = true;
@@ -284,13 +284,13 @@ namespace teldavik
 				}
 			}
 
-			_update_node_parameter_handler.set_node_parameter_data_string(node_name, parameter_name, unique_id, str_value);
+			_update_node_parameter_handler.AddNodeParamToUpdate(node_name, parameter_name, unique_id, str_value);
 			_update_node_parameter_event.Raise();
 		}
 
 		public static void LightMapLoadedCall(Document doc, Autodesk.Revit.DB.Transform transform, ProjectPosition position, List<DirectShape> shapes, List<Face> faces, bool daylightFactor, string ids, AnalysisResultSchema resultSchema, AnalysisResultUtils resultUtils)
 		{
-			_light_map_loaded_handler.set_data(doc, transform, position, shapes, faces, daylightFactor, ids, resultSchema, resultUtils);
+			_light_map_loaded_handler.AddLightMapLoadedUpdate(doc, transform, position, shapes, faces, daylightFactor, ids, resultSchema, resultUtils);
 			_light_map_loaded_event.Raise();
 		}
 

@@ -99,9 +99,9 @@ namespace teldavik
         _aw_view_visible = false;
         _aw_menus_visible = true;
 
-        _update_aw_events_handler = application_OnUpdateAwEvents;
-        _update_node_parameter_handler = application_OnUpdateNodeParameter;
-        _light_map_loaded_handler = application_LightMapLoaded;
+        _update_aw_events_handler = new UpdateAWEvent();
+        _update_node_parameter_handler = new UpdateNodeParameter();
+        _light_map_loaded_handler = new LightMapLoaded();
 
         _update_aw_events_event = ExternalEvent.Create(_update_aw_events_handler);
         _update_node_parameter_event = ExternalEvent.Create(_update_node_parameter_handler);

@@ -52,7 +52,7 @@ namespace teldavik
 
 			try
 			{
-				Aw_Application.AW_transfer_class.ExportRoomPointGrid(tempPath_l1);
+				Aw_Application.AW_transfer_class.RoomLuminousAutonomy(tempPath_l1);
 
 				var rooms = new FilteredElementCollector(doc_l1)
 							.OfClass(typeof(SpatialElement))

@@ -24,7 +24,7 @@ namespace teldavik
                 Utility.Init(commandData.Application.ActiveUIDocument);
                 if(Aw_Application.AW_transfer_class == null)
                     return Result.Failed;
-                Aw_Application.AW_transfer_class.LoadAndDisplayLibrary(AWString.LIB_PLAUSIBILITY);
+                Aw_Application.AW_transfer_class.OpenItem(AWString.LIB_PLAUSIBILITY);
             }
             catch (Exception ex)
             {

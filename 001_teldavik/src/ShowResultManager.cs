@@ -24,7 +24,7 @@ namespace teldavik
                 Utility.Init(commandData.Application.ActiveUIDocument);
                 if(Aw_Application.AW_transfer_class == null)
                     return Result.Failed;
-                Aw_Application.AW_transfer_class.ShowUI(AWString.HOTSPOT_ID_RESULT_MANAGER);
+                Aw_Application.AW_transfer_class.ShowDialog(AWString.HOTSPOT_ID_RESULT_MANAGER);
             }
             catch (Exception ex)
             {

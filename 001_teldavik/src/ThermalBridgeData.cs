@@ -722,7 +722,7 @@ namespace teldavik
             logStringIn = logStringIn.Length <= 0 ? logStringIn : logStringIn.Remove(0, 1);
             logStringOut = logStringOut.Length <= 0 ? logStringOut : logStringOut.Remove(0, 1);
 
-            Aw_Application.LogMessage("Updates thermal bridge (Log in : " + logStringIn + ". Log out : " + logStringOut + ")", 1);
+            Aw_Application.LogAWMessage("Updates thermal bridge (Log in : " + logStringIn + ". Log out : " + logStringOut + ")");
         }
     }
 }

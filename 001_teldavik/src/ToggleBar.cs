@@ -15,7 +15,7 @@ namespace teldavik
                 CommandBootstrap.Is_booted(commandData.Application.ActiveUIDocument);
 
                 if (Aw_Application.AW_transfer_class == null) return Result.Failed;
-                Aw_Application.AW_transfer_class.Toggle_bar();
+                Aw_Application.AW_transfer_class.ToggleBar();
 
             }
             catch (Exception e)

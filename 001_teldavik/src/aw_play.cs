@@ -20,7 +20,7 @@ namespace teldavik
 				{
 					return Result.Failed;
 				}
-				Aw_Application.AW_transfer_class.UnPause();
+				Aw_Application.AW_transfer_class.RunSimulations();
 
 				Aw_Application._btn_aw_play.SetIconBitmap(Aw_Application._aw_btn_play_icon[0]);
 				Aw_Application._btn_aw_pause.SetIconBitmap(Aw_Application._aw_btn_pause_icon[1]);

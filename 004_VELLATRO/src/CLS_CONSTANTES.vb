@@ -107,11 +107,11 @@ Public Class CLS_CONSTANTES
     '   ---- réseaux de distribution ----
     '   chaud, ligne 1..3 (basse, moyenne, haute température) :
     '   1 surtempérature moyenne, 2 chute de température, 3 surpuissance, 4 départ (°C)
-    Public Temp_distrib_ch(,) As Double = {{12.5, 5, 1, 35}, {12.5, 5, 1, 35}, {32.5, 15, 1, 60}, {50, 20, 1, 80}}
+    Public Temp_distrib_ch(,) As Double = {{0, 12.5, 5, 1, 35}, {0, 12.5, 5, 1, 35}, {0, 32.5, 15, 1, 60}, {0, 50, 20, 1, 80}}
     '   froid, code 0..9 : 1 départ (°C), 2 écart moyen au local, 3 écart d'eau, 4 surpuissance
     Public Temp_distrib_fr(9, 4) As Double
     '   classe d'isolant 0..6 : coefficient linéique = (1) + (2) x (P/DT)^0.4
-    Public ClasseIsolant(,) As Double = {{0.5, 0.5}, {0.5, 0.5}, {0.3, 0.3}, {0.2, 0.2}, {0.15, 0.15}, {0.1, 0.1}, {0.05, 0.05}}
+    Public ClasseIsolant(,) As Double = {{0, 0.5, 0.5}, {0, 0.5, 0.5}, {0, 0.3, 0.3}, {0, 0.2, 0.2}, {0, 0.15, 0.15}, {0, 0.1, 0.1}, {0, 0.05, 0.05}}
     '   longueur de réseau par m² émis, type de réseau 0..9 : 1 résidentiel, 2 tertiaire, 3 grand volume
     Public Ares(9, 3) As Double
     Public Ares_fr(9, 3) As Double

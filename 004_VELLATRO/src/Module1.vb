@@ -10,7 +10,7 @@ Module Module1
         Dim Proj As New VELLATRO_PROJET
         ' Input and output paths below are built from the application directory, not from the
         ' current directory.
-        CurDir(My.Application.Info.DirectoryPath)
+        ChDir(My.Application.Info.DirectoryPath)
         Proj.XMLLoad(My.Application.Info.DirectoryPath & "/projet.xml")
         ' le premier parametre est utilisé en cas de sortie xsl 
         Dim RES As String = Proj.RUN("")

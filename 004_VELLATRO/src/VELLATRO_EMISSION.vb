@@ -258,11 +258,13 @@ Public Class VELLATRO_EMISSION
             c_id_DAV = Val(.Fieldnode("id_DAV").value)
             Dim res As New CX_node
             ' The distribution network is read only when the returned node carries that name,
-            ' compared without case. Otherwise c_reseau keeps its earlier values.
+            ' compared without case. Otherwise the emission has no network (error 16).
             res = .Fieldnode("RESEAU_DISTRIBUTION")
             If UCase(res.name) = "RESEAU_DISTRIBUTION" Then
                 c_reseau.FromXML(res)
                 res = Nothing
+            Else
+                c_reseau = Nothing
             End If
         End With
     End Sub

@@ -222,6 +222,7 @@ Get
 End Get
 End Property
 
+Private fT_OUT As VELLATRO_SORTIES
 ''' <summary>
 ''' CST, CLIMAT and OUT are not declared in this class, so they are not per instance. Constructing
 ''' another project replaces the objects that every instance reads through properties such as
@@ -234,6 +235,7 @@ CLIMAT = New VELLATRO_CLIMAT
 BATIMENTS = New VELLATRO_BATIMENTS
 GENERATIONS = New VELLATRO_GENERATIONS
 OUT = New VELLATRO_SORTIES
+fT_OUT = OUT
 ' Written into every report and copied to OUT.c_Version at initialisation.
 c_Version = "1.0.3"
 End Sub
@@ -245,11 +247,14 @@ End Sub
 Private Sub Class_Terminate_Renamed()
 ' Errors are suppressed because this runs from the finalizer.
 On Error Resume Next
+' The shared globals are released only while they are still this project's own.
+If OUT Is fT_OUT Then
 CST = Nothing
 CLIMAT = Nothing
 BATIMENTS = Nothing
 GENERATIONS = Nothing
 OUT = Nothing
+End If
 
 Array.Clear(fi_CTA_15, 0, fi_CTA_15.Length)
 End Sub
@@ -445,6 +450,7 @@ End Sub
                     End If
                 End If
                 '3'creer sortie
+                OUT.m_affiche_alerte()
                 Me.m_Sortie_Xml()
 
                 'suppression des données multiple de parois et emission

@@ -758,15 +758,15 @@ Public Class VELLATRO_SORTIES
         Next jb
     End Sub
     Public Sub m_affiche_alerte()
-        If Flag_ALERTE(1) Then OUT.MsgALERTE = "01- Alerte - Surface baie façade rideau  > Somme des baieS verticaleS" & vbCrLf
-        If Flag_ALERTE(2) Then OUT.MsgALERTE = "02- Alerte - CTA DAC : Température de préchauffage > Température de refroidissement" & vbCrLf 'october2009
-        If Flag_ALERTE(7) Then OUT.MsgALERTE = "07- Alerte - Une ou plusieurs zones ne disposent pas de Centrale de traitement d'air" & vbCrLf
-        If Flag_ALERTE(8) Then OUT.MsgALERTE = "08- Alerte - Une ou plusieurs groupes ne disposent pas d'émetteurs" & vbCrLf
-        If Flag_ALERTE(9) Then OUT.MsgALERTE = "09- Alerte - Un ou plusieurs groupes ne disposent pas d'éclairage" & vbCrLf
-        If Flag_ALERTE(10) Then OUT.MsgALERTE = "10- Alerte - Un ou plusieurs groupes ne disposent pas de systeme de ventilation" & vbCrLf
-        If Flag_ALERTE(12) Then OUT.MsgALERTE = "12- Alerte -Votre projet comporte un problème de dimensionnement de générateur" & vbCrLf
-        If Flag_ALERTE(13) Then OUT.MsgALERTE = "13- Alerte - Surface baie plancher haut renové > Somme des baies horizontales" & vbCrLf
-        If Flag_ALERTE(14) Then OUT.MsgALERTE = "14- Alerte -Votre projet comporte un generateur et un type de ballon incohérent pour le calcul" & vbCrLf
+        If Flag_ALERTE(1) Then OUT.MsgALERTE &= "01- Alerte - Surface baie façade rideau  > Somme des baieS verticaleS" & vbCrLf
+        If Flag_ALERTE(2) Then OUT.MsgALERTE &= "02- Alerte - CTA DAC : Température de préchauffage > Température de refroidissement" & vbCrLf 'october2009
+        If Flag_ALERTE(7) Then OUT.MsgALERTE &= "07- Alerte - Une ou plusieurs zones ne disposent pas de Centrale de traitement d'air" & vbCrLf
+        If Flag_ALERTE(8) Then OUT.MsgALERTE &= "08- Alerte - Une ou plusieurs groupes ne disposent pas d'émetteurs" & vbCrLf
+        If Flag_ALERTE(9) Then OUT.MsgALERTE &= "09- Alerte - Un ou plusieurs groupes ne disposent pas d'éclairage" & vbCrLf
+        If Flag_ALERTE(10) Then OUT.MsgALERTE &= "10- Alerte - Un ou plusieurs groupes ne disposent pas de systeme de ventilation" & vbCrLf
+        If Flag_ALERTE(12) Then OUT.MsgALERTE &= "12- Alerte -Votre projet comporte un problème de dimensionnement de générateur" & vbCrLf
+        If Flag_ALERTE(13) Then OUT.MsgALERTE &= "13- Alerte - Surface baie plancher haut renové > Somme des baies horizontales" & vbCrLf
+        If Flag_ALERTE(14) Then OUT.MsgALERTE &= "14- Alerte -Votre projet comporte un generateur et un type de ballon incohérent pour le calcul" & vbCrLf
     End Sub
 
     ''' <summary>

@@ -51,7 +51,8 @@ namespace RTExEngineApp
                         vellaTro.Register_ProgressEventAction(progress_message);
                         vellaTro.XMLLoad(args[0]);
 
-                        vellaTro.RUN(result);
+                        // RUN returns "" on success, else the error or alert text.
+                        System.Console.Write(vellaTro.RUN(result));
                     }
                     catch (System.Exception ex)
                     {

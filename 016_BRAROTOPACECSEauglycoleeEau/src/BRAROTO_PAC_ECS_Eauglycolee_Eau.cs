@@ -233,8 +233,8 @@ namespace BRAROTO_PAC_ECS_Eauglycolee_Eau
             }
             Outils_Prepro_Generateur.Create_Matrices_Pac_eau_glycolee_eau_Ecs(pData.Name,
                                         (int)pData.Statut_Donnee, (int)pData.Statut_Val_Pivot, pData.Val_Pabs, pData.Val_Cop, 
-                                        COP_util_max, pData.Pabs, pData.Performance, pData.COR, ref m_Val_Theta_Amont, ref m_Val_Theta_Aval,
-                                        ref m_Matrice_Performances, ref m_Matrice_Puissance_Absorbee_Pleine_Charge);
+                                        COP_util_max, pData.Pabs, pData.Performance, pData.COR, out m_Val_Theta_Amont, out m_Val_Theta_Aval,
+                                        out m_Matrice_Performances, out m_Matrice_Puissance_Absorbee_Pleine_Charge);
             m_Nb_Theta_Amont = m_Val_Theta_Amont.Length;
             m_Nb_Theta_Aval = m_Val_Theta_Aval.Length;
             // Matrix index [4, 1] is the fifth downstream row and second upstream column, so the

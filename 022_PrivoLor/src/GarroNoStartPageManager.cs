@@ -43,6 +43,8 @@ namespace PrivoLor
 			if (startPageManagerProxy == null && m_MainWindow != null)
 			{
 				m_MainWindow.Owner = null;
+				// Frees the shared create/learn pages, so a later Initialize builds its own.
+				(m_MainWindow.Content as StartPage).Dispose();
 				m_MainWindow.Close();
 				m_MainWindow = null;
 				helper = null;

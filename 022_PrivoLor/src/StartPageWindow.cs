@@ -24,6 +24,7 @@ namespace PrivoLor
             // Must run after Content is set, because RegisterCommands casts Content to StartPage
             // to reach its buttons.
             RegisterCommands();
+            IsVisibleChanged += Window_IsVisibleChanged;
         }
 
         #region members

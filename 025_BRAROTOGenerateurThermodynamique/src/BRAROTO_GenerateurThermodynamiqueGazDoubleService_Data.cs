@@ -242,7 +242,7 @@ namespace BRAROTO_GenerateurThermodynamiqueGazDoubleService
 
         #region températures limites de fonctionnement
         /// <summary>
-        /// When this is set to Non, Theta_max_av_IGen ignores Theta_Max_Av_Ch.
+        /// When this is set to Pas_de_limite, Theta_max_av_IGen ignores Theta_Max_Av_Ch.
         /// </summary>
         [CSTB_Data_Property(Title = "Arrêt de la machine dû aux limites des températures des sources en Chauffage",
                                     Value = "1")]
@@ -435,7 +435,7 @@ namespace BRAROTO_GenerateurThermodynamiqueGazDoubleService
 
         #region températures limites de fonctionnement
         /// <summary>
-        /// When this is set to Non, Theta_max_av_IGen ignores Theta_Max_Av_Ecs.
+        /// When this is set to Pas_de_limite, Theta_max_av_IGen ignores Theta_Max_Av_Ecs.
         /// </summary>
         [CSTB_Data_Property(Title = "Arrêt de la machine dû aux limites des températures des sources en ecs",
                                     Value = "1")]
@@ -817,8 +817,8 @@ namespace BRAROTO_GenerateurThermodynamiqueGazDoubleService
 
         /// <summary>
         /// The downstream temperature cap starts at 100 °C and is lowered by each mode whose limit
-        /// is active. For example, a heating limit of 55 with the hot water limit set to Non gives
-        /// 55. With both limits set to Non, the result stays 100.
+        /// is active. For example, a heating limit of 55 with the hot water limit set to Pas_de_limite gives
+        /// 55. With both limits set to Pas_de_limite, the result stays 100.
         /// </summary>
         public double Theta_max_av_IGen
         {
@@ -826,12 +826,12 @@ namespace BRAROTO_GenerateurThermodynamiqueGazDoubleService
             {
                 // 100 °C is the ceiling returned when neither mode declares a limit.
                 double anValue = 100;
-                if (this.Lim_Theta_Ch != E_Lim_T.Non)
+                if (this.Lim_Theta_Ch != E_Lim_T.Pas_de_limite)
                 {
                     // Math.Min means a declared limit above 100 never raises the result.
                     anValue = Math.Min(anValue, this.Theta_Max_Av_Ch);
                 }
-                if (this.Lim_Theta_Ecs != E_Lim_T.Non)
+                if (this.Lim_Theta_Ecs != E_Lim_T.Pas_de_limite)
                 {
                     anValue = Math.Min(anValue, this.Theta_Max_Av_Ecs);
                 }

@@ -35,7 +35,7 @@ public unsafe partial class AWStartPageManagerProxy : PrivoLor.IGarroNoStartPage
 
 		String strNameCategoryTemplate;
 		// Only French gets its own name; every other language falls back to English.
-		if (PrivoLor.eLanguageEX.French == m_nLangId)
+		if (PrivoLor.eLanguageEX.fr_FR == m_nLangId)
 			strNameCategoryTemplate = "Exemples";
 		else
 			strNameCategoryTemplate = "Examples";
@@ -47,7 +47,7 @@ public unsafe partial class AWStartPageManagerProxy : PrivoLor.IGarroNoStartPage
 	void createMyProjectsPanel()
 	{
 		String strNameCategoryTemplate;
-		if (m_nLangId == PrivoLor.eLanguageEX.French)
+		if (m_nLangId == PrivoLor.eLanguageEX.fr_FR)
 			strNameCategoryTemplate = "Exemples";
 		else
 			strNameCategoryTemplate = "Examples";
@@ -70,7 +70,7 @@ public unsafe partial class AWStartPageManagerProxy : PrivoLor.IGarroNoStartPage
 		g_recentFileNames = new List<String>();
 		g_recentImageFiles = new List<String>();
 		
-		this.m_eApp = PrivoLor.eApplicationEX.noProgramm;
+		this.m_eApp = PrivoLor.eApplicationEX.kArchiWizard;
 		this.m_nLangId = (PrivoLor.eLanguageEX)language;
 		this.m_appWindowHandle = (HWND__ *)appWindowHandle;
 		m_handleCreatedWindow = 0;
@@ -121,8 +121,6 @@ public unsafe partial class AWStartPageManagerProxy : PrivoLor.IGarroNoStartPage
 		{
 			PrivoLor.GarroNoStartPageManager pStartPageManager = PrivoLor.GarroNoStartPageManager.GetInstance();
 			m_pStartPageManager = pStartPageManager;
-			// The flag is never cleared, so once setup has started this method always returns the
-			// stored manager without retrying.
 			m_bCreatingStartPage = true;
 
 			if (pStartPageManager != null)
@@ -133,10 +131,10 @@ public unsafe partial class AWStartPageManagerProxy : PrivoLor.IGarroNoStartPage
 
 				NativeMethods.GetBackgroundImageFilename();
 
-				m_pStartPageManager.Initialize(m_appWindowHandle,
+				m_pStartPageManager.Initialize((long)m_appWindowHandle,
 										m_nLangId,
-										PrivoLor.eApplicationEX.noProgramm,
-										ref start_page_window_handle,
+										PrivoLor.eApplicationEX.kArchiWizard,
+										out start_page_window_handle,
 										_ApplicationName,
 										null);
 
@@ -147,6 +145,8 @@ public unsafe partial class AWStartPageManagerProxy : PrivoLor.IGarroNoStartPage
 				m_handleCreatedWindow = start_page_window_handle;
 				createPanels();
 			}
+			// Setup is over: after ResetStartPage the next call builds a new start page.
+			m_bCreatingStartPage = false;
 
 		}
 		return m_pStartPageManager;

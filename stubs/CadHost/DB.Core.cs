@@ -145,7 +145,7 @@ namespace Autodesk.Revit.DB
 
         internal virtual List<GeometryObject> ComputeShape()
         {
-            foreach (var g in Shape) g.Owner = this;
+            foreach (var g in Shape) { if (g is Solid s) s.SetOwner(this); else g.Owner = this; }
             return Shape.ToList();
         }
 

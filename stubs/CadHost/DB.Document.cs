@@ -137,6 +137,9 @@ namespace Autodesk.Revit.DB
             return true;
         }
 
+        public void Save() { if (string.IsNullOrEmpty(PathName)) throw new Autodesk.Revit.Exceptions.InvalidOperationException("The document has never been saved."); Application.SaveDocument(this, null); }
+        public void SaveAs(string filepath) => Application.SaveDocument(this, filepath);
+
         public bool Close() => Close(false);
 
         public bool Close(bool saveModified)

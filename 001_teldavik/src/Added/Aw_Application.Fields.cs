@@ -156,7 +156,7 @@ namespace teldavik
         public static int thermal_resistance_dec_place = 2;
 
         // Keyboard / mouse hook state
-        private List<PaneInfo> parameterBindings = new List<PaneInfo>();
+        private static List<PaneInfo> parameterBindings = new List<PaneInfo>();
         private System.Threading.Thread mouseHookThread;
         private System.Threading.CancellationTokenSource mouseHookCancellation;
         private IntPtr mouseHookHandle;

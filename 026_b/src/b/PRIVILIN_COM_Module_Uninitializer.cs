@@ -6,17 +6,7 @@ using System.Runtime.InteropServices;
 using System.Security;
 using System.Threading;
 
-[StructLayout(LayoutKind.Sequential, Size = 8)]
-public struct CCommandsToAW
-{
-	private long value;
-}
-
-[StructLayout(LayoutKind.Sequential, Size = 4)]
-internal struct HWND__
-{
-	private int value;
-}
+// CCommandsToAW and HWND__ are the native host's types (stubs/StartPageHost).
 
 namespace b
 {

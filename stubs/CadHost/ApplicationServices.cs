@@ -1,0 +1,306 @@
+// Stands in for the CAD host's add-in API: the application objects, item creation, attributes and host exceptions.
+using System;
+using System.Collections.Generic;
+using System.IO;
+using System.Linq;
+using Autodesk.Revit.DB;
+using Autodesk.Revit.DB.Events;
+
+namespace Autodesk.Revit.ApplicationServices
+{
+    public enum LanguageType { Unknown = -1, English_USA = 0, German = 1, Spanish = 2, French = 3, Italian = 4, Dutch = 5, Chinese_Simplified = 6, Chinese_Traditional = 7, Japanese = 8, Korean = 9, Russian = 10, Czech = 11, Polish = 12, Hungarian = 13, Brazilian_Portuguese = 14, English_GB = 15 }
+
+    public enum ProductType { Unknown = 0, MEP = 1, Architecture = 2, Structure = 3, Revit = 4 }
+
+    /// <summary>The host application: documents, shared parameter file, events.</summary>
+    public class Application : IDisposable
+    {
+        private readonly List<Document> _documents = new List<Document>();
+
+        internal Autodesk.Revit.UI.UIState UI;
+
+        internal Application() { Create = new Autodesk.Revit.Creation.Application(); }
+
+        public Autodesk.Revit.Creation.Application Create { get; }
+        public string SharedParametersFilename { get; set; } = string.Empty;
+        public double ShortCurveTolerance => 1.0 / 256.0;
+        public double VertexTolerance => 1.0 / 1024.0;
+        public string VersionNumber => "2024";
+        public string VersionName => "2024";
+        public string VersionBuild => "24.0.0.0";
+        public string SubVersionNumber => "2024.0";
+        public LanguageType Language { get; internal set; } = LanguageType.English_USA;
+        public ProductType Product => ProductType.Architecture;
+        public string RecordingJournalFilename { get; internal set; } = string.Empty;
+        public string Username { get; internal set; } = Environment.UserName;
+        public bool IsValidObject => true;
+        public DocumentSet Documents { get { var s = new DocumentSet(); foreach (var d in _documents) s.Insert(d); return s; } }
+
+        public DefinitionFile OpenSharedParameterFile() => DefinitionFile.Open(SharedParametersFilename);
+
+        public event EventHandler<DocumentChangedEventArgs> DocumentChanged;
+        public event EventHandler<DocumentClosingEventArgs> DocumentClosing;
+        public event EventHandler<DocumentCreatedEventArgs> DocumentCreated;
+        public event EventHandler<DocumentOpenedEventArgs> DocumentOpened;
+        public event EventHandler<DocumentOpeningEventArgs> DocumentOpening;
+        public event EventHandler<DocumentSavingAsEventArgs> DocumentSavingAs;
+        public event EventHandler<DocumentSavingEventArgs> DocumentSaving;
+        public event EventHandler<ProgressChangedEventArgs> ProgressChanged;
+
+        /// <summary>A new empty project (the template is not read: the stand-in's projects start empty).</summary>
+        public Document NewProjectDocument(string templateFileName)
+        {
+            var doc = new Document(this, string.Empty, null);
+            _documents.Add(doc);
+            DocumentCreated?.Invoke(this, new DocumentCreatedEventArgs(doc, RevitAPIEventStatus.Succeeded));
+            return doc;
+        }
+
+        /// <summary>Opens a model file through the reader the host session has (see CadHost.HostSession.ModelReader).</summary>
+        public Document OpenDocumentFile(string fileName)
+        {
+            var opening = new DocumentOpeningEventArgs(fileName, DocumentType.Project);
+            DocumentOpening?.Invoke(this, opening);
+            if (opening.IsCancelled()) return null;
+            if (!File.Exists(fileName)) throw new Autodesk.Revit.Exceptions.FileNotFoundException("The model file does not exist: " + fileName);
+            var doc = new Document(this, Path.GetFullPath(fileName), null);
+            using (var t = new Transaction(doc, "Open"))
+            {
+                t.Start();
+                CadHost.HostSession.ModelReader?.Invoke(doc, fileName);
+                doc.OpenTransaction = null; // opening is no change of the model: no updaters, no change event
+            }
+            doc.IsModified = false;
+            _documents.Add(doc);
+            DocumentOpened?.Invoke(this, new DocumentOpenedEventArgs(doc, RevitAPIEventStatus.Succeeded));
+            return doc;
+        }
+
+        internal void CloseDocument(Document doc)
+        {
+            DocumentClosing?.Invoke(this, new DocumentClosingEventArgs(doc));
+            _documents.Remove(doc);
+        }
+
+        internal bool SaveDocument(Document doc, string pathName)
+        {
+            if (pathName == null)
+            {
+                var e = new DocumentSavingEventArgs(doc);
+                DocumentSaving?.Invoke(this, e);
+                if (e.IsCancelled()) return false;
+            }
+            else
+            {
+                var e = new DocumentSavingAsEventArgs(doc, pathName);
+                DocumentSavingAs?.Invoke(this, e);
+                if (e.IsCancelled()) return false;
+                doc.PathName = pathName;
+                doc.Title = Path.GetFileNameWithoutExtension(pathName);
+            }
+            doc.IsModified = false;
+            return true;
+        }
+
+        internal void RaiseDocumentChanged(DocumentChangedEventArgs e) => DocumentChanged?.Invoke(this, e);
+        internal void RaiseProgress(ProgressChangedEventArgs e) => ProgressChanged?.Invoke(this, e);
+
+        public void Dispose() { }
+    }
+
+    /// <summary>The application as given to an add-in's start-up: its events are the application's.</summary>
+    public class ControlledApplication
+    {
+        internal readonly Application App;
+        internal ControlledApplication(Application app) { App = app; }
+
+        public LanguageType Language => App.Language;
+        public string VersionNumber => App.VersionNumber;
+        public string SharedParametersFilename { get => App.SharedParametersFilename; set => App.SharedParametersFilename = value; }
+        public Autodesk.Revit.Creation.Application Create => App.Create;
+        public DefinitionFile OpenSharedParameterFile() => App.OpenSharedParameterFile();
+
+        public event EventHandler<DocumentChangedEventArgs> DocumentChanged { add => App.DocumentChanged += value; remove => App.DocumentChanged -= value; }
+        public event EventHandler<DocumentClosingEventArgs> DocumentClosing { add => App.DocumentClosing += value; remove => App.DocumentClosing -= value; }
+        public event EventHandler<DocumentCreatedEventArgs> DocumentCreated { add => App.DocumentCreated += value; remove => App.DocumentCreated -= value; }
+        public event EventHandler<DocumentOpenedEventArgs> DocumentOpened { add => App.DocumentOpened += value; remove => App.DocumentOpened -= value; }
+        public event EventHandler<DocumentOpeningEventArgs> DocumentOpening { add => App.DocumentOpening += value; remove => App.DocumentOpening -= value; }
+        public event EventHandler<DocumentSavingAsEventArgs> DocumentSavingAs { add => App.DocumentSavingAs += value; remove => App.DocumentSavingAs -= value; }
+        public event EventHandler<DocumentSavingEventArgs> DocumentSaving { add => App.DocumentSaving += value; remove => App.DocumentSaving -= value; }
+        public event EventHandler<ProgressChangedEventArgs> ProgressChanged { add => App.ProgressChanged += value; remove => App.ProgressChanged -= value; }
+    }
+}
+
+namespace Autodesk.Revit.DB
+{
+    public class DocumentSet : APIObject, System.Collections.IEnumerable
+    {
+        private readonly List<Document> _items = new List<Document>();
+        public int Size => _items.Count;
+        public bool IsEmpty => _items.Count == 0;
+        public bool Insert(Document item) { if (_items.Contains(item)) return false; _items.Add(item); return true; }
+        public System.Collections.IEnumerator GetEnumerator() => _items.GetEnumerator();
+    }
+
+}
+
+namespace Autodesk.Revit.Creation
+{
+    public class Application
+    {
+        internal Application() { }
+        public CategorySet NewCategorySet() => new CategorySet();
+        public InstanceBinding NewInstanceBinding(CategorySet categorySet) => new InstanceBinding(categorySet);
+        public InstanceBinding NewInstanceBinding() => new InstanceBinding(new CategorySet());
+        public TypeBinding NewTypeBinding(CategorySet categorySet) => new TypeBinding(categorySet);
+        public Options NewGeometryOptions() => new Options();
+        public XYZ NewXYZ(double x, double y, double z) => new XYZ(x, y, z);
+    }
+
+    public class ItemFactoryBase
+    {
+        internal readonly Autodesk.Revit.DB.Document Doc;
+        internal ItemFactoryBase(Autodesk.Revit.DB.Document document) { Doc = document; }
+
+        public ModelCurve NewModelCurve(Curve curve, SketchPlane sketchPlane)
+            => Doc.AddElement(new ModelCurve { GeometryCurve = curve, SketchPlane = sketchPlane, Name = "Model Lines", Category = Doc.Settings.Categories.get_Item(BuiltInCategory.OST_Lines) });
+    }
+
+    public class FamilyItemFactory : ItemFactoryBase
+    {
+        internal FamilyItemFactory(Autodesk.Revit.DB.Document document) : base(document) { }
+    }
+
+    public class Document : ItemFactoryBase
+    {
+        internal Document(Autodesk.Revit.DB.Document document) : base(document) { }
+
+        private FamilyInstance Place(FamilySymbol symbol, Location location, Level level, Autodesk.Revit.DB.Structure.StructuralType structuralType, Element host)
+        {
+            if (symbol == null) throw new Autodesk.Revit.Exceptions.ArgumentNullException(nameof(symbol));
+            if (!symbol.IsActive) throw new Autodesk.Revit.Exceptions.ArgumentException("The symbol is not active.");
+            var fi = Doc.AddElement(new FamilyInstance
+            {
+                Name = symbol.Name, Category = symbol.Category, TypeId = symbol.Id, StructuralType = structuralType,
+                LevelId = level?.Id ?? host?.LevelId ?? ElementId.InvalidElementId, HostId = host?.Id ?? ElementId.InvalidElementId
+            });
+            location.Owner = fi;
+            fi.Location = location;
+            if (level != null) fi.BuiltIn(BuiltInParameter.INSTANCE_REFERENCE_LEVEL_PARAM, StorageType.ElementId).Set(level.Id);
+            var z = (location as LocationPoint)?.Point.Z ?? 0.0;
+            fi.BuiltIn(BuiltInParameter.INSTANCE_ELEVATION_PARAM, StorageType.Double).Set(z - (level?.Elevation ?? 0.0));
+            return fi;
+        }
+
+        public FamilyInstance NewFamilyInstance(XYZ location, FamilySymbol symbol, Autodesk.Revit.DB.Structure.StructuralType structuralType)
+            => Place(symbol, new LocationPoint(location), null, structuralType, null);
+
+        public FamilyInstance NewFamilyInstance(XYZ location, FamilySymbol symbol, Level level, Autodesk.Revit.DB.Structure.StructuralType structuralType)
+            => Place(symbol, new LocationPoint(location), level, structuralType, null);
+
+        public FamilyInstance NewFamilyInstance(XYZ location, FamilySymbol symbol, Element host, Autodesk.Revit.DB.Structure.StructuralType structuralType)
+            => Place(symbol, new LocationPoint(location), null, structuralType, host);
+
+        public FamilyInstance NewFamilyInstance(Curve curve, FamilySymbol symbol, Level level, Autodesk.Revit.DB.Structure.StructuralType structuralType)
+            => Place(symbol, new LocationCurve(curve), level, structuralType, null);
+
+        /// <summary>A face-based instance: placed on the face the reference names, at the location, along the direction.</summary>
+        public FamilyInstance NewFamilyInstance(Reference reference, XYZ location, XYZ referenceDirection, FamilySymbol symbol)
+        {
+            var host = Doc.GetElement(reference) ?? throw new Autodesk.Revit.Exceptions.ArgumentException("The reference names no element of this document.");
+            var lp = new LocationPoint(location) { Rotation = Math.Atan2(referenceDirection.Y, referenceDirection.X) };
+            return Place(symbol, lp, null, Autodesk.Revit.DB.Structure.StructuralType.NonStructural, host);
+        }
+
+        public FamilyInstance NewFamilyInstance(Face face, XYZ location, XYZ referenceDirection, FamilySymbol symbol)
+            => NewFamilyInstance(face.Reference, location, referenceDirection, symbol);
+    }
+}
+
+namespace Autodesk.Revit.Attributes
+{
+    public enum TransactionMode { Manual = 1, ReadOnly = 2 }
+    public enum RegenerationOption { Manual = 1 }
+    public enum JournalingMode { UsingCommandData = 0, NoCommandData = 1 }
+
+    [AttributeUsage(AttributeTargets.Class)]
+    public class TransactionAttribute : Attribute
+    {
+        public TransactionAttribute(TransactionMode mode) { Mode = mode; }
+        public TransactionMode Mode { get; }
+    }
+
+    [AttributeUsage(AttributeTargets.Class)]
+    public class RegenerationAttribute : Attribute
+    {
+        public RegenerationAttribute(RegenerationOption option) { Option = option; }
+        public RegenerationOption Option { get; }
+    }
+
+    [AttributeUsage(AttributeTargets.Class)]
+    public class JournalingAttribute : Attribute
+    {
+        public JournalingAttribute(JournalingMode mode) { Mode = mode; }
+        public JournalingMode Mode { get; }
+    }
+}
+
+namespace Autodesk.Revit.Exceptions
+{
+    public class ApplicationException : System.ApplicationException
+    {
+        public ApplicationException() { }
+        public ApplicationException(string message) : base(message) { }
+        public ApplicationException(string message, Exception innerException) : base(message, innerException) { }
+    }
+
+    public class InvalidOperationException : ApplicationException
+    {
+        public InvalidOperationException() { }
+        public InvalidOperationException(string message) : base(message) { }
+    }
+
+    public class OperationCanceledException : ApplicationException
+    {
+        public OperationCanceledException() { }
+        public OperationCanceledException(string message) : base(message) { }
+    }
+
+    public class ArgumentException : ApplicationException
+    {
+        public ArgumentException() { }
+        public ArgumentException(string message) : base(message) { }
+        public ArgumentException(string message, string paramName) : base(message) { ParamName = paramName; }
+        public string ParamName { get; }
+    }
+
+    public class ArgumentNullException : ArgumentException
+    {
+        public ArgumentNullException(string paramName) : base("A non-optional argument was null.", paramName) { }
+    }
+
+    public class ArgumentOutOfRangeException : ArgumentException
+    {
+        public ArgumentOutOfRangeException(string paramName) : base("The argument is out of range.", paramName) { }
+    }
+
+    public class ArgumentsInconsistentException : ArgumentException
+    {
+        public ArgumentsInconsistentException(string message) : base(message) { }
+    }
+
+    public class ModificationOutsideTransactionException : InvalidOperationException
+    {
+        public ModificationOutsideTransactionException(string message) : base(message) { }
+    }
+
+    public class FileNotFoundException : ApplicationException
+    {
+        public FileNotFoundException(string message) : base(message) { }
+    }
+
+    public class InternalException : ApplicationException
+    {
+        public InternalException(string message) : base(message) { }
+    }
+}

@@ -1,0 +1,208 @@
+// Stands in for the CAD host's add-in API: failure definitions and handling, dynamic model updaters.
+using System;
+using System.Collections.Generic;
+using System.Linq;
+
+namespace Autodesk.Revit.DB
+{
+    public enum FailureSeverity { None = 0, Warning = 1, Error = 2, DocumentCorruption = 3 }
+
+    public enum FailureProcessingResult { Continue = 0, ProceedWithRollBack = 1, ProceedWithCommit = 2, WaitForUserInput = 3 }
+
+    public class FailureDefinitionId
+    {
+        public FailureDefinitionId(Guid guid) { Guid = guid; }
+        public Guid Guid { get; }
+        public override bool Equals(object obj) => obj is FailureDefinitionId o && o.Guid == Guid;
+        public override int GetHashCode() => Guid.GetHashCode();
+    }
+
+    public class FailureDefinition
+    {
+        internal static readonly Dictionary<Guid, FailureDefinition> Registry = new Dictionary<Guid, FailureDefinition>();
+        private FailureDefinition(FailureDefinitionId id, FailureSeverity severity, string messageString) { Id = id; Severity = severity; Description = messageString; }
+        public FailureDefinitionId Id { get; }
+        public FailureSeverity Severity { get; }
+        public string Description { get; }
+
+        public static FailureDefinition CreateFailureDefinition(FailureDefinitionId id, FailureSeverity severity, string messageString)
+        {
+            if (Registry.ContainsKey(id.Guid))
+                throw new Autodesk.Revit.Exceptions.ArgumentException("A failure definition with this id is already registered.");
+            var d = new FailureDefinition(id, severity, messageString);
+            Registry[id.Guid] = d;
+            return d;
+        }
+    }
+
+    public class FailureMessage
+    {
+        private readonly List<ElementId> _failing = new List<ElementId>();
+        public FailureMessage(FailureDefinitionId id) { FailureDefinitionId = id; }
+        public FailureDefinitionId FailureDefinitionId { get; }
+        public FailureMessage SetFailingElement(ElementId id) { _failing.Clear(); _failing.Add(id); return this; }
+        public FailureMessage SetFailingElements(ICollection<ElementId> idsToSet) { _failing.Clear(); _failing.AddRange(idsToSet); return this; }
+        public ICollection<ElementId> GetFailingElements() => _failing.ToList();
+        public FailureSeverity GetSeverity()
+            => FailureDefinition.Registry.TryGetValue(FailureDefinitionId.Guid, out var d) ? d.Severity : FailureSeverity.Warning;
+        public string GetDescriptionText()
+            => FailureDefinition.Registry.TryGetValue(FailureDefinitionId.Guid, out var d) ? d.Description : string.Empty;
+    }
+
+    public class FailureMessageKey
+    {
+        internal FailureMessageKey(int value) { Value = value; }
+        internal int Value { get; }
+    }
+
+    public class FailureMessageAccessor
+    {
+        private readonly FailureMessage _message;
+        internal FailureMessageAccessor(FailureMessage message) { _message = message; }
+        public FailureSeverity GetSeverity() => _message.GetSeverity();
+        public string GetDescriptionText() => _message.GetDescriptionText();
+        public FailureDefinitionId GetFailureDefinitionId() => _message.FailureDefinitionId;
+        public ICollection<ElementId> GetFailingElementIds() => _message.GetFailingElements();
+        internal FailureMessage Message => _message;
+    }
+
+    public class FailuresAccessor
+    {
+        private readonly Document _document;
+        internal FailuresAccessor(Document document) { _document = document; }
+        public Document GetDocument() => _document;
+        public IList<FailureMessageAccessor> GetFailureMessages() => _document.PostedFailures.Select(m => new FailureMessageAccessor(m)).ToList();
+        public IList<FailureMessageAccessor> GetFailureMessages(FailureSeverity severity) => GetFailureMessages().Where(m => m.GetSeverity() == severity).ToList();
+        public void DeleteWarning(FailureMessageAccessor failure) => _document.PostedFailures.Remove(failure.Message);
+        public void DeleteAllWarnings() => _document.PostedFailures.RemoveAll(m => m.GetSeverity() == FailureSeverity.Warning);
+        public FailureSeverity GetSeverity() => _document.PostedFailures.Count == 0 ? FailureSeverity.None : _document.PostedFailures.Max(m => m.GetSeverity());
+        public string GetTransactionName() => _document.OpenTransaction?.GetName() ?? string.Empty;
+    }
+
+    public interface IFailuresPreprocessor
+    {
+        FailureProcessingResult PreprocessFailures(FailuresAccessor failuresAccessor);
+    }
+
+    public class FailureHandlingOptions
+    {
+        internal IFailuresPreprocessor Preprocessor;
+        internal FailureHandlingOptions() { }
+        public FailureHandlingOptions SetFailuresPreprocessor(IFailuresPreprocessor preprocessor) { Preprocessor = preprocessor; return this; }
+        public IFailuresPreprocessor GetFailuresPreprocessor() => Preprocessor;
+        public FailureHandlingOptions SetClearAfterRollback(bool clearAfterRollback) => this;
+        public FailureHandlingOptions SetForcedModalHandling(bool forcedModal) => this;
+    }
+
+    // ---- updaters ----
+
+    public enum ChangePriority
+    {
+        Annotations = 0, Views, GridsLevelsReferencePlanes, FloorsRoofsStructuralWalls, Structure, InteriorWalls, FreeStandingComponents, DoorsOpeningsWindows, MEPAccessoriesFittingsSegmentsWires, MEPCalculations, MEPFixtures, MEPSystems, RoomsSpacesZones, Massing, Topography
+    }
+
+    public class UpdaterId
+    {
+        public UpdaterId(AddInId addInId, Guid updaterGuid) { AddInId = addInId; Guid = updaterGuid; }
+        public AddInId AddInId { get; }
+        public Guid Guid { get; }
+        public Guid GetGUID() => Guid;
+        public AddInId GetAddInId() => AddInId;
+        public override bool Equals(object obj) => obj is UpdaterId o && o.Guid == Guid;
+        public override int GetHashCode() => Guid.GetHashCode();
+    }
+
+    public interface IUpdater
+    {
+        void Execute(UpdaterData data);
+        string GetAdditionalInformation();
+        ChangePriority GetChangePriority();
+        UpdaterId GetUpdaterId();
+        string GetUpdaterName();
+    }
+
+    public class UpdaterData
+    {
+        private readonly Document _document;
+        private readonly List<ElementId> _added, _modified, _deleted;
+        internal UpdaterData(Document document, List<ElementId> added, List<ElementId> modified, List<ElementId> deleted)
+        {
+            _document = document; _added = added; _modified = modified; _deleted = deleted;
+        }
+        public Document GetDocument() => _document;
+        public ICollection<ElementId> GetAddedElementIds() => _added.ToList();
+        public ICollection<ElementId> GetModifiedElementIds() => _modified.ToList();
+        public ICollection<ElementId> GetDeletedElementIds() => _deleted.ToList();
+        public bool IsChangeTriggered(ElementId id, ChangeType type) => _added.Contains(id) || _modified.Contains(id) || _deleted.Contains(id);
+    }
+
+    /// <summary>Keeps the registered updaters and their triggers; runs them when a transaction commits.</summary>
+    public class UpdaterRegistry
+    {
+        private class Entry
+        {
+            public IUpdater Updater;
+            public bool Enabled = true;
+            public readonly List<(ElementFilter filter, ChangeType change)> Triggers = new List<(ElementFilter, ChangeType)>();
+        }
+
+        private static readonly Dictionary<Guid, Entry> Entries = new Dictionary<Guid, Entry>();
+
+        private static Entry Get(UpdaterId id)
+            => Entries.TryGetValue(id.Guid, out var e) ? e : throw new Autodesk.Revit.Exceptions.ArgumentException("The updater is not registered.");
+
+        public static void RegisterUpdater(IUpdater updater) => RegisterUpdater(updater, false);
+
+        public static void RegisterUpdater(IUpdater updater, bool isOptional)
+        {
+            var id = updater.GetUpdaterId();
+            if (Entries.ContainsKey(id.Guid)) throw new Autodesk.Revit.Exceptions.ArgumentException("An updater with this id is already registered.");
+            Entries[id.Guid] = new Entry { Updater = updater };
+        }
+
+        public static void RegisterUpdater(IUpdater updater, Document document, bool isOptional) => RegisterUpdater(updater, isOptional);
+
+        public static bool IsUpdaterRegistered(UpdaterId id) => Entries.ContainsKey(id.Guid);
+        public static bool IsUpdaterEnabled(UpdaterId id) => Get(id).Enabled;
+        public static void UnregisterUpdater(UpdaterId id) => Entries.Remove(id.Guid);
+        public static void AddTrigger(UpdaterId id, ElementFilter filter, ChangeType change) => Get(id).Triggers.Add((filter, change));
+        public static void AddTrigger(UpdaterId id, Document document, ElementFilter filter, ChangeType change) => AddTrigger(id, filter, change);
+        public static void RemoveAllTriggers(UpdaterId id) => Get(id).Triggers.Clear();
+        public static void EnableUpdater(UpdaterId id) => Get(id).Enabled = true;
+        public static void DisableUpdater(UpdaterId id) => Get(id).Enabled = false;
+
+        /// <summary>The updaters registered so far (for the stand-in's own inspection).</summary>
+        internal static IList<IUpdater> Registered => Entries.Values.Select(e => e.Updater).ToList();
+
+        internal static void RunUpdaters(Document doc)
+        {
+            foreach (var entry in Entries.Values.OrderBy(e => e.Updater.GetChangePriority()).ToList())
+            {
+                if (!entry.Enabled) continue;
+                var added = new List<ElementId>(); var modified = new List<ElementId>(); var deleted = new List<ElementId>();
+                foreach (var (filter, change) in entry.Triggers)
+                {
+                    if (change.Kind == 0 || change.Kind == 1)
+                        foreach (var v in doc.Added)
+                        {
+                            var e = doc.GetElement(new ElementId(v));
+                            if (e != null && filter.PassesFilter(e) && !added.Any(a => a.Value == v)) added.Add(e.Id);
+                        }
+                    if (change.Kind == 0 || change.Kind == 2)
+                        foreach (var v in doc.DeletedIds) if (!deleted.Any(a => a.Value == v)) deleted.Add(new ElementId(v));
+                    if (change.Kind == 0 || change.Kind == 3 || change.Kind == 4)
+                        foreach (var kv in doc.Modified)
+                        {
+                            if (doc.Added.Contains(kv.Key)) continue;
+                            var e = doc.GetElement(new ElementId(kv.Key));
+                            if (e == null || !filter.PassesFilter(e)) continue;
+                            if (change.Kind == 3 && !kv.Value.Contains(change.ParameterId.Value)) continue;
+                            if (!modified.Any(a => a.Value == kv.Key)) modified.Add(e.Id);
+                        }
+                }
+                if (added.Count + modified.Count + deleted.Count > 0)
+                    entry.Updater.Execute(new UpdaterData(doc, added, modified, deleted));
+            }
+        }
+    }
+}

@@ -1,0 +1,150 @@
+// Stands in for the CAD host's add-in API: the host's own side of a session (start an add-in, open a model,
+// press a button, go idle, shut down), which the real host does through its UI.
+using System;
+using System.Collections.Generic;
+using System.Linq;
+using System.Reflection;
+using Autodesk.Revit.DB;
+using Autodesk.Revit.UI;
+using Autodesk.Revit.UI.Events;
+using RvtApplication = Autodesk.Revit.ApplicationServices.Application;
+
+namespace CadHost
+{
+    public class HostSession
+    {
+        /// <summary>Reads a model file into a new document (the host's model reader; set by whoever knows the file format).</summary>
+        public static Action<Document, string> ModelReader { get; set; }
+
+        public static HostSession Current { get; private set; }
+
+        private readonly List<string> _dialogs = new List<string>();
+
+        public HostSession() : this(Autodesk.Revit.ApplicationServices.LanguageType.English_USA) { }
+
+        public HostSession(Autodesk.Revit.ApplicationServices.LanguageType language)
+        {
+            Autodesk.Windows.ComponentManager.Ribbon = new Autodesk.Windows.RibbonControl();
+            Application = new RvtApplication { Language = language };
+            UIControlledApplication = new UIControlledApplication(Application);
+            UIApplication = new UIApplication(Application);
+            Current = this;
+        }
+
+        public RvtApplication Application { get; }
+        public UIControlledApplication UIControlledApplication { get; }
+        public UIApplication UIApplication { get; }
+        public IReadOnlyList<string> Dialogs => _dialogs;
+        public IList<IUpdater> Updaters => UpdaterRegistry.Registered;
+
+        internal void RecordDialog(string text) => _dialogs.Add(text);
+
+        /// <summary>Starts an add-in application as the host does after reading its manifest.</summary>
+        public Result Start(IExternalApplication application, Guid addInId)
+        {
+            UIState.Of(Application).ActiveAddInId = new AddInId(addInId);
+            return application.OnStartup(UIControlledApplication);
+        }
+
+        public Result Shutdown(IExternalApplication application)
+        {
+            var r = application.OnShutdown(UIControlledApplication);
+            foreach (var d in Application.Documents.Cast<Document>().ToList()) d.Close(false);
+            return r;
+        }
+
+        public UIDocument Open(string modelPath) => UIApplication.OpenAndActivateDocument(modelPath);
+
+        /// <summary>A new empty project, made the active document.</summary>
+        public UIDocument NewProject()
+        {
+            var doc = Application.NewProjectDocument(null);
+            var uidoc = new UIDocument(doc);
+            UIApplication.Activate(uidoc);
+            return uidoc;
+        }
+
+        /// <summary>The button that names this command class, if the add-in put one on the ribbon.</summary>
+        public PushButton FindButton(string className)
+            => UIState.Of(Application).Tabs.Values.SelectMany(p => p).SelectMany(p => p.Items)
+                .SelectMany(i => i is PulldownButton pd ? pd.Items.Cast<RibbonItem>().Prepend(pd) : new[] { i })
+                .OfType<PushButton>().FirstOrDefault(b => b.ClassName == className);
+
+        /// <summary>
+        /// Asks an availability class (as named by a button) whether its command may run now.
+        /// </summary>
+        public bool IsAvailable(Assembly assembly, string availabilityClassName)
+        {
+            if (string.IsNullOrEmpty(availabilityClassName)) return UIApplication.ActiveUIDocument != null;
+            var type = assembly.GetType(availabilityClassName, false);
+            if (type == null || !typeof(IExternalCommandAvailability).IsAssignableFrom(type)) return false;
+            var check = (IExternalCommandAvailability)Activator.CreateInstance(type);
+            var categories = new CategorySet();
+            var uidoc = UIApplication.ActiveUIDocument;
+            if (uidoc != null)
+                foreach (var id in uidoc.Selection.GetElementIds())
+                {
+                    var c = uidoc.Document.GetElement(id)?.Category;
+                    if (c != null) categories.Insert(c);
+                }
+            return check.IsCommandAvailable(UIApplication, categories);
+        }
+
+        /// <summary>
+        /// Runs an external command class by name, as a button press does: the command gets the UI application,
+        /// a message it may fill and the elements it may mark; an exception it lets through fails the command.
+        /// </summary>
+        public Result RunCommand(Assembly assembly, string className, out string message)
+        {
+            message = string.Empty;
+            var type = assembly.GetType(className, false);
+            if (type == null || !typeof(IExternalCommand).IsAssignableFrom(type))
+            {
+                message = "No external command class of that name: " + className;
+                return Result.Failed;
+            }
+            var command = (IExternalCommand)Activator.CreateInstance(type);
+            var data = new ExternalCommandData(UIApplication);
+            var elements = new ElementSet();
+            try
+            {
+                var r = command.Execute(data, ref message, elements);
+                if (r == Result.Failed && !string.IsNullOrEmpty(message)) RecordDialog("Error: " + message);
+                return r;
+            }
+            catch (Autodesk.Revit.Exceptions.OperationCanceledException)
+            {
+                return Result.Cancelled;
+            }
+            catch (Exception ex)
+            {
+                message = ex.Message;
+                RecordDialog("Error: " + ex.GetType().Name + ": " + ex.Message);
+                return Result.Failed;
+            }
+        }
+
+        /// <summary>The host goes idle: pending external events run, then Idling is raised.</summary>
+        public void Idle()
+        {
+            foreach (var e in ExternalEvent_Pending()) e.Run(UIApplication);
+            UIState.Of(Application).Idling?.Invoke(UIApplication, new IdlingEventArgs());
+        }
+
+        private static List<ExternalEvent> ExternalEvent_Pending() => UIState.AllEvents.Where(e => e.Pending && !e.Disposed).ToList();
+
+        /// <summary>A user types into a ribbon text box and presses Enter.</summary>
+        public bool EnterText(string textBoxName, string text)
+        {
+            var box = UIState.Of(Application).Tabs.Values.SelectMany(p => p).SelectMany(p => p.Items).OfType<TextBox>().FirstOrDefault(t => t.Name == textBoxName);
+            if (box == null) return false;
+            box.PressEnter(UIApplication.ActiveUIDocument?.Document, text);
+            return true;
+        }
+
+        public IList<RibbonPanel> Panels(string tabName)
+            => UIState.Of(Application).Tabs.TryGetValue(tabName, out var p) ? p.ToList() : new List<RibbonPanel>();
+
+        public IList<string> Tabs => UIState.Of(Application).Tabs.Keys.ToList();
+    }
+}
