@@ -50,7 +50,7 @@ namespace teldavik
 
             if (Aw_Application._global_progress_bar == null || Aw_Application._global_progress_bar.IsDisposed)
             {
-                Aw_Application._global_progress_bar = new Aw_ProgressBar();
+                Aw_Application._global_progress_bar = new aw_global_progress_bar();
             }
             Aw_Application._global_progress_bar.SetTitle("GES Panelleri").SetMaximum(2);
             Aw_Application._global_progress_bar.Show();

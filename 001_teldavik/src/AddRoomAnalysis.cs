@@ -112,8 +112,8 @@ namespace teldavik
 					{
 						ISelectionFilter filter;
 
-						if (hasCategory) { filter = new RoomDataFace(document); }
-						else { filter = new SpaceDataFace(document); }
+						if (hasCategory) { filter = new RoomSelectionFilter(document); }
+						else { filter = new SpaceSelectionFilter(document); }
 
 						selectedRefs = uidoc.Selection.PickObjects(ObjectType.Element, filter);
 					}
@@ -210,7 +210,7 @@ namespace teldavik
 				Dictionary<Reference, RoomAnalysisData> maxAndMinData = new Dictionary<Reference, RoomAnalysisData>();
 				if (Aw_Application._global_progress_bar == null || Aw_Application._global_progress_bar.Disposed)
 				{
-					Aw_Application._global_progress_bar = new Aw_Progress_Bar();
+					Aw_Application._global_progress_bar = new aw_global_progress_bar();
 				}
 				Aw_Application._global_progress_bar.set_Title(roomAnalysisConfigForm.GetSelectedVolume());
 				Aw_Application._global_progress_bar.set_Scale(3);

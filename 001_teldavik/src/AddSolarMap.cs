@@ -178,7 +178,7 @@ namespace teldavik
 
                 if (Aw_Application._global_progress_bar is null || Aw_Application._global_progress_bar.IsDisposed)
                 {
-                    Aw_Application._global_progress_bar = new Form_MainProgressBar();
+                    Aw_Application._global_progress_bar = new aw_global_progress_bar();
                 }
 
                 Aw_Application._global_progress_bar.Start(System.Windows.Forms.Form.ActiveForm).Link(4);

@@ -56,7 +56,7 @@ public class AddThermalBridge : IExternalCommand
 
             if (Aw_Application._global_progress_bar == null || Aw_Application._global_progress_bar.IsDisposed)
             {
-                Aw_Application._global_progress_bar = new ProgressBarForm();
+                Aw_Application._global_progress_bar = new aw_global_progress_bar();
             }
 
             Aw_Application._global_progress_bar.AddStage("Reading thermal bridge data").SetSteps(2);

@@ -627,7 +627,7 @@ namespace teldavik
 
                 if (Aw_Application._global_progress_bar == null || Aw_Application._global_progress_bar.IsDisposed)
                 {
-                    Aw_Application._global_progress_bar = new Aw_ProgressBar();
+                    Aw_Application._global_progress_bar = new aw_global_progress_bar();
                 }
                 Aw_Application._global_progress_bar.UpdateTitle(StringTable.LoadingResults).SetMaximumLength(files.Count);
 

@@ -19,7 +19,7 @@ namespace teldavik
             {
                 if (Aw_Application._global_progress_bar == null || Aw_Application._global_progress_bar.IsDisposed)
                 {
-                    Aw_Application._global_progress_bar = new AWProgressBar();
+                    Aw_Application._global_progress_bar = new aw_global_progress_bar();
                 }
                 Aw_Application._global_progress_bar.SetTitle(Properties.Resources.ProgressTitle).SetStageCount(1);
 

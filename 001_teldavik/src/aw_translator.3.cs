@@ -19,7 +19,7 @@ namespace teldavik
             // aw_verts may not have been init yet, so we must do this.
             if ( node._vertices == null )
             {
-                node._vertices = new aw_verts(4096);
+                node._vertices = new aw_array<XYZ>(4096);
             }
 
             // Vertex count in index vertices list.
@@ -67,7 +67,7 @@ namespace teldavik
 
             if ( node._triangles == null )
             {
-                node._triangles = new aw_counts(4096);
+                node._triangles = new aw_array<uint>(4096);
             }
 
             for ( i = 0; i < triangles.Count / 3; ++ i)

@@ -363,7 +363,7 @@ namespace teldavik
             }
             if (node._vertices == null)
             {
-                node._vertices = new aw_vertices(4096);
+                node._vertices = new aw_array<XYZ>(4096);
             }
             uint vid = node._vertices._size;
             var vertices = mesh.Vertices;
@@ -387,7 +387,7 @@ namespace teldavik
             }
             if (node._triangles == null)
             {
-                node._triangles = new aw_triangles(4096);
+                node._triangles = new aw_array<uint>(4096);
             }
             for (int i = 0; i < mesh.NumTriangles; ++i)
             {

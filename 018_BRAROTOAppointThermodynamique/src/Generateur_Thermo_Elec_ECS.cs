@@ -157,7 +157,7 @@ namespace BRAROTO_Appoint_Thermodynamique
                 // Row 4, column 2 is the node taken as nominal for this system; the nominal output
                 // is absorbed power times COP, multiplied by the number of installations, while
                 // Pabs_Nom stays per unit.
-                Pn_Gen_Ecs = m_Matrice_Puissance_Absorbee_Pleine_Charge[4, 2] * m_Matrice_Performances[4, 2] * Generateur.Nb_Installation;// ='valeur nominale du générateur'* COP nominal ' Puissance utile NOMINALE pour un générateur
+                Pn_Gen_Ecs = m_Matrice_Puissance_Absorbee_Pleine_Charge[4, 2] * m_Matrice_Performances[4, 2] * pData.Rdim;// ='valeur nominale du générateur'* COP nominal ' Puissance utile NOMINALE pour un générateur
 
             }
             else if (pData.Sys_Thermo == E_Systeme_Thermodynamique_Double_Service.Pac_eau_de_nappe_eau)
@@ -170,7 +170,7 @@ namespace BRAROTO_Appoint_Thermodynamique
                     ref m_Matrice_Puissance_Absorbee_Pleine_Charge,
                     (int)pData.Theta_Aval_Eau_De_Nappe_Eau_Ecs, (int)pData.Theta_Amont_Eau_De_Nappe_Eau_Ecs);
                 Pabs_Nom = m_Matrice_Puissance_Absorbee_Pleine_Charge[4, 1];
-                Pn_Gen_Ecs = m_Matrice_Puissance_Absorbee_Pleine_Charge[4, 1] * m_Matrice_Performances[4, 1] * Generateur.Nb_Installation;
+                Pn_Gen_Ecs = m_Matrice_Puissance_Absorbee_Pleine_Charge[4, 1] * m_Matrice_Performances[4, 1] * pData.Rdim;
             }
             else if (pData.Sys_Thermo == E_Systeme_Thermodynamique_Double_Service.Pac_eau_glycolee_eau)
             {
@@ -181,7 +181,7 @@ namespace BRAROTO_Appoint_Thermodynamique
                     ref m_Val_Theta_Amont, ref m_Val_Theta_Aval, ref m_Matrice_Performances,
                     ref m_Matrice_Puissance_Absorbee_Pleine_Charge);
                 Pabs_Nom = m_Matrice_Puissance_Absorbee_Pleine_Charge[4, 1];
-                Pn_Gen_Ecs = m_Matrice_Puissance_Absorbee_Pleine_Charge[4, 1] * m_Matrice_Performances[4, 1] * Generateur.Nb_Installation;
+                Pn_Gen_Ecs = m_Matrice_Puissance_Absorbee_Pleine_Charge[4, 1] * m_Matrice_Performances[4, 1] * pData.Rdim;
             }
             else if (pData.Sys_Thermo == E_Systeme_Thermodynamique_Double_Service.Pac_sol_eau)
             {
@@ -214,7 +214,7 @@ namespace BRAROTO_Appoint_Thermodynamique
                     ref m_Matrice_Puissance_Absorbee_Pleine_Charge,
                     (int)pData.Theta_Aval_Air_Extrait_Eau_Ecs, (int)pData.Theta_Amont_Air_Extrait_Eau_Ecs);
                 Pabs_Nom = m_Matrice_Puissance_Absorbee_Pleine_Charge[4, 3];
-                Pn_Gen_Ecs = m_Matrice_Puissance_Absorbee_Pleine_Charge[4, 3] * m_Matrice_Performances[4, 3] * Generateur.Nb_Installation;
+                Pn_Gen_Ecs = m_Matrice_Puissance_Absorbee_Pleine_Charge[4, 3] * m_Matrice_Performances[4, 3] * pData.Rdim;
             }
             else if (pData.Sys_Thermo == E_Systeme_Thermodynamique_Double_Service.Pac_air_ambiant_eau)
             {
@@ -228,7 +228,7 @@ namespace BRAROTO_Appoint_Thermodynamique
                 Pabs_Nom = m_Matrice_Puissance_Absorbee_Pleine_Charge[4, 2];
                 // Absorbed power is read at column 2 but the COP at column 1, unlike the other
                 // branches, which read both at the same node.
-                Pn_Gen_Ecs = m_Matrice_Puissance_Absorbee_Pleine_Charge[4, 2] * m_Matrice_Performances[4, 1] * Generateur.Nb_Installation;
+                Pn_Gen_Ecs = m_Matrice_Puissance_Absorbee_Pleine_Charge[4, 2] * m_Matrice_Performances[4, 1] * pData.Rdim;
             }
             else
                 throw (new Exception("La valeur prise par Sys_Thermo est inconnue, il doit être compris entre 1 et 6"));

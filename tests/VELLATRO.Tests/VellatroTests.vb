@@ -80,9 +80,8 @@ Public Class VellatroTests
         For Each f In {"VELLATRO.exe", "projet.xml", "Meteo/THCE2005_TRAP0401.RAY", "Meteo/THCE2005_Eb_interieur.RAY"}
             File.Copy(Path.Combine(Dossier, f), Path.Combine(ici, f))
         Next
-        Dim info As New ProcessStartInfo("mono", "VELLATRO.exe") With {.WorkingDirectory = Path.GetTempPath(), .UseShellExecute = False}
-        info.FileName = If(Type.GetType("Mono.Runtime") Is Nothing, Path.Combine(ici, "VELLATRO.exe"), "mono")
-        info.Arguments = If(Type.GetType("Mono.Runtime") Is Nothing, "", """" & Path.Combine(ici, "VELLATRO.exe") & """")
+        ' Started from another folder: the program finds projet.xml beside itself.
+        Dim info As New ProcessStartInfo("mono", """" & Path.Combine(ici, "VELLATRO.exe") & """") With {.WorkingDirectory = Path.GetTempPath(), .UseShellExecute = False}
         Using p = Process.Start(info)
             p.WaitForExit(120000)
         End Using
@@ -105,7 +104,7 @@ Public Class VellatroTests
         Dim sortie = Path.GetTempFileName()
         Dim resultat = P.RUN(sortie)
         Assert.StartsWith(attendu, resultat)
-        Assert.Null(XDocument.Load(sortie).Root.Element("Batiment"))
+        Assert.DoesNotContain("<Batiment", File.ReadAllText(sortie))
         File.Delete(sortie)
     End Sub
 

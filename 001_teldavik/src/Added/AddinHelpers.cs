@@ -343,23 +343,18 @@ namespace teldavik
     {
         public static string GetFileName() => Path.Combine(Path.GetTempPath(), "AW_ParamKeyLib");
 
-        public static void ResetTypeParameters(Document doc, DefinitionFile file, bool remove) => Reset(doc, remove, typeof(TypeBinding));
+        public static void ResetTypeParameters(Document doc, DefinitionFile file, bool remove) => Reset(doc, file, remove);
 
-        public static void ResetInstanceParameters(Document doc, DefinitionFile file, bool remove) => Reset(doc, remove, typeof(InstanceBinding));
+        public static void ResetInstanceParameters(Document doc, DefinitionFile file, bool remove) => Reset(doc, file, remove);
 
-        private static void Reset(Document doc, bool remove, Type binding_type)
+        /// <summary>Removes the bindings of the definitions of the (temporary) file.</summary>
+        private static void Reset(Document doc, DefinitionFile file, bool remove)
         {
-            if (!remove)
+            if (!remove || file == null)
                 return;
-            List<Definition> bound = new List<Definition>();
-            DefinitionBindingMapIterator it = doc.ParameterBindings.ForwardIterator();
-            while (it.MoveNext())
-            {
-                if (binding_type.IsInstanceOfType(it.Current) && it.Key is ExternalDefinition)
-                    bound.Add(it.Key);
-            }
-            foreach (Definition definition in bound)
-                doc.ParameterBindings.Remove(definition);
+            foreach (DefinitionGroup group in file.Groups)
+                foreach (Definition definition in group.Definitions)
+                    doc.ParameterBindings.Remove(definition);
         }
     }
 

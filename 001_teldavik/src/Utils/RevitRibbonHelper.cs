@@ -8,7 +8,7 @@ using System.Windows;
 using System.Windows.Media.Imaging;
 using Autodesk.Revit.DB;
 using Autodesk.Revit.UI;
-using DbApplication = Autodesk.Revit.DB.Application;
+using DbApplication = Autodesk.Revit.ApplicationServices.Application;
 using UIApplication = Autodesk.Revit.UI.UIApplication;
 
 // ReSharper disable once CheckNamespace
