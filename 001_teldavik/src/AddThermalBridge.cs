@@ -164,7 +164,7 @@ public class AddThermalBridge : IExternalCommand
 
         foreach (ThermalBridgeData thermalBridge in thermalBridges)
         {
-            double thermalBridgeLevel = thermalBridge.Location.Z;
+            double thermalBridgeLevel = thermalBridge.Start.Z;
             Level nearestBrige = null;
             foreach (Level level in levels)
             {
@@ -180,18 +180,18 @@ public class AddThermalBridge : IExternalCommand
 
             string guidString = "";
             double elevation = nearestBrige.Elevation - thermalBridgeLevel;
-            int startIndex = thermalBridge.LastIndex;
+            int startIndex = thermalBridge.Subdivisions;
 
             for (; startIndex >= 0; startIndex--)
             {
                 FamilyInstance newThermalBridge;
                 if (thermalBridge.IsVertical)
                 {
-                    newThermalBridge = doc.Create.NewFamilyInstance(thermalBridge.Point(startIndex), verticalThermalBridge, nearestBrige, StructuralType.NonStructural);
+                    newThermalBridge = doc.Create.NewFamilyInstance(thermalBridge.GetEnd(startIndex), verticalThermalBridge, nearestBrige, StructuralType.NonStructural);
                 }
                 else
                 {
-                    newThermalBridge = doc.Create.NewFamilyInstance(Line.CreateBound(thermalBridge.StartPoint(startIndex), thermalBridge.Point(startIndex)), horizontalThermalBridge, nearestBrige, StructuralType.NonStructural);
+                    newThermalBridge = doc.Create.NewFamilyInstance(Line.CreateBound(thermalBridge.GetStart(startIndex), thermalBridge.GetEnd(startIndex)), horizontalThermalBridge, nearestBrige, StructuralType.NonStructural);
                 }
 
                 if (newThermalBridge != null)

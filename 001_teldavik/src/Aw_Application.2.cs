@@ -44,27 +44,27 @@ namespace teldavik
 
                 #region GENERAL_SHARED_PARAMETER
 
-                ExternalDefinitionCreationOptions opconfpatsharedparameter = new ExternalDefinitionCreationOptions(Document.DataCaptionParameterConfigPath, SpecTypeId.String.Text);
+                ExternalDefinitionCreationOptions opconfpatsharedparameter = new ExternalDefinitionCreationOptions(AwCaptions.DataCaptionParameterConfigPath, SpecTypeId.String.Text);
                 opconfpatsharedparameter.GUID = _guid_config_path_parameter;
                 opconfpatsharedparameter.Visible = false;
                 opconfpatsharedparameter.UserModifiable = false;
 
-                ExternalDefinitionCreationOptions opmeteinfosharedparameter = new ExternalDefinitionCreationOptions(Document.DataCaptionMeteoInfo, SpecTypeId.String.Text);
+                ExternalDefinitionCreationOptions opmeteinfosharedparameter = new ExternalDefinitionCreationOptions(AwCaptions.DataCaptionMeteoInfo, SpecTypeId.String.Text);
                 opmeteinfosharedparameter.GUID = _guid_meteo_info_parameter;
                 opmeteinfosharedparameter.Visible = false;
                 opmeteinfosharedparameter.UserModifiable = false;
 
-                ExternalDefinitionCreationOptions opBimTaggerHistoryparameter = new ExternalDefinitionCreationOptions(Document.DataCaptionBimTaggerHistory, SpecTypeId.String.Text);
+                ExternalDefinitionCreationOptions opBimTaggerHistoryparameter = new ExternalDefinitionCreationOptions(AwCaptions.DataCaptionBimTaggerHistory, SpecTypeId.String.Text);
                 opBimTaggerHistoryparameter.GUID = _guid_bim_tagger_history_parameter;
                 opBimTaggerHistoryparameter.Visible = false;
                 opBimTaggerHistoryparameter.UserModifiable = false;
 
-                ExternalDefinitionCreationOptions opignoredcategoriessharedparameter = new ExternalDefinitionCreationOptions(Document.DataCaptionIgnoredCategory,SpecTypeId.String.Text);
+                ExternalDefinitionCreationOptions opignoredcategoriessharedparameter = new ExternalDefinitionCreationOptions(AwCaptions.DataCaptionIgnoredCategory,SpecTypeId.String.Text);
                 opignoredcategoriessharedparameter.GUID = _guid_ignored_categories_parameter;
                 opignoredcategoriessharedparameter.Visible = true;
                 opignoredcategoriessharedparameter.UserModifiable = false;
 
-                ExternalDefinitionCreationOptions opshowwarningssharedparameter = new ExternalDefinitionCreationOptions(Document.DataCaptionShowAutomaticWarnings,SpecTypeId.Boolean.YesNo);
+                ExternalDefinitionCreationOptions opshowwarningssharedparameter = new ExternalDefinitionCreationOptions(AwCaptions.DataCaptionShowAutomaticWarnings,SpecTypeId.Boolean.YesNo);
                 opshowwarningssharedparameter.GUID = _guid_show_warnings_parameter;
                 opshowwarningssharedparameter.Visible = true;
 
@@ -165,63 +165,63 @@ namespace teldavik
 
                 #region DECLARE SHARED PARAMETER AS VARIABLE
             
-                    ExternalDefinitionCreationOptions opUnheatedSpaceRoomParameter = new ExternalDefinitionCreationOptions(Document.DataCaptionUnheatedSpace,SpecTypeId.Boolean.YesNo);
+                    ExternalDefinitionCreationOptions opUnheatedSpaceRoomParameter = new ExternalDefinitionCreationOptions(AwCaptions.DataCaptionUnheatedSpace,SpecTypeId.Boolean.YesNo);
                     opUnheatedSpaceRoomParameter.GUID = _guid_unheated_space_room_parameter;
                     opUnheatedSpaceRoomParameter.Visible = false;
 
-                    ExternalDefinitionCreationOptions opUnheatedSpaceTypeRoomParameter = new ExternalDefinitionCreationOptions(Document.DataCaptionUnheatedSpaceType,SpecTypeId.String.Text);
+                    ExternalDefinitionCreationOptions opUnheatedSpaceTypeRoomParameter = new ExternalDefinitionCreationOptions(AwCaptions.DataCaptionUnheatedSpaceType,SpecTypeId.String.Text);
                     opUnheatedSpaceTypeRoomParameter.GUID = _guid_unheated_space_type_room_parameter;
                     opUnheatedSpaceTypeRoomParameter.Visible = false;
 
-                    ExternalDefinitionCreationOptions opAirRenewalRateRoomParameter = new ExternalDefinitionCreationOptions(Document.DataCaptionAirRenewalRate,SpecTypeId.Number);
+                    ExternalDefinitionCreationOptions opAirRenewalRateRoomParameter = new ExternalDefinitionCreationOptions(AwCaptions.DataCaptionAirRenewalRate,SpecTypeId.Number);
                     opAirRenewalRateRoomParameter.GUID = _guid_air_renewal_rate_room_parameter;
                     opAirRenewalRateRoomParameter.Visible = false;
 
-                    ExternalDefinitionCreationOptions opRegularSurfaceRoomParameter = new ExternalDefinitionCreationOptions(Document.DataCaptionRegularSurface,SpecTypeId.Boolean.YesNo);
+                    ExternalDefinitionCreationOptions opRegularSurfaceRoomParameter = new ExternalDefinitionCreationOptions(AwCaptions.DataCaptionRegularSurface,SpecTypeId.Boolean.YesNo);
                     opRegularSurfaceRoomParameter.GUID = _guid_regular_surface_room_parameter;
                     opRegularSurfaceRoomParameter.Visible = false;
 
-                    ExternalDefinitionCreationOptions opLightNeedTypeRoomParameter = new ExternalDefinitionCreationOptions(Document.DataCaptionLightNeedType,SpecTypeId.String.Text);
+                    ExternalDefinitionCreationOptions opLightNeedTypeRoomParameter = new ExternalDefinitionCreationOptions(AwCaptions.DataCaptionLightNeedType,SpecTypeId.String.Text);
                     opLightNeedTypeRoomParameter.GUID = _guid_light_need_type_room_parameter;
                     opLightNeedTypeRoomParameter.Visible = false;
 
-                    ExternalDefinitionCreationOptions opLightNeedRoomParameter = new ExternalDefinitionCreationOptions(Document.DataCaptionLightNeed,SpecTypeId.Number);
+                    ExternalDefinitionCreationOptions opLightNeedRoomParameter = new ExternalDefinitionCreationOptions(AwCaptions.DataCaptionLightNeed,SpecTypeId.Number);
                     opLightNeedRoomParameter.GUID = _guid_light_need_room_parameter;
                     opLightNeedRoomParameter.Visible = false;
 
-                    ExternalDefinitionCreationOptions opZoneTypeParameter = new ExternalDefinitionCreationOptions(Document.DataCaptionZoneType,SpecTypeId.String.Text);
+                    ExternalDefinitionCreationOptions opZoneTypeParameter = new ExternalDefinitionCreationOptions(AwCaptions.DataCaptionZoneType,SpecTypeId.String.Text);
                     opZoneTypeParameter.GUID = _guid_zone_type_room_parameter;
                     opZoneTypeParameter.Visible = false;
 
-                    ExternalDefinitionCreationOptions opLuminousAutonomyRoomParameter = new ExternalDefinitionCreationOptions(Document.DataCaptionLuminousAutonomy,SpecTypeId.Number);
+                    ExternalDefinitionCreationOptions opLuminousAutonomyRoomParameter = new ExternalDefinitionCreationOptions(AwCaptions.DataCaptionLuminousAutonomy,SpecTypeId.Number);
                     opLuminousAutonomyRoomParameter.GUID = _guid_luminous_autonomy_room_parameter;
                     opLuminousAutonomyRoomParameter.Visible = false;
 
-                    ExternalDefinitionCreationOptions opLightingDiagramRoomParameter = new ExternalDefinitionCreationOptions(Document.DataCaptionLightingDiagramRoom,SpecTypeId.String.Text);
+                    ExternalDefinitionCreationOptions opLightingDiagramRoomParameter = new ExternalDefinitionCreationOptions(AwCaptions.DataCaptionLightingDiagramRoom,SpecTypeId.String.Text);
                     opLightingDiagramRoomParameter.GUID = _guid_lighting_diagram_room_parameter;
                     opLightingDiagramRoomParameter.Visible = true;
 
-                    ExternalDefinitionCreationOptions opLuminousComfortRoomParameter = new ExternalDefinitionCreationOptions(Document.DataCaptionLuminousComfort,SpecTypeId.Number);
+                    ExternalDefinitionCreationOptions opLuminousComfortRoomParameter = new ExternalDefinitionCreationOptions(AwCaptions.DataCaptionLuminousComfort,SpecTypeId.Number);
                     opLuminousComfortRoomParameter.GUID = _guid_luminous_comfort_room_parameter;
                     opLuminousComfortRoomParameter.Visible = false;
 
-                    ExternalDefinitionCreationOptions opEn12831TransmissionHeatLossCoefficientRoomParameter = new ExternalDefinitionCreationOptions(Document.DataCaptionEn12831TransmissionHeatLossCoefficient,SpecTypeId.Number);
+                    ExternalDefinitionCreationOptions opEn12831TransmissionHeatLossCoefficientRoomParameter = new ExternalDefinitionCreationOptions(AwCaptions.DataCaptionEn12831TransmissionHeatLossCoefficient,SpecTypeId.Number);
                     opEn12831TransmissionHeatLossCoefficientRoomParameter.GUID = _guid_en12831_transmission_heat_loss_coefficient_room_parameter;
                     opEn12831TransmissionHeatLossCoefficientRoomParameter.Visible = false;
                 
-                    ExternalDefinitionCreationOptions opExposedOpeningsGuidRoomParameter = new ExternalDefinitionCreationOptions(Document.DataCaptionExposedOpeningsGuid,SpecTypeId.String.Text);
+                    ExternalDefinitionCreationOptions opExposedOpeningsGuidRoomParameter = new ExternalDefinitionCreationOptions(AwCaptions.DataCaptionExposedOpeningsGuid,SpecTypeId.String.Text);
                     opExposedOpeningsGuidRoomParameter.GUID = _guid_exposed_openings_room_parameter;
                     opExposedOpeningsGuidRoomParameter.Visible = false;
 
-                    ExternalDefinitionCreationOptions opExposedOpeningsAreaRoomParameter = new ExternalDefinitionCreationOptions(Document.DataCaptionExposedOpeningsArea,SpecTypeId.String.Text);
+                    ExternalDefinitionCreationOptions opExposedOpeningsAreaRoomParameter = new ExternalDefinitionCreationOptions(AwCaptions.DataCaptionExposedOpeningsArea,SpecTypeId.String.Text);
                     opExposedOpeningsAreaRoomParameter.GUID = _guid_exposed_openings_area_room_parameter;
                     opExposedOpeningsAreaRoomParameter.Visible = false;
 
-                    ExternalDefinitionCreationOptions opEn12831WindExposureFactorRoomParameter = new ExternalDefinitionCreationOptions(Document.DataCaptionEn12831WindExpositionFactor,SpecTypeId.Number);
+                    ExternalDefinitionCreationOptions opEn12831WindExposureFactorRoomParameter = new ExternalDefinitionCreationOptions(AwCaptions.DataCaptionEn12831WindExpositionFactor,SpecTypeId.Number);
                     opEn12831WindExposureFactorRoomParameter.GUID = _guid_en12831_wind_exposure_factor_room_parameter;
                     opEn12831WindExposureFactorRoomParameter.Visible = false;
                 
-                    ExternalDefinitionCreationOptions opEn12831NominalThermicLoadRoomParameter = new ExternalDefinitionCreationOptions(Document.DataCaptionEn12831NominalThermicLoad,SpecTypeId.Number);
+                    ExternalDefinitionCreationOptions opEn12831NominalThermicLoadRoomParameter = new ExternalDefinitionCreationOptions(AwCaptions.DataCaptionEn12831NominalThermicLoad,SpecTypeId.Number);
                     opEn12831NominalThermicLoadRoomParameter.GUID = _guid_en12831_nominal_thermic_load_room_parameter;
                     opEn12831NominalThermicLoadRoomParameter.Visible = false;
                 
@@ -509,10 +509,10 @@ namespace teldavik
                     #endregion
                 };
 
-                compositionSpWorker(BuiltInCategory.OST_Walls, Document.DataCaptionComposition, _guid_composition_wall_parameter);
-                compositionSpWorker(BuiltInCategory.OST_Floors, Document.DataCaptionComposition, _guid_composition_floor_parameter);
-                compositionSpWorker(BuiltInCategory.OST_Ceilings, Document.DataCaptionComposition, _guid_composition_ceiling_parameter);
-                compositionSpWorker(BuiltInCategory.OST_Roofs, Document.DataCaptionComposition, _guid_composition_roof_parameter);
+                compositionSpWorker(BuiltInCategory.OST_Walls, AwCaptions.DataCaptionComposition, _guid_composition_wall_parameter);
+                compositionSpWorker(BuiltInCategory.OST_Floors, AwCaptions.DataCaptionComposition, _guid_composition_floor_parameter);
+                compositionSpWorker(BuiltInCategory.OST_Ceilings, AwCaptions.DataCaptionComposition, _guid_composition_ceiling_parameter);
+                compositionSpWorker(BuiltInCategory.OST_Roofs, AwCaptions.DataCaptionComposition, _guid_composition_roof_parameter);
 
                 #endregion
 
@@ -807,8 +807,8 @@ namespace teldavik
                     
                 };
 
-                openingSpWorker(BuiltInCategory.OST_Windows, Document.DataCaptionOpeningComposition, new List<Guid> { _guid_opening_composition_parameter, _guid_opening_ubb_parameter, _guid_opening_sw_parameter, _guid_opening_tlw_parameter, _guid_opening_vitrage_parameter, _guid_opening_ug_parameter, _guid_opening_sg_parameter, _guid_opening_tlg_parameter, _guid_opening_cadre_parameter, _guid_opening_uf_parameter, _guid_opening_protection_parameter  },
-                    new List<string> { Document.DataCaptionU_Wall_U_Door, Document.DataCaptionSolarCustumShading, Document.DataCaptionTransmissionLightCorrection, Document.DataCaptionGlazingPanel, Document.DataCaptionCentralGlazingTransmittance, Document.DataCaptionCentralSolarFactor, Document.DataCaptionCentralLightTransmission, Document.DataCaptionHeightFrameMaterial, Document.DataCaptionThermalTransmittance_uf, Document.DataCaptionShadingCoefficient_protection, Document.DataCaptionOpeningGlassPanes });
+                openingSpWorker(BuiltInCategory.OST_Windows, AwCaptions.DataCaptionOpeningComposition, new List<Guid> { _guid_opening_composition_parameter, _guid_opening_ubb_parameter, _guid_opening_sw_parameter, _guid_opening_tlw_parameter, _guid_opening_vitrage_parameter, _guid_opening_ug_parameter, _guid_opening_sg_parameter, _guid_opening_tlg_parameter, _guid_opening_cadre_parameter, _guid_opening_uf_parameter, _guid_opening_protection_parameter  },
+                    new List<string> { AwCaptions.DataCaptionU_Wall_U_Door, AwCaptions.DataCaptionSolarCustumShading, AwCaptions.DataCaptionTransmissionLightCorrection, AwCaptions.DataCaptionGlazingPanel, AwCaptions.DataCaptionCentralGlazingTransmittance, AwCaptions.DataCaptionCentralSolarFactor, AwCaptions.DataCaptionCentralLightTransmission, AwCaptions.DataCaptionHeightFrameMaterial, AwCaptions.DataCaptionThermalTransmittance_uf, AwCaptions.DataCaptionShadingCoefficient_protection, AwCaptions.DataCaptionOpeningGlassPanes });
                 
                 #endregion
 
@@ -825,7 +825,7 @@ namespace teldavik
 
                 DefinitionGroup defGroupShared_genericmodeltype = parafile.Groups.Create("ENERGY"); // This is where the parameter definition are
                 
-                ExternalDefinitionCreationOptions optGenericModeltype = new ExternalDefinitionCreationOptions(Document.DataCaptionFamilies, SpecTypeId.String.Text);
+                ExternalDefinitionCreationOptions optGenericModeltype = new ExternalDefinitionCreationOptions(AwCaptions.DataCaptionFamilies, SpecTypeId.String.Text);
                 optGenericModeltype.GUID = _guid_generic_model_type_parameter;
                 optGenericModeltype.Visible = false;
                 optGenericModeltype.UserModifiable = false;
@@ -848,7 +848,7 @@ namespace teldavik
 
                 #endregion
                 
-                ExternalDefinitionCreationOptions optGenericModelUid = new ExternalDefinitionCreationOptions(Document.DataCaptionReferenceUid, SpecTypeId.String.Text);
+                ExternalDefinitionCreationOptions optGenericModelUid = new ExternalDefinitionCreationOptions(AwCaptions.DataCaptionReferenceUid, SpecTypeId.String.Text);
                 optGenericModelUid.GUID = _guid_generic_model_reference_uid_parameter;
                 optGenericModelUid.Visible = false;
                 optGenericModelUid.UserModifiable = false;
@@ -892,12 +892,12 @@ namespace teldavik
 
                 string DirectInfos = Path.GetTempPath();
                 
-                if (DirectInfos.Contains(Document.DataCaptionNoControl)is false)
+                if (DirectInfos.Contains(AwCaptions.DataCaptionNoControl)is false)
                 {
-                    DirectInfos += Document.DataCaptionNoControl;
+                    DirectInfos += AwCaptions.DataCaptionNoControl;
                 }
                 
-                DirectInfos += Document.DataCaptionParameterBIBLIO;
+                DirectInfos += AwCaptions.DataCaptionParameterBIBLIO;
 
                 //Clean exiting file.
                 if (File.Exists(DirectInfos))
@@ -960,12 +960,12 @@ namespace teldavik
 
                 string DirectInfos = Path.GetTempPath();
                 
-                if (DirectInfos.Contains(Document.DataCaptionNoControl)is false)
+                if (DirectInfos.Contains(AwCaptions.DataCaptionNoControl)is false)
                 {
-                    DirectInfos += Document.DataCaptionNoControl;
+                    DirectInfos += AwCaptions.DataCaptionNoControl;
                 }
                 
-                DirectInfos += Document.DataCaptionParameterBIBLIO;
+                DirectInfos += AwCaptions.DataCaptionParameterBIBLIO;
 
                 //Clean exiting file.
                 if (File.Exists(DirectInfos))
@@ -1002,15 +1002,15 @@ namespace teldavik
                 InstanceBinding analyticalsurfaceInstanceBinding = app.Create.NewInstanceBinding(analyticalsurfaceCategorySet);
 
                 DefinitionGroup defGroupShared = parafile.Groups.Create("APP_WIND");
-                ExternalDefinitionCreationOptions optionAnalyticalSurfaceRoom = new ExternalDefinitionCreationOptions(Document.DataCaptionAnalyticalSurfaceRoom, SpecTypeId.String.Text);
+                ExternalDefinitionCreationOptions optionAnalyticalSurfaceRoom = new ExternalDefinitionCreationOptions(AwCaptions.DataCaptionAnalyticalSurfaceRoom, SpecTypeId.String.Text);
                 optionAnalyticalSurfaceRoom.GUID = _guid_analytical_surface_room_parameter;
                 optionAnalyticalSurfaceRoom.Visible = false;
                 
-                ExternalDefinitionCreationOptions optionAnalyticalSurfaceAdjacentRoom = new ExternalDefinitionCreationOptions(Document.DataCaptionAnalyticalSurfaceAdjacentRoom, SpecTypeId.String.Text);
+                ExternalDefinitionCreationOptions optionAnalyticalSurfaceAdjacentRoom = new ExternalDefinitionCreationOptions(AwCaptions.DataCaptionAnalyticalSurfaceAdjacentRoom, SpecTypeId.String.Text);
                 optionAnalyticalSurfaceAdjacentRoom.GUID = _guid_analytical_surface_adjacent_room_parameter;
                 optionAnalyticalSurfaceAdjacentRoom.Visible = false;
                 
-                ExternalDefinitionCreationOptions optionAnalyticalsurfacereferencelevel = new ExternalDefinitionCreationOptions(Document.DataCaptionAnalyticalSurfaceReferenceLevel, SpecTypeId.String.Text);
+                ExternalDefinitionCreationOptions optionAnalyticalsurfacereferencelevel = new ExternalDefinitionCreationOptions(AwCaptions.DataCaptionAnalyticalSurfaceReferenceLevel, SpecTypeId.String.Text);
                 optionAnalyticalsurfacereferencelevel.GUID = _guid_analytical_surface_reference_level_parameter;
                 optionAnalyticalsurfacereferencelevel.Visible = false;
 

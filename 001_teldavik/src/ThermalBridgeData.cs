@@ -17,7 +17,6 @@ using Aw.Math;
 using Aw.System;
 using Aw.TeldaVik.Energy;
 
-using BridgeFamily = Aw.TeldaVik.Energy.Parameters.Family;
 
 namespace teldavik
 {
@@ -36,7 +35,7 @@ namespace teldavik
                     object thermalBridgeToolsFolderDirectory = TeldaVik_2025_Application.GetThermalBridgeFolderDirectory();
 
                     if (thermalBridgeToolsFolderDirectory != null)
-                        _thermalBridgeFolder = Path.Combine(thermalBridgeToolsFolderDirectory.ToString(), Aw_Application._current_document.DisplayName);
+                        _thermalBridgeFolder = Path.Combine(thermalBridgeToolsFolderDirectory.ToString(), Aw_Application._current_document.Title);
                 }
 
                 return _thermalBridgeFolder;
@@ -709,7 +708,7 @@ namespace teldavik
                 transaction.SetFailureHandlingOptions(failureHandlingOptions);
             }
 
-            BridgeFamily.CreateThermalBridge
+            AddThermalBridge.ApplyThermalBridge
             (
                 document,
                 verticalThermalBridge,

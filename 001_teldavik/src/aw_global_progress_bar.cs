@@ -6,7 +6,7 @@ using Point = System.Drawing.Point;
 using Size = System.Drawing.Size;
 namespace teldavik
 {
-    public class aw_global_progress_bar : aw_progress_bar
+    public partial class aw_global_progress_bar : aw_progress_bar
     {
         private ProgressBar overall_progress;
         private Label step_name_label;

@@ -6,7 +6,7 @@ using System.Xml;
 
 namespace teldavik
 {
-	public class aw_node
+	public partial class aw_node
 	{
 		public string _type;
 		public int Id;

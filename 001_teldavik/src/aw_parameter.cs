@@ -2,7 +2,7 @@ using System.Collections.Generic;
 
 namespace teldavik
 {
-    public class aw_parameter
+    public partial class aw_parameter
     {
 
         public string _name;

@@ -372,7 +372,7 @@ namespace teldavik
             {
                 XYZ v = vertices[i].Multiply(0.3048);
                 XYZ p = tr.OfPoint(v);
-                node._vertices.Add(p);
+                node._vertices.push(p);
                 if (inverse)
                 {
                     if (Bounds[0] > v.Y) Bounds[0] = p.Y;
@@ -391,9 +391,9 @@ namespace teldavik
             }
             for (int i = 0; i < mesh.NumTriangles; ++i)
             {
-                node._triangles.Add(mesh.get_Triangle(i).get_Index(0) + vid);
-                node._triangles.Add(mesh.get_Triangle(i).get_Index(1) + vid);
-                node._triangles.Add(mesh.get_Triangle(i).get_Index(2) + vid);
+                node._triangles.push(mesh.get_Triangle(i).get_Index(0) + vid);
+                node._triangles.push(mesh.get_Triangle(i).get_Index(1) + vid);
+                node._triangles.push(mesh.get_Triangle(i).get_Index(2) + vid);
             }
         }
     }

@@ -489,7 +489,7 @@ namespace T5_Elvilio_TELDATIA_CET
 				Calcul_Perf_Charge_Partielle = Calcul_Perf_Charge_Partielle_Mode_Continu;
 			else if (_Data.Fonctionnement_Compresseur == E_Fonctionnement_Compresseur.Fonctionnement_cycle_marche_arret_compresseur)
 				Calcul_Perf_Charge_Partielle = Calcul_Perf_Charge_Partielle_En_Fonctionnement_Cycle_Marche_Arret;
-			else if (_Data.Fonctionnement_Compresseur == E_Fonctionnement_Compresseur.marche)
+			else if (_Data.Fonctionnement_Compresseur == E_Fonctionnement_Compresseur.Valeur_Par_Defaut)
 				Calcul_Perf_Charge_Partielle = Calcul_Perf_Charge_Partielle_En_Fonctionnement_Cycle_Marche_Arret;
 			// cas non supporté
 			else throw new NotSupportedException("Ce type de fonctionnement du compresseur n'est pas supporté.");

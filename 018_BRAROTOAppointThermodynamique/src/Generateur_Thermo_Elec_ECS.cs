@@ -226,9 +226,8 @@ namespace BRAROTO_Appoint_Thermodynamique
                     ref m_Matrice_Puissance_Absorbee_Pleine_Charge,
                     (int)pData.Theta_Aval_Air_Ambiant_Eau_Ecs, (int)pData.Theta_Amont_Air_Ambiant_Eau_Ecs);
                 Pabs_Nom = m_Matrice_Puissance_Absorbee_Pleine_Charge[4, 2];
-                // Absorbed power is read at column 2 but the COP at column 1, unlike the other
-                // branches, which read both at the same node.
-                Pn_Gen_Ecs = m_Matrice_Puissance_Absorbee_Pleine_Charge[4, 2] * m_Matrice_Performances[4, 1] * pData.Rdim;
+                // Absorbed power and COP are both read at the nominal node [4, 2].
+                Pn_Gen_Ecs = m_Matrice_Puissance_Absorbee_Pleine_Charge[4, 2] * m_Matrice_Performances[4, 2] * pData.Rdim;
             }
             else
                 throw (new Exception("La valeur prise par Sys_Thermo est inconnue, il doit être compris entre 1 et 6"));

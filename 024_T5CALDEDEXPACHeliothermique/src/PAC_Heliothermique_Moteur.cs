@@ -1600,7 +1600,7 @@ namespace T5_CALDEDEX_PAC_Heliothermique
 
             if (_Data.Statut_Donnee_Ch == PAC_Heliothermique_Data.E_Existe_Valeur_Certifiee_Mesuree.Val_Perf_Certifiee_ou_Mesuree)
             {
-                if (_Data.Theta_Amont_Ch == PAC_Heliothermique_Data.E_Temperatures_Amont_Ch.Vide || _Data.Theta_Aval_Ch == PAC_Heliothermique_Data.E_Temperatures_Aval_Ch.Vide)
+                if (_Data.Theta_Amont_Ch == PAC_Heliothermique_Data.E_Temperatures_Amont_Ch.Sans_objet || _Data.Theta_Aval_Ch == PAC_Heliothermique_Data.E_Temperatures_Aval_Ch.Sans_objet)
                 {
                     throw new Exception(String.Format("Une des balises Theta_Amont_Ch ou Theta_Aval_Ch dans {0} n'est pas spécifiée", _Data.Name));
                 }

@@ -78,7 +78,7 @@ namespace BRAROTO_GenerateurThermodynamiqueGazDoubleService
         public double Waux_Am { get; set; }
 
         public int IdEcs_Seul {get; set;}
-        public RT_Types_Energies Id_En_Gen { get { return RT_Types_Energies.electricite; } }
+        public RT_Types_Energies Id_En_Gen { get { return RT_Types_Energies.Gaz; } }
         public double Phi_Rejet { get; set; }
         public RT_Types_Fonctionnements_Generateur Id_Fou_Gen { get { return RT_Types_Fonctionnements_Generateur.ecs_chauffage; } }
         public double Qrest { get; private set; }

@@ -36,7 +36,7 @@ namespace T5_AFPG_Generateur_Echangeur_Geocooling
     /// </summary>
     [Export(typeof(IData_Generateur_Instantane_Extension))]
     [XmlRoot("T5_AFPG_Gen_Echangeur_Geocooling")]
-    public class T5_AFPG_Generateur_Echangeur_Geocooling_Data : Data_Objet_Base, IData_Generateur_Instantane_Extension
+    public class T5_AFPG_Generateur_Echangeur_Geocooling_Data : Data_Object_Base, IData_Generateur_Instantane_Extension
     {
         ~T5_AFPG_Generateur_Echangeur_Geocooling_Data()
         {

@@ -896,7 +896,7 @@ namespace BRAROTO_UAT
                 {
                     m_Qm_air_neuf = A_tot + (m_Qm_souf_cond - A_tot) * ((m_T_AN - pData.T_ENC) / (pData.T_ENF - pData.T_ENC));
                 }
-                else if (pData.Type_regul_AN == E_Type_Regulation.Pas_de_Regulation)
+                else if (pData.Type_regul_AN == E_Type_Regulation.Regulation_standard)
                 {
                     m_Qm_air_neuf = A_tot;
                 }

@@ -64,12 +64,9 @@ namespace Autodesk.Revit.ApplicationServices
             if (opening.IsCancelled()) return null;
             if (!File.Exists(fileName)) throw new Autodesk.Revit.Exceptions.FileNotFoundException("The model file does not exist: " + fileName);
             var doc = new Document(this, Path.GetFullPath(fileName), null);
-            using (var t = new Transaction(doc, "Open"))
-            {
-                t.Start();
-                CadHost.HostSession.ModelReader?.Invoke(doc, fileName);
-                doc.OpenTransaction = null; // opening is no change of the model: no updaters, no change event
-            }
+            doc.Loading = true; // reading a file is no change of the model: no updaters, no change event
+            try { CadHost.HostSession.ModelReader?.Invoke(doc, fileName); }
+            finally { doc.Loading = false; }
             doc.IsModified = false;
             _documents.Add(doc);
             DocumentOpened?.Invoke(this, new DocumentOpenedEventArgs(doc, RevitAPIEventStatus.Succeeded));
@@ -100,6 +97,22 @@ namespace Autodesk.Revit.ApplicationServices
             }
             doc.IsModified = false;
             return true;
+        }
+
+        internal Delegate Handlers(string eventName)
+        {
+            switch (eventName)
+            {
+                case nameof(DocumentChanged): return DocumentChanged;
+                case nameof(DocumentClosing): return DocumentClosing;
+                case nameof(DocumentCreated): return DocumentCreated;
+                case nameof(DocumentOpened): return DocumentOpened;
+                case nameof(DocumentOpening): return DocumentOpening;
+                case nameof(DocumentSavingAs): return DocumentSavingAs;
+                case nameof(DocumentSaving): return DocumentSaving;
+                case nameof(ProgressChanged): return ProgressChanged;
+            }
+            return null;
         }
 
         internal void RaiseDocumentChanged(DocumentChangedEventArgs e) => DocumentChanged?.Invoke(this, e);

@@ -244,6 +244,7 @@ namespace Autodesk.Revit.DB
         private bool Store(StorageType type, Action assign)
         {
             if (ReadOnlyFlag || StorageType != type) return false;
+            Element?.Document?.CheckModifiable();
             assign();
             HasValue = true;
             Element?.Touch(Id);

@@ -17,6 +17,7 @@ namespace Autodesk.Revit.DB
         internal readonly HashSet<long> Added = new HashSet<long>();
         internal readonly Dictionary<long, HashSet<long>> Modified = new Dictionary<long, HashSet<long>>();
         internal readonly HashSet<long> DeletedIds = new HashSet<long>();
+        internal readonly List<ElementId> SelectedIds = new List<ElementId>();
         internal readonly List<FailureMessage> PostedFailures = new List<FailureMessage>();
         internal readonly Dictionary<long, SpatialFieldManager> FieldManagers = new Dictionary<long, SpatialFieldManager>();
         private bool _closed;
@@ -44,6 +45,18 @@ namespace Autodesk.Revit.DB
             AddElement(new ViewFamilyType { Name = "Schedule", ViewFamily = ViewFamily.Schedule });
             AddElement(new ViewFamilyType { Name = "Floor Plan", ViewFamily = ViewFamily.FloorPlan });
             AddElement(new TextNoteType { Name = "Text" });
+            Ready = true;
+        }
+
+        /// <summary>Set once the new document is laid out; from then on changes need an open transaction.</summary>
+        internal bool Ready;
+        /// <summary>Set while the host reads a model file into the document.</summary>
+        internal bool Loading;
+
+        internal void CheckModifiable()
+        {
+            if (Ready && !Loading && OpenTransaction == null)
+                throw new Autodesk.Revit.Exceptions.ModificationOutsideTransactionException("Attempt to modify the model outside of a transaction.");
         }
 
         public Autodesk.Revit.ApplicationServices.Application Application { get; }
@@ -64,7 +77,7 @@ namespace Autodesk.Revit.DB
         public bool IsValidObject => !_closed;
         public View ActiveView { get; internal set; }
 
-        internal IEnumerable<Element> AllElements => _elements.Values.Where(e => !e.Deleted);
+        internal IEnumerable<Element> AllElements => _elements.Values.Where(e => !e.Deleted).ToList();
 
         public Element GetElement(ElementId id)
         {
@@ -98,6 +111,7 @@ namespace Autodesk.Revit.DB
 
         private void DeleteOne(Element e, List<ElementId> gone)
         {
+            CheckModifiable();
             if (e.Deleted) return;
             e.Deleted = true;
             gone.Add(e.Id);
@@ -156,6 +170,7 @@ namespace Autodesk.Revit.DB
 
         internal T AddElement<T>(T element) where T : Element
         {
+            CheckModifiable();
             element.Document = this;
             element.Id = new ElementId(_nextId++);
             if (element.Category == null) element.Category = Settings?.DefaultCategoryFor(element);
@@ -231,18 +246,29 @@ namespace Autodesk.Revit.DB
         public Transaction(Document document, string name)
         {
             _document = document ?? throw new Autodesk.Revit.Exceptions.ArgumentNullException(nameof(document));
+            if (name != null && name.Length == 0) throw new Autodesk.Revit.Exceptions.ArgumentException("The name argument is an empty string.", nameof(name));
             _name = name;
         }
 
         public string GetName() => _name;
-        public void SetName(string name) => _name = name;
+        public void SetName(string name)
+        {
+            if (string.IsNullOrEmpty(name)) throw new Autodesk.Revit.Exceptions.ArgumentException("The name argument is an empty string.", nameof(name));
+            _name = name;
+        }
         public TransactionStatus GetStatus() => _status;
         public bool HasStarted() => _status == TransactionStatus.Started;
         public bool HasEnded() => _status == TransactionStatus.Committed || _status == TransactionStatus.RolledBack;
         public FailureHandlingOptions GetFailureHandlingOptions() => _options;
         public void SetFailureHandlingOptions(FailureHandlingOptions options) => _options = options ?? new FailureHandlingOptions();
 
-        public TransactionStatus Start(string name) { _name = name; return Start(); }
+        public TransactionStatus Start(string name)
+        {
+            if (name == null) throw new Autodesk.Revit.Exceptions.ArgumentNullException(nameof(name));
+            if (name.Length == 0) throw new Autodesk.Revit.Exceptions.ArgumentException("The name argument is an empty string.", nameof(name));
+            _name = name;
+            return Start();
+        }
 
         public TransactionStatus Start()
         {

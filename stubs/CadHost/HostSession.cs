@@ -14,7 +14,7 @@ namespace CadHost
     public class HostSession
     {
         /// <summary>Reads a model file into a new document (the host's model reader; set by whoever knows the file format).</summary>
-        public static Action<Document, string> ModelReader { get; set; }
+        public static Action<Document, string> ModelReader { get; set; } = ModelFile.Read;
 
         public static HostSession Current { get; private set; }
 
@@ -141,6 +141,35 @@ namespace CadHost
             box.PressEnter(UIApplication.ActiveUIDocument?.Document, text);
             return true;
         }
+
+        /// <summary>How many handlers an application or UI event has (DocumentOpened, Idling, ViewActivated...).</summary>
+        public int HandlerCount(string eventName)
+        {
+            var ui = UIState.Of(Application);
+            Delegate d;
+            switch (eventName)
+            {
+                case "Idling": d = ui.Idling; break;
+                case "ViewActivated": d = ui.ViewActivated; break;
+                case "ViewActivating": d = ui.ViewActivating; break;
+                case "DialogBoxShowing": d = ui.DialogBoxShowing; break;
+                case "ApplicationClosing": d = ui.ApplicationClosing; break;
+                default: d = Application.Handlers(eventName); break;
+            }
+            return d?.GetInvocationList().Length ?? 0;
+        }
+
+        /// <summary>The host shows a dialog box: handlers of DialogBoxShowing may answer it.</summary>
+        public int ShowDialogBox(string dialogId)
+        {
+            var e = new DialogBoxShowingEventArgs(dialogId);
+            UIState.Of(Application).DialogBoxShowing?.Invoke(UIApplication, e);
+            return e.Result;
+        }
+
+        /// <summary>The host reports progress of a long operation.</summary>
+        public void ReportProgress(string caption, int position, int upperRange)
+            => Application.RaiseProgress(new Autodesk.Revit.DB.Events.ProgressChangedEventArgs(caption, Autodesk.Revit.DB.Events.ProgressStage.PositionChanged, position, upperRange));
 
         public IList<RibbonPanel> Panels(string tabName)
             => UIState.Of(Application).Tabs.TryGetValue(tabName, out var p) ? p.ToList() : new List<RibbonPanel>();

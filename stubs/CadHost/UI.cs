@@ -76,7 +76,6 @@ namespace Autodesk.Revit.UI
         internal readonly Dictionary<string, List<RibbonPanel>> Tabs = new Dictionary<string, List<RibbonPanel>>();
         internal readonly Dictionary<Guid, DockablePane> Panes = new Dictionary<Guid, DockablePane>();
         internal readonly List<string> Dialogs = new List<string>();
-        internal readonly List<ElementId> SelectionIds = new List<ElementId>();
         internal UIDocument ActiveUIDocument;
         internal AddInId ActiveAddInId;
         internal EventHandler<IdlingEventArgs> Idling;
@@ -395,7 +394,7 @@ namespace Autodesk.Revit.UI.Selection
     public class Selection
     {
         private readonly UIDocument _owner;
-        private readonly List<ElementId> _ids = new List<ElementId>();
+        private List<ElementId> _ids => _owner.Document.SelectedIds;
         internal Selection(UIDocument owner) { _owner = owner; }
 
         public ICollection<ElementId> GetElementIds() => _ids.Where(i => _owner.Document.GetElement(i) != null).ToList();

@@ -62,7 +62,7 @@ public class ProgramTests
         Assert.True(Value(b.Element("Energie_finale").Element("ECS")) > 0);
         // Ubat by hand: (110·0.5 + 60·0.3·0.9 + 9·2.5 + 40·0.5) / (110 + 60 + 9) = 113.7 / 179
         Assert.Equal(0.635, Value(b.Element("Deperdition").Element("Ubat")));
-        Assert.NotNull(b.Element("Confort_ete").Element("Groupe").Attribute("Tic"));
+        Assert.NotNull(b.Element("Confort_ete").Element("Zone").Element("Groupe").Attribute("Tic"));
 
         XElement o = XDocument.Load(outOffices).Root.Element("Batiment").Element("Energie_primaire");
         Assert.True(Value(o.Element("Chauffage").Element("Electrique")) > 0);

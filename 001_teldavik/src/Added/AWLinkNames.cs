@@ -109,13 +109,6 @@ namespace Common
     }
 }
 
-namespace Aw.TeldaVik.Energy.Parameters
-{
-    public class Family
-    {
-    }
-}
-
 namespace teldavik
 {
     public static class GenericOperation

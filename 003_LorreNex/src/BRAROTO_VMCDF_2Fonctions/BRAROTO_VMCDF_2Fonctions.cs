@@ -4,11 +4,12 @@ using System;
 using System.Collections.Generic;
 using System.ComponentModel.Composition;
 using System.Linq;
+using LorreNex;
 
 namespace BRAROTO_VMCDF_2Fonctions
 {
     [Export(typeof(IMoteur_Ventilation_Mecanique_Extension))]
-    [ExportMetadata("DataType", "BRAROTO_VMCDF_2Fonctions.BRAROTO_VMCDF_2Fonctions_Data")]
+    [ExportMetadata("DataType", "LorreNex.LorreNex_Data")]
     public class BRAROTO_VMCDF_2Fonctions : Moteur_Object_Base, IMoteur_Ventilation_Mecanique_Extension, IMoteur_Ventilation_Mecanique_Multi_Fonctions, IMoteur_Element_Systeme_Connecte_Espace_Tampon
     {        
         #region Déclaration des constantes
@@ -153,7 +154,7 @@ namespace BRAROTO_VMCDF_2Fonctions
         /// The typed view of Data. It is null when Data is of another type, and every member
         /// reading pData then fails.
         /// </summary>
-        private BRAROTO_VMCDF_2Fonctions_Data pData { get { return Data as BRAROTO_VMCDF_2Fonctions_Data; } }
+        private LorreNex_Data pData { get { return Data as LorreNex_Data; } }
 
         public BRAROTO_VMCDF_2Fonctions()
             : base()
@@ -233,7 +234,7 @@ namespace BRAROTO_VMCDF_2Fonctions
             else if (pData.Id_mode_CH == E_Type_Mode_Boost.Recyclage_air_interieur)
             {
                 // Calcul des fuites vers extérieur
-                if (pData.Classe_Etancheite_Recyclage == E_Classe_Etancheite.Non_definie)
+                if (pData.Classe_Etancheite_Recyclage == E_Classe_Etancheite.Classe_A)
                 { m_Kres_recyclage = 0.000027; }
                 else if (pData.Classe_Etancheite_Recyclage == E_Classe_Etancheite.Classe_B)
                 { m_Kres_recyclage = 0.000009; }
@@ -320,7 +321,7 @@ namespace BRAROTO_VMCDF_2Fonctions
                 else if (pData.Id_mode_FR == E_Type_Mode_Boost.Recyclage_air_interieur)
                 {
                     // Calcul des fuites vers extérieur
-                    if (pData.Classe_Etancheite_Recyclage == E_Classe_Etancheite.Non_definie)
+                    if (pData.Classe_Etancheite_Recyclage == E_Classe_Etancheite.Classe_A)
                     { m_Kres_recyclage = 0.000027; }
                     else if (pData.Classe_Etancheite_Recyclage == E_Classe_Etancheite.Classe_B)
                     { m_Kres_recyclage = 0.000009; }
@@ -382,7 +383,7 @@ namespace BRAROTO_VMCDF_2Fonctions
                 // value falls back to the flow-dependent formula below.
                 if (pData.Certificat_Efficacite_Echangeur_Ch == E_Certificat_Efficacite_Echangeur.Efficacite_Echangeur_Certifiee) { m_Epsilon_CH = pData.Epsilon_CH_saisi; }
                 else if (pData.Certificat_Efficacite_Echangeur_Ch == E_Certificat_Efficacite_Echangeur.Efficacite_Echangeur_Justifiee) { m_Epsilon_CH = pData.Epsilon_CH_saisi * 0.90; }
-                else if (pData.Certificat_Efficacite_Echangeur_Ch == E_Certificat_Efficacite_Echangeur.Non_Renseigne) { m_Epsilon_CH = Math.Min(pData.Epsilon_CH_saisi * 0.8, 0.5); }
+                else if (pData.Certificat_Efficacite_Echangeur_Ch == E_Certificat_Efficacite_Echangeur.Efficacite_Echangeur_Declaree) { m_Epsilon_CH = Math.Min(pData.Epsilon_CH_saisi * 0.8, 0.5); }
                 else
                 { // Efficacité thermodynamique
                     // The certified efficiency is scaled by 1 − 0.4·ln(boost flow / base flow),
@@ -404,7 +405,7 @@ namespace BRAROTO_VMCDF_2Fonctions
             { // Défaut justif
                 if (pData.Certificat_Efficacite_Echangeur_Fr == E_Certificat_Efficacite_Echangeur.Efficacite_Echangeur_Certifiee) { m_Epsilon_FR = pData.Epsilon_FR_saisi; }
                 else if (pData.Certificat_Efficacite_Echangeur_Fr == E_Certificat_Efficacite_Echangeur.Efficacite_Echangeur_Justifiee) { m_Epsilon_FR = pData.Epsilon_FR_saisi * 0.90; }
-                else if (pData.Certificat_Efficacite_Echangeur_Fr == E_Certificat_Efficacite_Echangeur.Non_Renseigne) { m_Epsilon_FR = Math.Min(pData.Epsilon_FR_saisi * 0.8, 0.5); }
+                else if (pData.Certificat_Efficacite_Echangeur_Fr == E_Certificat_Efficacite_Echangeur.Efficacite_Echangeur_Declaree) { m_Epsilon_FR = Math.Min(pData.Epsilon_FR_saisi * 0.8, 0.5); }
                 else
                 { // Efficacité thermodynamique
                     if (pData.Certificat_Efficacite_Echangeur == RT_Certificat_Efficacite_Echangeur.MPCEE) { m_Epsilon_FR = pData.Epsilon * Math.Min(1, 1 - 0.4 * Math.Log(pData.Qsouf_modeFR_dep_saisi / (3600 * lsouf_vc))); }

@@ -7,6 +7,7 @@ using System.ComponentModel.Composition;
 
 using RT2012.Extensions;
 using CSTB_Data;
+using BRAROTO_VMCDF_2Fonctions;
 
 
 namespace LorreNex

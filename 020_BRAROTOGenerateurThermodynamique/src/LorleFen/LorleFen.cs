@@ -9,7 +9,7 @@ namespace LorleFen
 	/// engine.
 	/// </summary>
 	[Export(typeof(IMoteur_Generateur_Extension))]
-	[ExportMetadata("DataType", "LorleFen.LorleFen_Data")]
+	[ExportMetadata("DataType", "BRAROTO_GenerateurThermodynamiqueDoubleService.BRAROTO_GenerateurThermodynamiqueDoubleService_Data")]
 	/// <summary>
 	/// Classe métier du calcul du générateur.
 	/// </summary>
@@ -58,9 +58,9 @@ namespace LorleFen
 		#region Properties
 
 		/// <summary>
-		/// Null when Data is not a LorleFen_Data.
+		/// Null when Data is not a BRAROTO_GenerateurThermodynamiqueDoubleService_Data.
 		/// </summary>
-		LorleFen_Data pData { get { return this.Data as LorleFen_Data; } }
+		BRAROTO_GenerateurThermodynamiqueDoubleService_Data pData { get { return this.Data as BRAROTO_GenerateurThermodynamiqueDoubleService_Data; } }
 
 		public double Phi_Vc_Gen { get { return this.Phi_vc; } } //ajout version 5.4.6 correction cas t5
 

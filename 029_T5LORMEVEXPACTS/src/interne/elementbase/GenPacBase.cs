@@ -22,8 +22,8 @@ namespace T5_LORMEVEX_PAC_TS.interne.elementbase
         internal enum EnumStatutValPivot : int
         {
             SansObjet = 0,
-            ValDefaut = 1,
-            ValDeclaree = 2,
+            ValDefaut = 2,
+            ValDeclaree = 1,
         }
 
         internal enum EnumStatutDonnee : int

@@ -18,8 +18,8 @@ namespace T5_LORMEVEX_PAC_TS.interne.elementbase
         internal enum EnumLimTheta
         {
             PasDeLimite = 0,
-            LimiteUneOuAutreTemperatureSource = 1,
-            LimiteUneEtAutreTemperatureSource = 2,
+            LimiteUneOuAutreTemperatureSource = 2,
+            LimiteUneEtAutreTemperatureSource = 1,
         }
 
 
