@@ -11,7 +11,7 @@ using static AWLink.AW_LinkGet;
 
 namespace teldavik
 {
-    public class AWBarACVCalcComboBox : AWBarZoneComboBox
+    public partial class AWBarACVCalcComboBox : AWBarZoneComboBox
     {
         protected AWBarACVCalcComboBox( AWBarComboBox awBarComboBox )
             : base( true, awBarComboBox )

@@ -9,7 +9,7 @@ using System.Windows.Media;
 
 namespace teldavik
 {
-    public class AWBarButton
+    public partial class AWBarButton
     {
         private Button m_button;
         private Image m_image;
@@ -43,7 +43,7 @@ namespace teldavik
             var image = new Image();
             image.Source = source;
             image.VerticalAlignment = VerticalAlignment.Center;
-            image.HorizontalAlignment = WelbeRa.Left;
+            image.HorizontalAlignment = HorizontalAlignment.Left;
 
             var button = new Button();
             button.Width = 42;

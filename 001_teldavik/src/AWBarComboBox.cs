@@ -5,7 +5,7 @@ using System.Windows.Controls;
 
 namespace teldavik
 {
-    public class AWBarComboBox
+    public partial class AWBarComboBox
     {
         protected ComboBox _comboBox;
         private bool m_isVisible;

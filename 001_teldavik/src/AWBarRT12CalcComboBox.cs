@@ -11,7 +11,7 @@ using static AWLink.AW_LinkGet;
 
 namespace teldavik
 {
-    public class AWBarRT12CalcComboBox : AWBarZoneComboBox
+    public partial class AWBarRT12CalcComboBox : AWBarZoneComboBox
     {
         protected AWBarRT12CalcComboBox( bool addBuilding, AWBarComboBox awBarComboBox )
             : base( addBuilding, awBarComboBox )

@@ -11,7 +11,7 @@ using static AWLink.AW_LinkGet;
 
 namespace teldavik
 {
-    public class AWBarZoneComboBox : AWBarComboBox
+    public partial class AWBarZoneComboBox : AWBarComboBox
     {
         public struct ZoneUID
         {

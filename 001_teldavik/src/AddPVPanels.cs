@@ -24,7 +24,7 @@ namespace teldavik
                 return Result.Failed;
             }
 
-            if (Aw_Application.AW_transfer_class.IsDemo() || !Aw_Application.AW_transfer_class.IsProfessionalAW())
+            if (Aw_Application.AW_transfer_class.IsDemo() || !Aw_Application.AW_transfer_class.IsProfessionalVersion())
             {
                 AW_Functions.InformUser("Bu özellik, Profesyonel lisans aboneliğiniz için kullanılabilir.\nLütfen OBNORIX Teknik Destek ile irtibata geçiniz.");
                 return Result.Succeeded;
@@ -61,7 +61,7 @@ namespace teldavik
 
             List<PVPanelData> PVPanels = new List<PVPanelData>();
 
-            if (!AW_Functions.AW_panel_datalari(document, tf, pvpanelFamilyNames.Split(';', StringSplitOptions.None), ref PVPanels))
+            if (!AW_Functions.AW_panel_datalari(document, tf, pvpanelFamilyNames.Split(new[] { ';' }, StringSplitOptions.None), ref PVPanels))
             {
                 AW_Functions.InformUser("Bu özellik, Profesyonel lisans aboneliğiniz için kullanılabilir.\nLütfen OBNORIX Teknik Destek ile irtibata geçiniz.");
                 return Result.Failed;

@@ -208,7 +208,7 @@ namespace teldavik
 
 				List<DirectShape> directShapes = new List<DirectShape>();
 				Dictionary<Reference, RoomAnalysisData> maxAndMinData = new Dictionary<Reference, RoomAnalysisData>();
-				if (Aw_Application._global_progress_bar == null || Aw_Application._global_progress_bar.Disposed)
+				if (Aw_Application._global_progress_bar == null || Aw_Application._global_progress_bar.IsDisposed)
 				{
 					Aw_Application._global_progress_bar = new aw_global_progress_bar();
 				}
@@ -301,7 +301,7 @@ namespace teldavik
 			}
 			finally
 			{
-				if (Aw_Application._global_progress_bar != null && !Aw_Application._global_progress_bar.Disposed)
+				if (Aw_Application._global_progress_bar != null && !Aw_Application._global_progress_bar.IsDisposed)
 				{
 					Aw_Application._global_progress_bar.Dispose();
 				}

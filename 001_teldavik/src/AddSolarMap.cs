@@ -13,7 +13,7 @@ using System.Windows.Forms;
 namespace teldavik
 {
     [Transaction(TransactionMode.Manual)]
-    public class AddSolarMap : IExternalCommand
+    public partial class AddSolarMap : IExternalCommand
     {
         private const long DoorSubcategoryId = -2000025;
 
@@ -53,7 +53,7 @@ namespace teldavik
             // Process form data
             if (form.ShowDialog() == DialogResult.Cancel)
                 return Result.Succeeded;
-            Boolean pickSurface = form.pickSurface;
+            Boolean pickSurface = form.ComputeSelection;
 
             Transaction transaction = new Transaction(activeDocument, "Solar Map Analysis");
             transaction.Start();
@@ -89,7 +89,7 @@ namespace teldavik
 
                 string description = "";
                 Aw_Application.AW_transfer_class.get_solar_description(ref description);
-                string resultName = AnalysisResultUtils.ResultNames.Split(';', StringSplitOptions.None)[Type];
+                string resultName = AnalysisResultUtils.ResultNames.Split(new[] { ';' }, StringSplitOptions.None)[Type];
                 AnalysisResultUtils.Create(activeDocument, Type, resultName, description, ID, ref analysisResult, true, null);
                 activeDocument.Regenerate();
 
@@ -110,7 +110,7 @@ namespace teldavik
                 Transform transform = Transform.CreateRotation(XYZ.BasisZ, projectPosition.Angle);
 
                 //Categories of the elements to analyse
-                List<long> categories = form.GetSources();
+                List<long> categories = form.GetFilter();
 
                 if (categories.Count == 0)
                 {
@@ -183,7 +183,7 @@ namespace teldavik
 
                 Aw_Application._global_progress_bar.Start(System.Windows.Forms.Form.ActiveForm).Link(4);
                 //Get the normals and points
-                GetSolarMapPoints(transform, references, _sun_points, pos, nor, activeDocument, TargetElements, ref j, precision, form.windowFrames, form.doorFrames);
+                GetSolarMapPoints(transform, references, _sun_points, pos, nor, activeDocument, TargetElements, ref j, precision, form.windowFrames, form.IsDoorsFrameChecked());
 
                 if (nor.Length > 1 && pos.Length > 1)
                 {
@@ -239,7 +239,7 @@ namespace teldavik
                     Aw_Application.AW_transfer_class.get_env("Solar Map", "AW_SOLAR_UNIT", ref unit);
                 }
 
-                SetResultValues(form.fillGaps, references, _sun_points, sr, analysisResult, resultName);
+                SetResultValues(form.ApplyZero, references, _sun_points, sr, analysisResult, resultName);
 
                 AnalysisDisplayColorSettings colorSettings = new AnalysisDisplayColorSettings();
                 AnalysisResultUtils.SetResultColors(power, unit, conversion, colorSettings);

@@ -77,7 +77,7 @@ public class AddThermalBridge : IExternalCommand
 
             List<ThermalBridgeData> thermalBridges;
             thermalBridges = new List<ThermalBridgeData>();
-            if (!ThermalBridgeUtility.ReadThermalBridges(doc, trfm, guids.Split(';', StringSplitOptions.None), out thermalBridges))
+            if (!ThermalBridgeUtility.ReadThermalBridges(doc, trfm, guids.Split(new[] { ';' }, StringSplitOptions.None), out thermalBridges))
             {
                 MessageBox.Show("Model not sent to DTU thermal Revit model functions not available.");
                 tr.RollBack();

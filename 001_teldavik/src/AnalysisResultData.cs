@@ -17,7 +17,7 @@ namespace teldavik
     /// Contain information about the analysis results (lightMap, solarMap, etc.) and provides users with IO methods to modify the results
     /// Using dictionary to cache loaded results to enable faster operations on loaded results when dealing with a document that contains large number of results
     /// </summary>
-    public class AnalysisResultData
+    public partial class AnalysisResultData
     {
         //Name of the view (or scope box) on which the results displayed
         string m_view;
@@ -263,9 +263,9 @@ namespace teldavik
 
             int typeValue = xml.Type;
             int subType = xml.SubType;
-            string analysisType = xml.AnalysisType;
+            string analysisType = xml.Name;
             string description = xml.Description;
-            string colorSettings = xml.ColorSettings;
+            string colorSettings = xml.ColorData;
 
             var type = AnalysisResultType.Unknown;
             type = ConvertTypeToNewVersion(type, typeValue);
@@ -277,21 +277,21 @@ namespace teldavik
             switch (type)
             {
                 case AnalysisResultType.SolarMap:
-                    if (xml.Contents.Length < 1)
+                    if (xml.Content.Length < 1)
                         return null;
 
                     int faceid;
-                    if (!int.TryParse(xml.Contents[0].ToString(), out faceid))
+                    if (!int.TryParse(xml.Content[0].ToString(), out faceid))
                         return null;
 
                     extraData.Add(faceid);
                     uSolarMap.SetupSolarMapData(document, subType, analysisType, description, faceid, ref resultUtils, false, v);
                     break;
                 case AnalysisResultType.LightMap:
-                    if (xml.Contents.Length < 1)
+                    if (xml.Content.Length < 1)
                         return null;
 
-                    string lightMap = xml.Contents[0].ToString();
+                    string lightMap = xml.Content[0].ToString();
                     extraData.Add(lightMap);
                     uSolarMap.SetupLightMapData(document, lightMap == StringLookup.Lookup("", 57741), ref resultUtils, false, v);
                     break;
@@ -315,7 +315,7 @@ namespace teldavik
 
                 foreach (AnalysisResultUVXml uvXml in faceXml.UVs)
                 {
-                    uvs.Add(uvXml.UV);
+                    uvs.Add(uvXml.ToUV());
                     values.Add(uvXml.Value);
                 }
 
@@ -610,11 +610,11 @@ namespace teldavik
                         continue;
                     }
 
-                    resultForm.AddResultFile(files[i], resultName, subTypeName, owner.Name, owner.UniqueId, type, subType, !reload || results.Count == 0);
+                    resultForm.AddImportData(files[i], resultName, subTypeName, owner.Name, owner.UniqueId, type, subType, !reload || results.Count == 0);
                 }
 
                 //Let the user pick the results to load
-                if (resultForm.LoadingFinish(reload, results) != DialogResult.OK)
+                if (resultForm.ShowDialog(reload, results) != DialogResult.OK)
                     return;
 
                 if (reload)
@@ -623,7 +623,7 @@ namespace teldavik
                     results.Clear();
                 }
 
-                files = resultForm.GetSelectedFiles();
+                files = resultForm.GetResultPaths();
 
                 if (Aw_Application._global_progress_bar == null || Aw_Application._global_progress_bar.IsDisposed)
                 {

@@ -426,14 +426,14 @@ namespace teldavik
                 return -1;
             }
 
-            Reference reference = data.Reference(this.doc);
+            Reference reference = data.GetReference(this.doc);
             if (reference is null)
             {
                 return -1;
             }
 
             int mainResultIndex = this.analysisResults.AddSpatialFieldPrimitive(reference);
-            this.analysisResults.UpdateSpatialFieldPrimitive(mainResultIndex, data.Uvs, data.ValuesPerPoint, this.currentAnalysis);
+            this.analysisResults.UpdateSpatialFieldPrimitive(mainResultIndex, data.getUVs(), data.getValues(), this.currentAnalysis);
             return mainResultIndex;
         }
 

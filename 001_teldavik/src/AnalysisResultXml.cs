@@ -93,7 +93,7 @@ namespace teldavik
     /// Holds a <see cref="AnalysisResultXml"/>  loaded from .xml file.
     /// </summary>
     [XmlRoot("AnalysisResult")]
-    public class AnalysisResultXml
+    public partial class AnalysisResultXml
     {
         /// <summary>
         /// Actual analysis result object version.

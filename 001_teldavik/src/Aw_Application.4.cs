@@ -117,7 +117,7 @@ namespace teldavik
                 {
                     try
                     {
-                        if (!AwFader.SaveDocument(args.Document, false))
+                        if (!SaveAWModel(args.Document, false))
                         {
                             GlobalFunctions.ShowErrorMessageBox("" + aw_data.aw_global_log_message());
 
@@ -163,7 +163,7 @@ namespace teldavik
                         _model_path = args.PathName;
                         _model_title = System.IO.Path.GetFileNameWithoutExtension(args.PathName);
 
-                        if (!AwFader.SaveDocument(args.Document, true))
+                        if (!SaveAWModel(args.Document, true))
                         {
                             GlobalFunctions.ShowErrorMessageBox("" + aw_data.aw_global_log_message());
 

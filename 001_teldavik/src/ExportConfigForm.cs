@@ -12,7 +12,7 @@ namespace teldavik
     /// Export target configuration dialog.
     /// 出力対象設定のダイアログです。
     /// </summary>
-    public class ExportConfigForm : System.Windows.Forms.Form
+    public partial class ExportConfigForm : System.Windows.Forms.Form
     {
         Document m_doc = null;
         View3D m_view3D = null;

@@ -52,7 +52,7 @@ namespace teldavik
             {
                 string str = "";
                 Aw_Application.AW_transfer_class.Get_list_of_construction_with_missing_thermal_asset(ref str);
-                string[] materials = str.Split((char)7, StringSplitOptions.None);
+                string[] materials = str.Split(new[] { (char)7 }, StringSplitOptions.None);
 
                 string matName = "";
                 for (int i = 0; i + 8 < materials.Length; i += 9)

@@ -57,7 +57,7 @@ namespace teldavik
 			this.map_material_element_id_2_node = map_material_element_id_2_node;
 			int num2 = -1;
 			bool flag = false;
-			string[] text = Properties.Resources.material_category_options.Split(';', StringSplitOptions.None);
+			string[] text = Properties.Resources.material_category_options.Split(new[] { ';' }, StringSplitOptions.None);
 			foreach (KeyValuePair<ElementId, aw_node> item in map_material_element_id_2_node)
 			{
 				num2++;
@@ -196,7 +196,7 @@ namespace teldavik
 			map_material_element_id_2_combobox.Clear();
 			richTextBoxTips.Text = Properties.Resources.material_config_tips;
 			tableLayoutPanelMaterial.RowCount = 1;
-			string[] text = Properties.Resources.material_category_options.Split(';', StringSplitOptions.None);
+			string[] text = Properties.Resources.material_category_options.Split(new[] { ';' }, StringSplitOptions.None);
 			int num2 = -1;
 			bool flag = false;
 			foreach (KeyValuePair<ElementId, Autodesk.Revit.DB.Material> material in material_list)

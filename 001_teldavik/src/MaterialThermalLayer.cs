@@ -8,7 +8,7 @@ namespace teldavik
     /// <summary>
     /// Form for entering the thermal properties of a material layer
     /// </summary>
-    public class MaterialThermalLayer : System.Windows.Forms.Form
+    public partial class MaterialThermalLayer : System.Windows.Forms.Form
     {
         private System.ComponentModel.IContainer components;
         private System.Windows.Forms.GroupBox groupBox1;

@@ -12,7 +12,7 @@ using System.ComponentModel.Design;
 
 namespace teldavik
 {
-    public class OpeningData
+    public partial class OpeningData
     {
         const int MIN_DATA_COUNT = 12;
         const char CE_SEPARATOR_CHARACTER = '~';

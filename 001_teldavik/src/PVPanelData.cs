@@ -8,7 +8,7 @@ using System.Linq;
 
 namespace teldavik;
 
-public class PVPanelData
+public partial class PVPanelData
 {
 	private const int PV_PANEL_DATA_LENGTH = 14;
 

@@ -16,7 +16,7 @@ namespace teldavik
 			trans_l1.Start();
 			try
 			{
-				AnalysisResultSchema.DeleteAnalysisResult(FileManagementFunctions.GetAnalysisResult(doc_l1, AnalysisResultType.SolarMap, -1));
+				new AnalysisResultUtils(doc_l1, AnalysisResultType.SolarMap, -1, null).RemoveAnalysis();
 				restit_l1_0 = Result.Succeeded;
 				trans_l1.Commit();
 			}

@@ -4,7 +4,7 @@ using Autodesk.Revit.DB.Analysis;
 
 namespace teldavik
 {
-    public class RoomAnalysisData
+    public partial class RoomAnalysisData
     {
         /// <summary>
         /// Décalage standard pour la direction de rayonnement

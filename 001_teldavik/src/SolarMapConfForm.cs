@@ -8,7 +8,7 @@ namespace teldavik
     using System.Windows.Forms;
     using System.Linq;
 
-    public class SolarMapConfForm : Form
+    public partial class SolarMapConfForm : Form
     {
         private static int computeSelectionIndex = 1;
         private static bool applyZero = false;

@@ -11,7 +11,7 @@ namespace teldavik
 	using System.Windows.Media;
 	using System.Windows.Media.Imaging;
 
-	public class AWBarIndicator
+	public partial class AWBarIndicator
   {
     private Button _button;
     private Image _image;

@@ -175,7 +175,7 @@ namespace teldavik
                             PlanarFace pFace = face1 as PlanarFace;
                             if (pFace != null)
                             {
-                                if (comp(polyBoundaryPlane(boundary).Normal, pFace.FaceNormal) == 0)
+                                if (comp.Compare(polyBoundaryPlane(boundary).Normal, pFace.FaceNormal) == 0)
                                     return face1.Triangulate();
                             }
                         }

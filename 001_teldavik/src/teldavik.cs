@@ -27,7 +27,7 @@ namespace teldavik
     /// <summary>
     /// combobox for solar reports, overwritten to display different items
     /// </summary>
-    public class AWBarRTExCalcComboBox : AWBarZoneComboBox
+    public partial class AWBarRTExCalcComboBox : AWBarZoneComboBox
     {
         protected AWBarRTExCalcComboBox(AWBarComboBox awBarComboBox) : base(true, awBarComboBox)
         {
@@ -90,7 +90,7 @@ namespace teldavik
             if (_zones.Count > 0 && nSelected >= 0 && nSelected < _zones.Count)
             {
                 var zone = _zones[nSelected];
-                str = zone.reportId;
+                str = zone.UUID;
             }
             nSelected = 0;
             _zones = vs;
@@ -98,7 +98,7 @@ namespace teldavik
             for (int index = 0; index < _zones.Count; ++index)
             {
                 var item = _zones[index];
-                if (item.reportId == str)
+                if (item.UUID == str)
                 {
                     nSelected = index;
                 }
@@ -116,7 +116,7 @@ namespace teldavik
     /// <summary>
     /// 幅指定のスペーサー
     /// </summary>
-    public class AWBarSpacer
+    public partial class AWBarSpacer
     {
         private System.Windows.Shapes.Rectangle _rect;
         private bool _fixed;
@@ -136,7 +136,7 @@ namespace teldavik
             }
             var rect = new System.Windows.Shapes.Rectangle();
             rect.VerticalAlignment = VerticalAlignment.Stretch;
-            rect.HorizontalAlignment = WelbeRa.Stretch;
+            rect.HorizontalAlignment = HorizontalAlignment.Stretch;
             rect.Width = isFixed ? width : 0;
             AWBarSpacer awBarSpacer = new AWBarSpacer(rect, isFixed);
             return awBarSpacer;

@@ -904,9 +904,9 @@ namespace T5_Elvilio_TELDATIA_CET
 			Q_cons_ECS = _Data.Rdim * m_Pabs_LR * 1000.0;
 			Q_fou_ECS = _Data.Rdim * m_Pfou_LR * 1000.0;
 			// Qreqact is in kW per unit (aQreq / Rdim / 1000), so Q_rest_ECS is scaled by Rdim
-			// only and, unlike Q_fou_ECS, is not converted back to Wh. Qreqact is also 0 when the
+			// and converted back to Wh like Q_fou_ECS. Qreqact is also 0 when the
 			// pump did not run.
-			Q_rest_ECS = _Data.Rdim * (Qreqact - m_Pfou_LR);
+			Q_rest_ECS = _Data.Rdim * (Qreqact - m_Pfou_LR) * 1000.0;
 			pourcent = m_LR;
 
 			// This only keeps the part where the absorbed power is below the delivered power, so

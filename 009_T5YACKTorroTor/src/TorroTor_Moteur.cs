@@ -8,7 +8,8 @@ namespace T5_YACK_TorroTor
 {
     [Export(typeof(RT2012.Extensions.IMoteur_Generateur_Extension))]
     [ExportMetadata("DataType", "T5_YACK_TorroTor.TorroTor_Data")]
-    public class TorroTor_Moteur : RT2012.Extensions.IMoteur_Service_ECS, RT2012.Extensions.IMoteur_Generateur_Thermodynamique
+    public class TorroTor_Moteur : RT2012.Extensions.IMoteur_Service_ECS, RT2012.Extensions.IMoteur_Generateur_Thermodynamique,
+        RT2012.Extensions.IMoteur_Generateur_Extension
     {
 
         #region Paramètres
@@ -197,9 +198,9 @@ namespace T5_YACK_TorroTor
             Waux_Pro = actpaux;
             Phi_Rejet = actphirejet;
 
-            // Nominal power is the product of the centre cells, the pivot values; with pivot COP 3
-            // and 1.5 kW absorbed this gives 4.5 in the table's kW unit.
-            Pn_Gen_Ecs = TableauPabs[2, 2] * TableauPerformance[2, 2];
+            // Nominal power is the product of the centre cells, the pivot values, converted from kW
+            // to W; with pivot COP 3 and 1.5 kW absorbed this gives 4500 W.
+            Pn_Gen_Ecs = TableauPabs[2, 2] * 1000 * TableauPerformance[2, 2];
 
             // Set to the heat delivered in this step, not to the available maximum.
             Pmax = actqfou;
@@ -553,8 +554,8 @@ namespace T5_YACK_TorroTor
 
 
                 // Starts at 1 because each step compares against the upper bound of the segment
-                // [i-1, i]. Example: 10 on the upstream axis gives I1=3 (7), I2=4 (20)... actually
-                // segment 7–20, so C = (10-7)/13 ≈ 0.23.
+                // [i-1, i]. Example: 10 on the upstream axis gives I1=2 (7), I2=3 (20), the segment
+                // 7–20, so C = (10-7)/13 ≈ 0.23.
                 for (int i = 1; i < ipTableauValTheta.Length; i++)
                 {
                     // A value equal to an entry falls into the segment ending there, giving C = 1.

@@ -554,9 +554,8 @@ namespace BRAROTO_PAC_ECS_Eauglycolee_Eau
         /// </summary>
         private void Calcul_Rejet()
         {
-            // This reads the Pfou_LR property, not the m_Pfou_LR field that the calculation sets.
             // Math.Min with 0 keeps the result at zero or below.
-            Phi_Rejet = Math.Min(0.0, ((m_Pcomp_LR + m_Pcompma - Pfou_LR) * Data.Rdim));
+            Phi_Rejet = Math.Min(0.0, ((m_Pcomp_LR + m_Pcompma - m_Pfou_LR) * Data.Rdim));
         }
 
         /// <summary>

@@ -183,6 +183,8 @@ namespace BRAROTO_Appoint_Thermodynamique
         {
             Q_cons = 0.0;
             this.Phi_vc = 0;
+            // The back-up's last results are added to every Run_Ecs: clear them for a call where it does not run.
+            m_Generateur_Elec_Appoint.Qfou = 0; m_Generateur_Elec_Appoint.Qcons = 0;
 
             m_Poste_Utilise_En_Dernier = null;
         }
@@ -211,7 +213,7 @@ namespace BRAROTO_Appoint_Thermodynamique
             // The consumption table is cleared on each call, so it holds only the result of this
             // call and not a running total for the hour.
             Q_Cef_Ecs.Clear();
-            // Init_Variables clears Q_cons, Phi_vc and the last-used generator. It leaves
+            // Init_Variables clears Q_cons, Phi_vc, the back-up results and the last-used generator. It leaves
             // Taux_Charge and the other hourly outputs untouched.
             Init_Variables();
             this.Transfert_Data(m_Generateur_Thermo_ECS);

@@ -188,6 +188,8 @@ namespace BRAROTO_Appoint_Thermodynamique
         {
             Q_cons = 0.0;
             this.Phi_vc = 0;
+            // The back-up's last results are added to every Run_Ecs: clear them for a call where it does not run.
+            m_Generateur_Elec_Appoint.Qfou = 0; m_Generateur_Elec_Appoint.Qcons = 0;
 
             m_Poste_Utilise_En_Dernier = null;
         }

@@ -1743,25 +1743,25 @@ namespace T5_CALDEDEX_PAC_Heliothermique
             if (TableauPabs_Ch[0, 3] == 0)
             {
                 TableauPabs_Ch[0, 3] =
-                    TableauPabs_Ch[1, 3] * Cnn_COP_av_35_25;
+                    TableauPabs_Ch[1, 3] * Cnn_Pabs_av_35_25;
             }
 
             if (TableauPabs_Ch[2, 3] == 0)
             {
                 TableauPabs_Ch[2, 3] =
-                    TableauPabs_Ch[1, 3] * 0.8;
+                    TableauPabs_Ch[1, 3] * Cnn_Pabs_av_35_45;
             }
 
             if (TableauPabs_Ch[3, 3] == 0)
             {
                 TableauPabs_Ch[3, 3] =
-                    TableauPabs_Ch[1, 3] * Cnn_COP_av_35_55;
+                    TableauPabs_Ch[1, 3] * Cnn_Pabs_av_35_55;
             }
 
             if (TableauPabs_Ch[4, 3] == 0)
             {
                 TableauPabs_Ch[4, 3] =
-                    TableauPabs_Ch[1, 3] * Cnn_COP_av_35_65;
+                    TableauPabs_Ch[1, 3] * Cnn_Pabs_av_35_65;
             }
 
             for (int i = 0; i < TableauValTempAval_Ch.Length; i++)
@@ -1769,37 +1769,37 @@ namespace T5_CALDEDEX_PAC_Heliothermique
                 if (TableauPabs_Ch[i, 0] == 0)
                 {
                     TableauPabs_Ch[i, 0] =
-                        TableauPabs_Ch[i, 3] * Cnn_COP_am_7_moins15;
+                        TableauPabs_Ch[i, 3] * Cnn_Pabs_am_7_moins15;
                 }
 
                 if (TableauPabs_Ch[i, 1] == 0)
                 {
                     TableauPabs_Ch[i, 1] =
-                        TableauPabs_Ch[i, 3] * Cnn_COP_am_7_moins7;
+                        TableauPabs_Ch[i, 3] * Cnn_Pabs_am_7_moins7;
                 }
 
                 if (TableauPabs_Ch[i, 2] == 0)
                 {
                     TableauPabs_Ch[i, 2] =
-                        TableauPabs_Ch[i, 3] * Cnn_COP_am_7_2;
+                        TableauPabs_Ch[i, 3] * Cnn_Pabs_am_7_2;
                 }
 
                 if (TableauPabs_Ch[i, 4] == 0)
                 {
                     TableauPabs_Ch[i, 4] =
-                        TableauPabs_Ch[i, 3] * Cnn_COP_am_7_20;
+                        TableauPabs_Ch[i, 3] * Cnn_Pabs_am_7_20;
                 }
 
                 if (TableauPabs_Ch[i, 5] == 0)
                 {
                     TableauPabs_Ch[i, 5] =
-                        TableauPabs_Ch[i, 3] * Cnn_COP_am_7_35;
+                        TableauPabs_Ch[i, 3] * Cnn_Pabs_am_7_35;
                 }
 
                 if (TableauPabs_Ch[i, 6] == 0)
                 {
                     TableauPabs_Ch[i, 6] =
-                        TableauPabs_Ch[i, 3] * Cnn_COP_am_7_60;
+                        TableauPabs_Ch[i, 3] * Cnn_Pabs_am_7_60;
                 }
             }
 

@@ -120,8 +120,9 @@ namespace RE2020_Console
                 rt = new RT_Facade("Extensions");
                 rt.OutputPath = _outputFolder;
                 // The handler is attached before the run so that every status message raised
-                // during it reaches the console.
-                rt.Is_AutoWriting_XMLFile = true;
+                // during it reaches the console. The input and output XML are written as
+                // -writeData asks.
+                rt.Is_AutoWriting_XMLFile = _writeData;
                 rt.ReceiveStatusMessage += Write_RE2020_Status;
                 rt.Run_From_Project(theProjet);
 

@@ -106,6 +106,7 @@ namespace T5_LORMEVEX_PAC_TS
 
     /// <summary>
     /// Nombre de températures amont renseignées pour la PAC Eau de nappe/Eau (chauffage et ECS).
+    /// Le choix est partagé avec les autres technologies, dont l'indice peut aller jusqu'à 5.
     /// </summary>
     public enum E_Temperatures_Amont_Eau_nappe_Eau_Ch_Ecs
     {
@@ -127,7 +128,11 @@ namespace T5_LORMEVEX_PAC_TS
 
         [XmlEnum("4")]
         [CSTB_Data_EnumAttribute("4 températures")]
-        Quatre_temperatures = 4
+        Quatre_temperatures = 4,
+
+        [XmlEnum("5")]
+        [CSTB_Data_EnumAttribute("Indice 5 (autre technologie)")]
+        Indice_autre_technologie = 5
     }
 
     /// <summary>

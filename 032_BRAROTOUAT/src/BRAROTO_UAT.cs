@@ -592,10 +592,7 @@ namespace BRAROTO_UAT
                 T_R = T_SM - (T_SM - Theta_Int_m) * (1 - Math.Exp(-H_rep / (m_Ca * Math.Abs(m_Qm_rep_cond))));
                 A_tot_rep += T_R * m_Qm_rep_cond;
             }
-            // This divides by the sum of per-outlet terms that each reuse the total m_Qm_rep_cond.
-            // With several return outlets the result is the sum of the per-outlet T_R values, not
-            // their mean.
-            m_T_extr1 = A_tot_rep / m_Qm_rep_cond;
+            m_T_extr1 = A_tot_rep / (m_Qm_rep_cond * m_Ventil_Specifique_Repris_Collection.Count);
             // The return fan heat is m_Pel times Pvent divided by (Ca·|Qm|). Example: 0.8 × 500 W
             // / (1006 × 1 kg/s) ≈ 0.4 K.
             m_T_extr2 = m_T_extr1 + m_Pel * m_Pvent_rep / (m_Ca * Math.Abs(m_Qm_rep_cond));

@@ -10,7 +10,6 @@ namespace Autodesk.Revit.ApplicationServices
 {
     public enum LanguageType { Unknown = -1, English_USA = 0, German = 1, Spanish = 2, French = 3, Italian = 4, Dutch = 5, Chinese_Simplified = 6, Chinese_Traditional = 7, Japanese = 8, Korean = 9, Russian = 10, Czech = 11, Polish = 12, Hungarian = 13, Brazilian_Portuguese = 14, English_GB = 15 }
 
-    public enum ProductType { Unknown = 0, MEP = 1, Architecture = 2, Structure = 3, Revit = 4 }
 
     /// <summary>The host application: documents, shared parameter file, events.</summary>
     public class Application : IDisposable
@@ -30,7 +29,6 @@ namespace Autodesk.Revit.ApplicationServices
         public string VersionBuild => "24.0.0.0";
         public string SubVersionNumber => "2024.0";
         public LanguageType Language { get; internal set; } = LanguageType.English_USA;
-        public ProductType Product => ProductType.Architecture;
         public string RecordingJournalFilename { get; internal set; } = string.Empty;
         public string Username { get; internal set; } = Environment.UserName;
         public bool IsValidObject => true;
@@ -233,8 +231,6 @@ namespace Autodesk.Revit.Creation
 namespace Autodesk.Revit.Attributes
 {
     public enum TransactionMode { Manual = 1, ReadOnly = 2 }
-    public enum RegenerationOption { Manual = 1 }
-    public enum JournalingMode { UsingCommandData = 0, NoCommandData = 1 }
 
     [AttributeUsage(AttributeTargets.Class)]
     public class TransactionAttribute : Attribute
@@ -243,19 +239,6 @@ namespace Autodesk.Revit.Attributes
         public TransactionMode Mode { get; }
     }
 
-    [AttributeUsage(AttributeTargets.Class)]
-    public class RegenerationAttribute : Attribute
-    {
-        public RegenerationAttribute(RegenerationOption option) { Option = option; }
-        public RegenerationOption Option { get; }
-    }
-
-    [AttributeUsage(AttributeTargets.Class)]
-    public class JournalingAttribute : Attribute
-    {
-        public JournalingAttribute(JournalingMode mode) { Mode = mode; }
-        public JournalingMode Mode { get; }
-    }
 }
 
 namespace Autodesk.Revit.Exceptions
@@ -312,8 +295,4 @@ namespace Autodesk.Revit.Exceptions
         public FileNotFoundException(string message) : base(message) { }
     }
 
-    public class InternalException : ApplicationException
-    {
-        public InternalException(string message) : base(message) { }
-    }
 }

@@ -117,7 +117,6 @@ namespace Xceed.Wpf.AvalonDock.Layout
         public Orientation Orientation { get => _orientation == null ? default(Orientation) : (Orientation)_orientation; set => _orientation = value; }
     }
 
-    public class LayoutAnchorablePane : LayoutGroup<LayoutAnchorable>, ILayoutPane, ILayoutPositionableElementWithActualSize { }
 
     public class LayoutRoot : LayoutElement, ILayoutContainer, ILayoutRoot
     {

@@ -115,13 +115,6 @@ namespace Autodesk.Revit.DB.Analysis
         internal override int Count => Points.Count;
     }
 
-    public class FieldDomainPointsByXYZ : FieldDomainPoints
-    {
-        internal readonly List<XYZ> Points;
-        public FieldDomainPointsByXYZ(IList<XYZ> points) { Points = points.ToList(); }
-        internal override int Count => Points.Count;
-    }
-
     public class ValueAtPoint
     {
         public ValueAtPoint(IList<double> values) { Values = values.ToList(); }
@@ -310,9 +303,9 @@ namespace Autodesk.Revit.DB.Analysis
     }
 
     /// <summary>
-    /// The energy model: one analytical space per room (or space), one analytical surface per planar face of the walls,
-    /// floors, roofs and ceilings that a space's extents touch, one opening per window or door hosted by such an element.
-    /// No geometry engine: it works on the planar faces and boxes the elements carry.
+    /// The energy model: one analytical space per room (or space); the side faces of walls, floors, roofs and ceilings cut
+    /// to the spaces in front of them, one surface per piece (two pieces facing each other over one spot make one interior
+    /// surface); one opening per window or door on such a surface. No geometry engine: planar faces and space boxes only.
     /// </summary>
     public class EnergyAnalysisDetailModel : Element
     {
@@ -341,36 +334,78 @@ namespace Autodesk.Revit.DB.Analysis
             }
 
             var hosts = document.AllElements.Where(e => e is Wall || e is Floor || e is RoofBase || e is Ceiling).ToList();
+            var inserts = document.AllElements.OfType<FamilyInstance>().ToList();
             int n = 0;
             foreach (var host in hosts)
             {
-                foreach (var face in GeometryUtil.Faces(host.ComputeShape()).OfType<PlanarFace>())
+                var faces = GeometryUtil.Faces(host.ComputeShape()).OfType<PlanarFace>().ToList();
+                if (faces.Count == 0) continue;
+                bool isWall = host is Wall;
+                var sides = isWall
+                    ? faces.Where(f => Math.Abs(f.FaceNormal.Z) < 0.1).ToList()
+                    : faces.Where(f => Math.Abs(f.FaceNormal.Z) > 0.9).ToList();
+                if (sides.Count == 0) continue;
+                var biggest = sides.Max(f => f.Area);
+                sides = sides.Where(f => f.Area >= 0.25 * biggest).ToList();
+                var hostPts = faces.SelectMany(f => f.Outline).ToList();
+
+                // Each side face, cut to each space in front of it.
+                var pieces = new List<(PlanarFace face, EnergyAnalysisSpace space, List<XYZ> poly)>();
+                foreach (var f in sides)
                 {
-                    var center = face.Outline.Aggregate(XYZ.Zero, (a, p) => a + p) / face.Outline.Count;
-                    var touching = spaces.Where(s => Grow(s.box, 1.0).Contains(center)).Select(s => s.space).ToList();
-                    if (touching.Count == 0) continue;
-                    var type = SurfaceTypeOf(host, face, touching.Count);
-                    var bb = BoundingBoxXYZ.Around(face.Outline);
+                    var dots = hostPts.Select(p => p.DotProduct(f.FaceNormal)).ToList();
+                    var thickness = dots.Max() - dots.Min() + 0.1;
+                    foreach (var (space, box) in spaces)
+                    {
+                        var center = (box.Min + box.Max) / 2;
+                        if ((center - f.Origin).DotProduct(f.FaceNormal) <= 0) continue;
+                        var g = new XYZ(Math.Abs(f.FaceNormal.X) > 0.5 ? thickness : 0.01, Math.Abs(f.FaceNormal.Y) > 0.5 ? thickness : 0.01, Math.Abs(f.FaceNormal.Z) > 0.5 ? thickness : 0.01);
+                        var poly = ClipToBox(f.Outline, box.Min - g, box.Max + g);
+                        if (poly.Count >= 3 && new PlanarFace(poly).Area > 0.01) pieces.Add((f, space, poly));
+                    }
+                }
+
+                // Pieces on opposite faces over the same spot bound two spaces: one interior surface.
+                var used = new HashSet<int>();
+                for (int i = 0; i < pieces.Count; i++)
+                {
+                    if (used.Contains(i)) continue;
+                    var a = pieces[i];
+                    var ca = Center(a.poly);
+                    int match = -1;
+                    for (int j = i + 1; j < pieces.Count && match < 0; j++)
+                    {
+                        var b = pieces[j];
+                        if (used.Contains(j) || b.space == a.space || b.face.FaceNormal.DotProduct(a.face.FaceNormal) > -0.9) continue;
+                        var d = Center(b.poly) - ca;
+                        if ((d - a.face.FaceNormal * d.DotProduct(a.face.FaceNormal)).GetLength() < 0.5) match = j;
+                    }
+                    used.Add(i);
+                    if (match >= 0) used.Add(match);
+                    var type = SurfaceTypeOf(host, a.face, match >= 0);
+                    var bb = BoundingBoxXYZ.Around(a.poly);
                     var surface = document.AddElement(new EnergyAnalysisSurface
                     {
                         Name = "Surface " + (++n),
                         CADObjectUniqueId = host.UniqueId,
                         OriginatingElementDescription = host.Category?.Name ?? string.Empty,
                         SurfaceType = type,
-                        Normal = face.FaceNormal,
+                        Normal = a.face.FaceNormal.Negate(),
                         Corner = bb.Min,
-                        Loop = new Polyloop(face.Outline),
-                        SpaceId = touching[0].Id,
-                        AdjacentSpaceId = touching.Count > 1 ? touching[1].Id : ElementId.InvalidElementId,
+                        Loop = new Polyloop(a.poly),
+                        SpaceId = a.space.Id,
+                        AdjacentSpaceId = match >= 0 ? pieces[match].space.Id : ElementId.InvalidElementId,
                         Width = Math.Sqrt((bb.Max.X - bb.Min.X) * (bb.Max.X - bb.Min.X) + (bb.Max.Y - bb.Min.Y) * (bb.Max.Y - bb.Min.Y)),
                         Height = bb.Max.Z - bb.Min.Z,
-                        Tilt = Math.Acos(Math.Max(-1, Math.Min(1, face.FaceNormal.Z))),
-                        Azimuth = Math.Atan2(face.FaceNormal.X, face.FaceNormal.Y)
+                        Tilt = Math.Acos(Math.Max(-1, Math.Min(1, -a.face.FaceNormal.Z))),
+                        Azimuth = Math.Atan2(-a.face.FaceNormal.X, -a.face.FaceNormal.Y)
                     });
-                    foreach (FamilyInstance insert in document.AllElements.OfType<FamilyInstance>().Where(f => f.HostId == host.Id))
+                    var grown = new BoundingBoxXYZ { Min = bb.Min - new XYZ(1, 1, 1), Max = bb.Max + new XYZ(1, 1, 1) };
+                    foreach (var insert in inserts.Where(f => f.HostId == host.Id && f.Location is LocationPoint lp && grown.Contains(lp.Point)).ToList())
                     {
                         var cat = insert.Category?.BuiltInCategory;
                         if (cat != BuiltInCategory.OST_Windows && cat != BuiltInCategory.OST_Doors) continue;
+                        inserts.Remove(insert);
                         document.AddElement(new EnergyAnalysisOpening
                         {
                             Name = insert.Name, CADObjectUniqueId = insert.UniqueId, SurfaceId = surface.Id,
@@ -382,21 +417,51 @@ namespace Autodesk.Revit.DB.Analysis
             return model;
         }
 
-        private static BoundingBoxXYZ Grow(BoundingBoxXYZ b, double d) => new BoundingBoxXYZ { Min = b.Min - new XYZ(d, d, d), Max = b.Max + new XYZ(d, d, d) };
-
-        private static gbXMLSurfaceType SurfaceTypeOf(Element host, PlanarFace face, int spaceCount)
+        private static gbXMLSurfaceType SurfaceTypeOf(Element host, PlanarFace face, bool interior)
         {
-            bool interior = spaceCount > 1;
             switch (host)
             {
                 case Wall _: return interior ? gbXMLSurfaceType.InteriorWall : gbXMLSurfaceType.ExteriorWall;
-                case RoofBase _: return gbXMLSurfaceType.Roof;
+                case RoofBase _: return interior ? gbXMLSurfaceType.Ceiling : gbXMLSurfaceType.Roof;
                 case Ceiling _: return gbXMLSurfaceType.Ceiling;
                 default:
                     if (interior) return gbXMLSurfaceType.InteriorFloor;
+                    if (face.FaceNormal.Z < 0) return gbXMLSurfaceType.Roof; // a floor with a space below only
                     var level = host.Document.GetElement(host.LevelId) as Level;
                     return level != null && level.Elevation > 0.5 ? gbXMLSurfaceType.RaisedFloor : gbXMLSurfaceType.SlabOnGrade;
             }
+        }
+
+        private static XYZ Center(List<XYZ> poly) => poly.Aggregate(XYZ.Zero, (a, p) => a + p) / poly.Count;
+
+        /// <summary>Cuts a planar polygon to an axis-aligned box (one half-space after another).</summary>
+        private static List<XYZ> ClipToBox(IEnumerable<XYZ> polygon, XYZ min, XYZ max)
+        {
+            var poly = polygon.ToList();
+            for (int axis = 0; axis < 3 && poly.Count > 0; axis++)
+            {
+                poly = ClipHalf(poly, axis, min[axis], true);
+                poly = ClipHalf(poly, axis, max[axis], false);
+            }
+            return poly;
+        }
+
+        private static List<XYZ> ClipHalf(List<XYZ> poly, int axis, double bound, bool keepAbove)
+        {
+            bool Inside(XYZ p) => keepAbove ? p[axis] >= bound : p[axis] <= bound;
+            var result = new List<XYZ>();
+            for (int i = 0; i < poly.Count; i++)
+            {
+                var a = poly[i]; var b = poly[(i + 1) % poly.Count];
+                bool ia = Inside(a), ib = Inside(b);
+                if (ia) result.Add(a);
+                if (ia != ib)
+                {
+                    var t = (bound - a[axis]) / (b[axis] - a[axis]);
+                    result.Add(a + (b - a) * t);
+                }
+            }
+            return result;
         }
 
         private void Destroy()

@@ -44,14 +44,6 @@ namespace Autodesk.Revit.DB
         internal override bool Passes(Element element) => element != null && _types.Any(t => t.IsInstanceOfType(element));
     }
 
-    public class ElementMulticategoryFilter : ElementQuickFilter
-    {
-        private readonly List<ElementId> _ids;
-        public ElementMulticategoryFilter(ICollection<BuiltInCategory> categories) { _ids = categories.Select(c => new ElementId(c)).ToList(); }
-        public ElementMulticategoryFilter(ICollection<ElementId> categoryIds) { _ids = categoryIds.ToList(); }
-        internal override bool Passes(Element element) => element?.Category != null && _ids.Contains(element.Category.Id);
-    }
-
     public class ElementIsElementTypeFilter : ElementQuickFilter
     {
         public ElementIsElementTypeFilter() : this(false) { }
@@ -72,14 +64,6 @@ namespace Autodesk.Revit.DB
         public LogicalOrFilter(IList<ElementFilter> filters) { _filters = filters.ToList(); }
         public LogicalOrFilter(ElementFilter filter1, ElementFilter filter2) { _filters = new List<ElementFilter> { filter1, filter2 }; }
         internal override bool Passes(Element element) => _filters.Any(f => f.PassesFilter(element));
-    }
-
-    public class LogicalAndFilter : ElementLogicalFilter
-    {
-        private readonly List<ElementFilter> _filters;
-        public LogicalAndFilter(IList<ElementFilter> filters) { _filters = filters.ToList(); }
-        public LogicalAndFilter(ElementFilter filter1, ElementFilter filter2) { _filters = new List<ElementFilter> { filter1, filter2 }; }
-        internal override bool Passes(Element element) => _filters.All(f => f.PassesFilter(element));
     }
 
     /// <summary>A filter given by a predicate (used by the stand-in's own collectors).</summary>

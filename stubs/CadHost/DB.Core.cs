@@ -167,6 +167,9 @@ namespace Autodesk.Revit.DB
 
         public virtual void Dispose() { }
 
+        /// <summary>The built-in parameters an element of this class carries from its creation.</summary>
+        internal virtual void AddBuiltIns(Document document) { }
+
         /// <summary>Records a change of this element in the open transaction of its document.</summary>
         internal void Touch(ElementId parameterId) => Document?.RecordModified(this, parameterId);
 
@@ -286,17 +289,6 @@ namespace Autodesk.Revit.DB
         public bool Insert(Parameter item) { if (_items.Contains(item)) return false; _items.Add(item); return true; }
         public bool Contains(Parameter item) => _items.Contains(item);
         public IEnumerator GetEnumerator() => _items.GetEnumerator();
-        public ParameterSetIterator ForwardIterator() => new ParameterSetIterator(_items);
-    }
-
-    public class ParameterSetIterator : IEnumerator
-    {
-        private readonly List<Parameter> _items;
-        private int _index = -1;
-        internal ParameterSetIterator(List<Parameter> items) { _items = items; }
-        public object Current => _items[_index];
-        public bool MoveNext() => ++_index < _items.Count;
-        public void Reset() => _index = -1;
     }
 
     public class ElementSet : APIObject, IEnumerable
@@ -312,6 +304,8 @@ namespace Autodesk.Revit.DB
 
     public class ElementType : Element
     {
+        internal override void AddBuiltIns(Document document) => BuiltIn(BuiltInParameter.ALL_MODEL_TYPE_COMMENTS, StorageType.String);
+
         public virtual ElementType Duplicate(string name)
         {
             var copy = (ElementType)MemberwiseCloneElement();

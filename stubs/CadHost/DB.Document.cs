@@ -45,6 +45,9 @@ namespace Autodesk.Revit.DB
             AddElement(new ViewFamilyType { Name = "Schedule", ViewFamily = ViewFamily.Schedule });
             AddElement(new ViewFamilyType { Name = "Floor Plan", ViewFamily = ViewFamily.FloorPlan });
             AddElement(new TextNoteType { Name = "Text" });
+            ProjectInformation.BuiltIn(BuiltInParameter.PROJECT_NUMBER, StorageType.String);
+            ProjectInformation.BuiltIn(BuiltInParameter.PROJECT_ADDRESS, StorageType.String);
+            ProjectInformation.BuiltIn(BuiltInParameter.PROJECT_BUILDING_NAME, StorageType.String);
             Ready = true;
         }
 
@@ -132,18 +135,20 @@ namespace Autodesk.Revit.DB
             return new FailureMessageKey(PostedFailures.Count);
         }
 
-        /// <summary>Loads one type of a family file. Reads the family's name from the file name; the type is created when the file exists.</summary>
+        /// <summary>
+        /// Loads one type of a family file: the family is named after the file, the type is created when the file exists.
+        /// A type already loaded is not loaded again (false, no symbol), as the host does.
+        /// </summary>
         public bool LoadFamilySymbol(string filename, string name, out FamilySymbol symbol)
         {
             symbol = null;
-            var familyName = Path.GetFileNameWithoutExtension(filename ?? string.Empty);
+            if (string.IsNullOrEmpty(filename) || string.IsNullOrEmpty(name))
+                throw new Autodesk.Revit.Exceptions.ArgumentException("Thrown when filename or name is null or empty.");
+            CheckModifiable();
+            var familyName = Path.GetFileNameWithoutExtension(filename);
             var family = AllElements.OfType<Family>().FirstOrDefault(f => f.Name == familyName);
-            if (family != null)
-            {
-                symbol = family.SymbolIds.Select(GetElement).OfType<FamilySymbol>().FirstOrDefault(s => s.Name == name);
-                if (symbol != null) return false; // already loaded: nothing new
-            }
-            if (string.IsNullOrEmpty(filename) || !File.Exists(filename)) return false;
+            if (family != null && family.SymbolIds.Select(GetElement).OfType<FamilySymbol>().Any(s => s.Name == name)) return false;
+            if (!File.Exists(filename)) return false;
             if (family == null)
                 family = AddElement(new Family { Name = familyName, Category = Settings.Categories.get_Item(BuiltInCategory.OST_GenericModel) });
             symbol = AddElement(new FamilySymbol { Name = name, Family = family, Category = family.Category });
@@ -171,6 +176,7 @@ namespace Autodesk.Revit.DB
         internal T AddElement<T>(T element) where T : Element
         {
             CheckModifiable();
+            element.AddBuiltIns(this);
             element.Document = this;
             element.Id = new ElementId(_nextId++);
             if (element.Category == null) element.Category = Settings?.DefaultCategoryFor(element);

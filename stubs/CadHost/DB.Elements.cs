@@ -74,7 +74,6 @@ namespace Autodesk.Revit.DB
     }
 
     public class FootPrintRoof : RoofBase { }
-    public class ExtrusionRoof : RoofBase { }
 
     public enum MaterialFunctionAssignment { None, Structure, Substrate, Insulation, Finish1, Finish2, Membrane, StructuralDeck }
 
@@ -131,6 +130,12 @@ namespace Autodesk.Revit.DB
     {
         internal bool Active;
         public Family Family { get; internal set; }
+        internal override void AddBuiltIns(Document document)
+        {
+            base.AddBuiltIns(document);
+            BuiltIn(BuiltInParameter.FAMILY_WIDTH_PARAM, StorageType.Double);
+            BuiltIn(BuiltInParameter.FAMILY_HEIGHT_PARAM, StorageType.Double);
+        }
         public string FamilyName => Family?.Name ?? string.Empty;
         public bool IsActive => Active;
         public void Activate() { Active = true; Touch(null); }
@@ -152,6 +157,11 @@ namespace Autodesk.Revit.DB
         internal ElementId ToRoomId = ElementId.InvalidElementId;
 
         public FamilySymbol Symbol => Document?.GetElement(TypeId) as FamilySymbol;
+        internal override void AddBuiltIns(Document document)
+        {
+            BuiltIn(BuiltInParameter.INSTANCE_REFERENCE_LEVEL_PARAM, StorageType.ElementId).Set(LevelId);
+            BuiltIn(BuiltInParameter.INSTANCE_ELEVATION_PARAM, StorageType.Double);
+        }
         public Element SuperComponent => Document?.GetElement(SuperComponentId);
         public Element Host => Document?.GetElement(HostId);
         public ICollection<ElementId> GetSubComponentIds()
@@ -361,6 +371,20 @@ namespace Autodesk.Revit.DB
         }
         public Level Level => Document?.GetElement(LevelId) as Level;
 
+        internal override void AddBuiltIns(Document document)
+        {
+            BuiltIn(BuiltInParameter.ROOM_NAME, StorageType.String);
+            BuiltIn(BuiltInParameter.ROOM_NUMBER, StorageType.String);
+            BuiltIn(BuiltInParameter.ROOM_PHASE_ID, StorageType.ElementId).Set(CreatedPhaseId != ElementId.InvalidElementId ? CreatedPhaseId : document.Phases.get_Item(0).Id);
+            BuiltIn(BuiltInParameter.ROOM_DESIGN_HEATING_LOAD_PARAM, StorageType.Double);
+            var area = BuiltIn(BuiltInParameter.ROOM_AREA, StorageType.Double);
+            area.Set(Area);
+            area.ReadOnlyFlag = true;
+            var volume = BuiltIn(BuiltInParameter.ROOM_VOLUME, StorageType.Double);
+            volume.Set(Volume);
+            volume.ReadOnlyFlag = true;
+        }
+
         /// <summary>Internal units (square feet): from the element's solid when it has one, else from its extents.</summary>
         public double Area
         {
@@ -375,7 +399,6 @@ namespace Autodesk.Revit.DB
 
         public double Volume => SolidOf()?.Volume ?? 0.0;
 
-        public IList<IList<BoundarySegment>> GetBoundarySegments(SpatialElementBoundaryOptions options) => new List<IList<BoundarySegment>>();
 
         internal Solid SolidOf()
         {
@@ -384,12 +407,6 @@ namespace Autodesk.Revit.DB
             if (Box != null) { var b = Solid.Box(Box.Min, Box.Max); b.SetOwner(this); return b; }
             return null;
         }
-    }
-
-    public class BoundarySegment : APIObject
-    {
-        public ElementId ElementId { get; internal set; } = ElementId.InvalidElementId;
-        public Curve GetCurve() => null;
     }
 
     public class SpatialElementGeometryCalculator
@@ -450,10 +467,8 @@ namespace Autodesk.Revit.DB
     public class GraphicsStyle : Element
     {
         public Category GraphicsStyleCategory { get; internal set; }
-        public GraphicsStyleType GraphicsStyleType { get; internal set; }
     }
 
-    public enum GraphicsStyleType { Projection = 1, Cut = 2 }
 
     public class FillPattern : APIObject
     {

@@ -171,6 +171,8 @@ namespace Autodesk.Revit.DB
         public static void EnableUpdater(UpdaterId id) => Get(id).Enabled = true;
         public static void DisableUpdater(UpdaterId id) => Get(id).Enabled = false;
 
+        internal static void Clear() => Entries.Clear();
+
         /// <summary>The updaters registered so far (for the stand-in's own inspection).</summary>
         internal static IList<IUpdater> Registered => Entries.Values.Select(e => e.Updater).ToList();
 

@@ -606,7 +606,6 @@ namespace Autodesk.Revit.DB
         }
         public ReferenceIntersector(View3D view3d) : this(null, FindReferenceTarget.Face, view3d) { }
         public FindReferenceTarget TargetType { get; set; }
-        public bool FindReferencesInRevitLinks { get; set; }
 
         public IList<ReferenceWithContext> Find(XYZ origin, XYZ direction)
         {

@@ -70,7 +70,11 @@ namespace Autodesk.Revit.DB
         public bool AreModelCategoriesHidden { get; set; }
         public int Scale { get; set; } = 100;
         public ElementId ViewTemplateId { get; set; } = ElementId.InvalidElementId;
+        public ElementId AnalysisDisplayStyleId { get; set; } = ElementId.InvalidElementId;
         public Level GenLevel => Document?.GetElement(LevelId) as Level;
+
+        internal override void AddBuiltIns(Document document)
+            => BuiltIn(BuiltInParameter.VIEW_PHASE, StorageType.ElementId).Set(document.Phases.get_Item(document.Phases.Size - 1).Id);
 
         public void HideElements(ICollection<ElementId> elementIds) { foreach (var id in elementIds) HiddenElements.Add(id.Value); Touch(null); }
         public void UnhideElements(ICollection<ElementId> elementIds) { foreach (var id in elementIds) HiddenElements.Remove(id.Value); Touch(null); }
@@ -109,6 +113,12 @@ namespace Autodesk.Revit.DB
         private bool _sectionBoxActive;
 
         public bool IsPerspective { get; internal set; }
+
+        internal override void AddBuiltIns(Document document)
+        {
+            base.AddBuiltIns(document);
+            BuiltIn(BuiltInParameter.VIEWER_BOUND_OFFSET_FAR, StorageType.Double);
+        }
         public bool IsSectionBoxActive
         {
             get => _sectionBoxActive;
@@ -140,8 +150,6 @@ namespace Autodesk.Revit.DB
     }
 
     public class ViewPlan : View { }
-    public class ViewSection : View { }
-    public class ViewDrafting : View { }
 
     public class TableView : View { }
 

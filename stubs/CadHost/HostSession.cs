@@ -22,8 +22,12 @@ namespace CadHost
 
         public HostSession() : this(Autodesk.Revit.ApplicationServices.LanguageType.English_USA) { }
 
+        /// <summary>A host starting: what a process of the host keeps (registered failures, updaters, external events, ribbon) starts empty.</summary>
         public HostSession(Autodesk.Revit.ApplicationServices.LanguageType language)
         {
+            FailureDefinition.Registry.Clear();
+            UpdaterRegistry.Clear();
+            UIState.AllEvents.Clear();
             Autodesk.Windows.ComponentManager.Ribbon = new Autodesk.Windows.RibbonControl();
             Application = new RvtApplication { Language = language };
             UIControlledApplication = new UIControlledApplication(Application);
@@ -46,11 +50,12 @@ namespace CadHost
             return application.OnStartup(UIControlledApplication);
         }
 
+        /// <summary>The host exits: it says it is closing, closes the open documents, then shuts the add-in down.</summary>
         public Result Shutdown(IExternalApplication application)
         {
-            var r = application.OnShutdown(UIControlledApplication);
+            UIState.Of(Application).ApplicationClosing?.Invoke(UIApplication, new ApplicationClosingEventArgs());
             foreach (var d in Application.Documents.Cast<Document>().ToList()) d.Close(false);
-            return r;
+            return application.OnShutdown(UIControlledApplication);
         }
 
         public UIDocument Open(string modelPath) => UIApplication.OpenAndActivateDocument(modelPath);

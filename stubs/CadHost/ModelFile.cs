@@ -14,7 +14,7 @@ namespace CadHost
     /// <summary>
     /// Reads a model file into a document. Lines:
     /// <code>
-    /// project   title=.. latitude=48.85 longitude=2.35 angle=0 number=.. address=..
+    /// project   name=.. latitude=48.85 longitude=2.35 angle=0 number=.. address=..
     /// level     id=L1 name="Level 1" elevation=0
     /// material  id=M1 name=Concrete color=128,128,128 transparency=0 conductivity=1.75 density=2400 specificheat=880
     /// walltype  id=WT1 name="Wall 20" layers=M1:0.2,M2:0.1 [kind=curtain]      (also floortype, rooftype, ceilingtype)
@@ -60,7 +60,6 @@ namespace CadHost
             switch (kind)
             {
                 case "project":
-                    if (a.TryGetValue("title", out var title)) doc.Title = title;
                     var site = doc.ActiveProjectLocation.GetSiteLocation();
                     site.Latitude = Num(a, "latitude", 0) * Math.PI / 180;
                     site.Longitude = Num(a, "longitude", 0) * Math.PI / 180;

@@ -368,7 +368,10 @@ namespace Autodesk.Revit.UI.Events
         internal int Result;
     }
 
-    public class ApplicationClosingEventArgs : RevitAPIPreEventArgs { }
+    public class ApplicationClosingEventArgs : RevitAPIPreEventArgs
+    {
+        internal ApplicationClosingEventArgs() { Cancellable = true; }
+    }
 
     public class TextBoxEnterPressedEventArgs : RevitAPIEventArgs
     {

@@ -11,13 +11,16 @@ namespace RT2012.Extensions
     }
 
     /// <summary>
-    /// Extract outlet. The project gives the base flow (Qv, m3/h), the indoor state and the
-    /// authorisations; Calcul_Debits_Volumiques resets the flows from the base flow (duct flow =
+    /// Extract outlet. The project gives the base flow (Qv, m3/h; Qv_ZN and Qv_CH, the flows of the
+    /// variable-air-volume modes zone need / heating need, default Qv), the indoor state and the
+    /// authorisations; Calcul_Debits_Volumiques resets the flows from the base flows (duct flow =
     /// flow x (1 + leakage ratio)), Calcul_Massique_Specifique gives Qm = Qv x Rho / 3600 (kg/s).
     /// </summary>
     public class Bouche_Reprise : IMoteur_Ventil_Specifique_Repris_DAV
     {
         public double Qv_Base { get; set; }
+        public double Qv_ZN_Base { get; set; }
+        public double Qv_CH_Base { get; set; }
         public int Index_Groupe { get; set; }
         public double W_Int { get; set; }
         public double Rho_Int { get; set; }
@@ -49,6 +52,8 @@ namespace RT2012.Extensions
             Qv_rep = Qv_Base;
             Qv_rep_fuites = Qv_Base * Ratfuitevc;
             Qv_rep_cond = Qv_Base + Qv_rep_fuites;
+            Qv_rep_ZN_cond = Qv_ZN_Base * (1 + Ratfuitevc);
+            Qv_rep_CH_cond = Qv_CH_Base * (1 + Ratfuitevc);
         }
 
         public void Calcul_Massique_Specifique()
@@ -62,6 +67,8 @@ namespace RT2012.Extensions
     {
         public Bouche_Soufflage() { Echange_Air = new Echange_Air(); }
         public double Qv_Base { get; set; }
+        public double Qv_ZN_Base { get; set; }
+        public double Qv_CH_Base { get; set; }
         public int Index_Groupe { get; set; }
         public double Rho_Souff { get; set; }
         public double Temp_Souff { get; set; }
@@ -96,6 +103,8 @@ namespace RT2012.Extensions
             Qv_souf = Qv_Base;
             Qv_souf_fuites = Qv_Base * Ratfuitevc;
             Qv_souf_cond = Qv_Base + Qv_souf_fuites;
+            Qv_souf_ZN_cond = Qv_ZN_Base * (1 + Ratfuitevc);
+            Qv_souf_CH_cond = Qv_CH_Base * (1 + Ratfuitevc);
         }
 
         public void Calcul_Massique_Specifique()

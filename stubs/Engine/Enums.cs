@@ -1,7 +1,10 @@
 // Stand-in for the calculation engine's enumerations (namespace RT2012.Extensions and
 // RT2012.Extensions.Enums). The plug-ins name the same meaning under different spellings; every
 // spelling used is declared here and names of one meaning share one value, so that comparisons
-// between them hold (e.g. Ecs == Fonctionnement_ECS_seule).
+// between them hold (e.g. Ecs == Fonctionnement_ECS_seule). Enums the data objects carry are
+// written in project XML as their number ("0", "1", ...), like the plug-ins' own enums.
+using System.Xml.Serialization;
+
 namespace RT2012.Extensions
 {
     /// <summary>Energy carriers (key of RT_Consommations_Energies).</summary>
@@ -88,28 +91,28 @@ namespace RT2012.Extensions
     }
 
     /// <summary>Fluid of an upstream source (008 maps these to 1/2/3).</summary>
-    public enum RT_Type_Fluide { EAU = 1, AIR = 2, SOLAIRE_THERMIQUE = 3 }
+    public enum RT_Type_Fluide { [XmlEnum("1")] EAU = 1, [XmlEnum("2")] AIR = 2, [XmlEnum("3")] SOLAIRE_THERMIQUE = 3 }
 
-    public enum RT_Types_Source_Amont_Air { EXTERIEUR = 1, EXTRAIT = 2 }
+    public enum RT_Types_Source_Amont_Air { [XmlEnum("1")] EXTERIEUR = 1, [XmlEnum("2")] EXTRAIT = 2 }
 
-    public enum RT_Source_Amont_Eau { RESEAU = 1, NAPPE = 2 }
+    public enum RT_Source_Amont_Eau { [XmlEnum("1")] RESEAU = 1, [XmlEnum("2")] NAPPE = 2 }
 
-    public enum RT_Oui_Non { NON = 0, OUI = 1 }
+    public enum RT_Oui_Non { [XmlEnum("0")] NON = 0, [XmlEnum("1")] OUI = 1 }
 
     /// <summary>Night over-ventilation: 0 none, 1 summer only, 2 all year.</summary>
-    public enum RT_Type_Rafnoc { Pas_de_Rafnoc = 0, Ete = 1, Toute_Annee = 2 }
+    public enum RT_Type_Rafnoc { [XmlEnum("0")] Pas_de_Rafnoc = 0, [XmlEnum("1")] Ete = 1, [XmlEnum("2")] Toute_Annee = 2 }
 
-    public enum RT_Type_Ven_Meca { SF_HY = 1, BRAROTO_UAT = 2 }
+    public enum RT_Type_Ven_Meca { [XmlEnum("1")] SF_HY = 1, [XmlEnum("2")] BRAROTO_UAT = 2 }
 
-    public enum RT_Type_Echangeur_Ventilation { SIMPLIFIE = 0, Double_Flux = 1 }
+    public enum RT_Type_Echangeur_Ventilation { [XmlEnum("0")] SIMPLIFIE = 0, [XmlEnum("1")] Double_Flux = 1 }
 
-    public enum RT_Type_Echangeur_Detaille { Aucun = 0, CONTRE_COURANT = 1, COURANTS_PARALLELES = 2 }
+    public enum RT_Type_Echangeur_Detaille { [XmlEnum("0")] Aucun = 0, [XmlEnum("1")] CONTRE_COURANT = 1, [XmlEnum("2")] COURANTS_PARALLELES = 2 }
 
-    public enum RT_Certificat_Efficacite_Echangeur { NON = 0, OUI = 1, OUI_EN_COURS = 2, MPCEE = 3, CoolPac = 4 }
+    public enum RT_Certificat_Efficacite_Echangeur { [XmlEnum("0")] NON = 0, [XmlEnum("1")] OUI = 1, [XmlEnum("2")] OUI_EN_COURS = 2, [XmlEnum("3")] MPCEE = 3, [XmlEnum("4")] CoolPac = 4 }
 
-    public enum RT_Gestion_Thermostat_Ballon { RT_Th_Standard = 0, RT_Th_Etendu = 1 }
+    public enum RT_Gestion_Thermostat_Ballon { [XmlEnum("0")] RT_Th_Standard = 0, [XmlEnum("1")] RT_Th_Etendu = 1 }
 
-    public enum RT_Gestion_Thermostat_Ballon_Extension { RT_Th_Standard = 0, RT_Th_Etendu = 1 }
+    public enum RT_Gestion_Thermostat_Ballon_Extension { [XmlEnum("0")] RT_Th_Standard = 0, [XmlEnum("1")] RT_Th_Etendu = 1 }
 
     /// <summary>Climate values the engine pushes into the plug-ins (see RT_SortieClimatAttribute).</summary>
     public enum RT_Types_SortiesClimat
@@ -182,6 +185,8 @@ namespace RT2012.Extensions
 
 namespace RT2012.Extensions.Enums
 {
+    using System.Xml.Serialization;
+
     /// <summary>Management of the secondary heating loop temperature (002).</summary>
-    public enum RT_Gest_2nd_Ch { Constant = 0, Variable = 1, Variable_apres_mesure = 2 }
+    public enum RT_Gest_2nd_Ch { [XmlEnum("0")] Constant = 0, [XmlEnum("1")] Variable = 1, [XmlEnum("2")] Variable_apres_mesure = 2 }
 }

@@ -275,8 +275,9 @@ namespace RT2012
             if (l != null) l.Add(aObjet);
         }
 
-        private List<Bouche_Reprise> m_Reprises = new List<Bouche_Reprise>();
-        private List<Bouche_Soufflage> m_Soufflages = new List<Bouche_Soufflage>();
+        /// <summary>Supply and extract outlets of each ventilation unit.</summary>
+        private readonly Dictionary<Element, List<Bouche_Soufflage>> m_Soufflages = new Dictionary<Element, List<Bouche_Soufflage>>();
+        private readonly Dictionary<Element, List<Bouche_Reprise>> m_Reprises = new Dictionary<Element, List<Bouche_Reprise>>();
 
         private void Lier_Ventilation(XElement v)
         {
@@ -285,25 +286,29 @@ namespace RT2012
             {
                 Bouche_Reprise r = new Bouche_Reprise
                 {
-                    Qv_Base = RT_Data_Projet.Reel(b, "Qv", 0), Temp_Int = RT_Data_Projet.Reel(b, "Temp_Int", 20), W_Int = RT_Data_Projet.Reel(b, "W_Int", 0.007),
+                    Qv_Base = RT_Data_Projet.Reel(b, "Qv", 0), Qv_ZN_Base = RT_Data_Projet.Reel(b, "Qv_ZN", RT_Data_Projet.Reel(b, "Qv", 0)), Qv_CH_Base = RT_Data_Projet.Reel(b, "Qv_CH", RT_Data_Projet.Reel(b, "Qv", 0)),
+                    Temp_Int = RT_Data_Projet.Reel(b, "Temp_Int", 20), W_Int = RT_Data_Projet.Reel(b, "W_Int", 0.007),
                     Rho_Int = RT_Data_Projet.Reel(b, "Rho_Int", 1.2), Ratfuitevc = RT_Data_Projet.Reel(b, "Ratfuitevc", 0), Index_Groupe = RT_Data_Projet.Entier(b, "Groupe", 1),
                     Aut_Ch_Int = RT_Data_Projet.Entier(b, "Aut_Ch_Int", 1), Aut_Fr_Int = RT_Data_Projet.Entier(b, "Aut_Fr_Int", 0),
                     Aut_Fr_Int_pro = RT_Data_Projet.Entier(b, "Aut_Fr_Int", 0) == 1, Theta_op_h_1 = RT_Data_Projet.Reel(b, "Temp_Int", 20), R_rep = RT_Data_Projet.Reel(b, "R", 0),
                 };
                 r.Calcul_Debits_Volumiques(); r.Calcul_Massique_Specifique();
-                m_Reprises.Add(r);
+                if (!m_Reprises.ContainsKey(e)) m_Reprises[e] = new List<Bouche_Reprise>();
+                m_Reprises[e].Add(r);
                 Ajouter_A_Liste(e.Moteur, "Ventil_Specifique_Repris_Collection", r);
             }
             foreach (XElement b in v.Elements("Soufflage"))
             {
                 Bouche_Soufflage s = new Bouche_Soufflage
                 {
-                    Qv_Base = RT_Data_Projet.Reel(b, "Qv", 0), Temp_Int = RT_Data_Projet.Reel(b, "Temp_Int", 20), W_Int = RT_Data_Projet.Reel(b, "W_Int", 0.007),
+                    Qv_Base = RT_Data_Projet.Reel(b, "Qv", 0), Qv_ZN_Base = RT_Data_Projet.Reel(b, "Qv_ZN", RT_Data_Projet.Reel(b, "Qv", 0)), Qv_CH_Base = RT_Data_Projet.Reel(b, "Qv_CH", RT_Data_Projet.Reel(b, "Qv", 0)),
+                    Temp_Int = RT_Data_Projet.Reel(b, "Temp_Int", 20), W_Int = RT_Data_Projet.Reel(b, "W_Int", 0.007),
                     Rho_Souff = RT_Data_Projet.Reel(b, "Rho_Souff", 1.2), Ratfuitevc = RT_Data_Projet.Reel(b, "Ratfuitevc", 0), Index_Groupe = RT_Data_Projet.Entier(b, "Groupe", 1),
                     R_souf = RT_Data_Projet.Reel(b, "R", 0), Temp_Souff = RT_Data_Projet.Reel(b, "Temp_Int", 20),
                 };
                 s.Calcul_Debits_Volumiques(); s.Calcul_Massique_Specifique();
-                m_Soufflages.Add(s);
+                if (!m_Soufflages.ContainsKey(e)) m_Soufflages[e] = new List<Bouche_Soufflage>();
+                m_Soufflages[e].Add(s);
                 Ajouter_A_Liste(e.Moteur, "Ventil_Specifique_Soufflage_Collection", s);
             }
             Acces.EcrireSiPresent(e.Moteur, "B2nd", RT_Data_Projet.Reel(v, "B2nd", 0));
@@ -368,8 +373,10 @@ namespace RT2012
             catch (Exception x) { throw new Exception(aMethode + " de " + Cle(e) + " (" + e.Moteur.GetType().Name + ") : " + x.Message, x); }
         }
 
-        static readonly string[] s_Sorties_Gen = { "Q_fou", "Q_cons", "Qrest", "Qprelec", "Waux_Pro", "Waux_Am", "Taux_Charge", "Phi_Rejet", "Phi_vc", "Pmax", "R_fonctecs", "Eta_eff", "Rat_Fonct_ECS" };
+        static readonly string[] s_Sorties_Gen = { "Q_fou", "Q_cons", "Qrest", "Qprelec", "Waux_Pro", "Waux_Am", "Taux_Charge", "Phi_Rejet", "Phi_vc", "Pmax", "R_fonctecs", "Eta_eff", "Rat_Fonct_ECS", "p_p", "p_sol" };
         static readonly string[] s_Sorties_Vent = { "C_Vent", "Q_Chaud", "Q_Froid", "Q_Chaud_Antigel", "Q_Chaud_Humidificateur", "Q_Chaud_Prechaud", "T_Extrait", "Qm_Air_Extrait", "Aut_Ch", "Aut_Fr", "T_air_int_moy" };
+        static readonly string[] s_Sorties_Soufflage = { "Qv_souf", "Qv_souf_cond", "Qm", "Temp_Souff", "Rho_Souff", "Qsys_ch", "Qsys_fr", "C_vent_Qv" };
+        static readonly string[] s_Sorties_Reprise = { "Qv_rep", "Qv_rep_cond", "Qm", "C_vent_Qv" };
         static readonly string[] s_Sorties_Source = { "Theta_Amont_Gnr", "Theta_be", "Pvent_Gaine", "Pvent_Tour", "Ppompes_Tour" };
 
         private static void Ajouter_Sorties(XElement aLigne, object aMoteur, IEnumerable<string> aNoms)
@@ -411,6 +418,8 @@ namespace RT2012
                 lAmont = RT_Data_Projet.Reel(h, "Theta_amont", RT_Data_Projet.Reel(b.Def, "Theta_amont", Valeur_Climat(RT_Types_SortiesClimat.Text)));
             Acces.EcrireSiPresent(g, "Theta_amont", lAmont);
             if (b.Service == "Ecs") Acces.EcrireSiPresent(g, "IdEcs_Seul", RT_Data_Projet.Entier(b.Def, "IdEcs_Seul", 1));
+            // Solar loop: irradiance on the collector plane this hour (W/m2).
+            if (g is Extensions.Boucle_Solaire.IMoteur_Boucle_Solaire) Acces.EcrireSiPresent(g, "Isr_star", RT_Data_Projet.Reel(m_Climat, "Isr", 0));
             if (b.Service == "Fr" && b.Def.Attribute("Id_Refroidi") != null) Acces.EcrireSiPresent(g, "Id_Refroidi", RT_Data_Projet.Entier(b.Def, "Id_Refroidi", 1));
             object lRetour;
             try { lRetour = Acces.Appeler(g, b.Run, lQ, lAval, lRat); }
@@ -484,7 +493,7 @@ namespace RT2012
             m_Projet = aProjet;
             m_Pas = 0;
             m_Climat = RT_Data_Projet.Ligne(aProjet.Climat, 0);
-            m_Reprises.Clear(); m_Soufflages.Clear();
+            m_Soufflages.Clear(); m_Reprises.Clear();
             if (aProjet.Donnees.Count == 0)
                 throw new Exception("Le projet " + aProjet.Nom + " ne contient aucune donnée d'extension (<Extensions> vide).");
             m_Elements = aProjet.Donnees.Select(Lier).ToList();
@@ -512,10 +521,17 @@ namespace RT2012
 
                 foreach (Element v in m_Elements.Where(x => x.Genre == Genre.Ventilation))
                 {
-                    foreach (Bouche_Soufflage s in m_Soufflages) { s.Qsys_ch = 0; s.Qsys_fr = 0; s.Echange_Air.Qmaj = 0; }
+                    List<Bouche_Soufflage> lBouches;
+                    if (m_Soufflages.TryGetValue(v, out lBouches))
+                        foreach (Bouche_Soufflage s in lBouches) { s.Qsys_ch = 0; s.Qsys_fr = 0; s.Echange_Air.Qmaj = 0; }
                     Cycle(v, "Init", null); Cycle(v, "Run", null); Cycle(v, "Calcul_Debits_PartieII", null);
                     XElement l = new XElement("Pas", new XAttribute("t", m_Pas));
                     Ajouter_Sorties(l, v.Moteur, s_Sorties_Vent);
+                    List<Bouche_Reprise> lReprises;
+                    if (m_Soufflages.TryGetValue(v, out lBouches))
+                        foreach (Bouche_Soufflage s in lBouches) { XElement b = new XElement("Soufflage"); Ajouter_Sorties(b, s, s_Sorties_Soufflage); l.Add(b); }
+                    if (m_Reprises.TryGetValue(v, out lReprises))
+                        foreach (Bouche_Reprise r in lReprises) { XElement b = new XElement("Reprise"); Ajouter_Sorties(b, r, s_Sorties_Reprise); l.Add(b); }
                     v.Sorties.Add(l);
                 }
 

@@ -3,8 +3,8 @@
 //
 // <RT_Projet Nom="..." Duree="168">                 Duree = number of hourly steps
 //   <Climat>                                         one <Heure> per step, repeated cyclically up to Duree
-//     <Heure Text="5" Wext="0.005" Rho="1.25" Teau="10" Tciel="-5" Hs="0" Tbase="-7"
-//            HL="0" Jour="1" Mois="1" JourSemaine="1"/>
+//     <Heure Text="5" Wext="0.005" Rho="1.25" Teau="10" Tciel="-5" Hs="0" Tbase="-7" Isr="0"
+//            HL="0" Jour="1" Mois="1" JourSemaine="1"/>    (Isr: irradiance on a solar loop's collectors, W/m2)
 //   </Climat>                                        every attribute optional; calendar attributes absent are
 //                                                    derived from the step (step 0 = 1 January 00:00, a Monday,
 //                                                    365-day year, no summer time); Rho 1.2, Teau 10 by default
@@ -15,18 +15,25 @@
 //     <Heure Q="1500" Theta_aval="55" Rat="1"/>      demand on the generator whose data has Index 1, one
 //   </Besoins>                                       <Heure> per step (cyclic): Service Ch, Fr or Ecs, Q in Wh
 //                                                    for all its units, Theta_aval °C, Rat = available power
-//                                                    ratio 0..1; Theta_amont defaults to the outdoor temperature;
+//                                                    ratio 0..1; Theta_amont defaults to the outdoor temperature,
+//                                                    Theta_amb to 20 °C (both may also be given per <Heure>);
 //                                                    several <Besoins> run in document order within the hour
 //   <Ventilation Unite="2" B2nd="0" Ivent="1">       ventilation unit (data Index 2) and its outlets
 //     <Reprise Qv="120" Temp_Int="20" W_Int="0.007" Rho_Int="1.2" Ratfuitevc="0" Aut_Ch_Int="1" Aut_Fr_Int="0" Groupe="1"/>
 //     <Soufflage Qv="120" Temp_Int="20" W_Int="0.007" Rho_Souff="1.2" Ratfuitevc="0" Groupe="1"/>
-//   </Ventilation>
+//   </Ventilation>                                   flows m3/h; Qv_ZN / Qv_CH (variable air volume, zone need /
+//                                                    heating need) default to Qv; Ivent 1 = ventilated every step
 //   <Source_Amont Source="3" Ventilation="2" Generateurs="1 4" Theta_ET="15" B2nd="0"/>
+//                                                    upstream source (data Index 3) linked to the extraction unit
+//                                                    2 and the generators 1 and 4, whose Theta_amont is then the
+//                                                    source's Theta_Amont_Gnr
 //   <Ballon Gestion="5" Theta_c="55" Delta_theta="5" Z_reg="1" Volumes="50 50 50 50" Pertes="10 10 10 10"
 //           Theta_init="55" P_base="1500" P_appoint="3000">
 //     <Heure Soutirage="20"/>                        litres drawn per step (cyclic); zone 0 is the bottom
-//   </Ballon>
-// </RT_Projet>
+//   </Ballon>                                        4+ zone hot-water tank run by the thermostat-management
+// </RT_Projet>                                       plug-in of Index 5 (base / back-up powers in W, losses W/zone)
+// Outputs (RT_Facade.OutputPath): RT_Sorties.xml, one element per plug-in with its hourly and total outputs;
+// RT_Entrees.xml, the project with the data objects as read, when Is_AutoWriting_XMLFile is set.
 using System;
 using System.Collections.Generic;
 using System.Globalization;

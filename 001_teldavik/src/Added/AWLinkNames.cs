@@ -108,10 +108,3 @@ namespace Common
         }
     }
 }
-
-namespace teldavik
-{
-    public static class GenericOperation
-    {
-    }
-}

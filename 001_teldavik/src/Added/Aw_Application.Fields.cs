@@ -157,18 +157,18 @@ namespace teldavik
 
         // Keyboard / mouse hook state
         private static List<PaneInfo> parameterBindings = new List<PaneInfo>();
-        private System.Threading.Thread mouseHookThread;
-        private System.Threading.CancellationTokenSource mouseHookCancellation;
-        private IntPtr mouseHookHandle;
-        private IntPtr keyboardHookHandle;
-        private IntPtr moduleHandle;
-        private bool mouseHookActive;
+        private static System.Threading.Thread mouseHookThread;
+        private static System.Threading.CancellationTokenSource mouseHookCancellation;
+        private static IntPtr mouseHookHandle;
+        private static IntPtr keyboardHookHandle;
+        private static IntPtr moduleHandle;
+        private static bool mouseHookActive;
         private static bool hasPendingCommand;
-        private ApplicationState hookProcedure;
-        private ApplicationState ExceptionDescriber;
-        private readonly object syncRoot = new object();
-        private int wheelDirection;
-        private long wheelTimeoutTicks;
+        private static ApplicationState hookProcedure;
+        private static ApplicationState ExceptionDescriber;
+        private static readonly object syncRoot = new object();
+        private static int wheelDirection;
+        private static long wheelTimeoutTicks;
         private const long WheelDelayTicks = 2000000L; // 200 ms
         private const int MaxBufferLength = 0x0100; // message posted to the focus window (WM_KEYDOWN)
     }

@@ -30,6 +30,13 @@ namespace teldavik
             _attributes.Add(a);
         }
 
+        public void aw_set_attibute(string name, System.Collections.Generic.IList<aw_node> values)
+        {
+            aw_parameter a = new aw_parameter(name);
+            a._node_value_array = values;
+            _attributes.Add(a);
+        }
+
         /// <summary>The first child holding a parameter of this value, or null.</summary>
         public aw_node FindNodeByValue(string value)
         {
@@ -53,6 +60,8 @@ namespace teldavik
         public void push_value(string name, string value) => add_parameter(name, value);
 
         public void push_value(string name, aw_node value) => add_parameter(name, value);
+
+        public void push_value(string name, System.Collections.Generic.IList<aw_node> values) => add_parameter(name, values);
 
         public void Add(aw_parameter p) => add_parameter(p);
 

@@ -8,6 +8,7 @@ using System.Windows;
 using System.Windows.Media.Imaging;
 using Autodesk.Revit.DB;
 using Autodesk.Revit.UI;
+using teldavik;
 using DbApplication = Autodesk.Revit.ApplicationServices.Application;
 using UIApplication = Autodesk.Revit.UI.UIApplication;
 

@@ -188,8 +188,8 @@ namespace BRAROTO_VMCDF_2Fonctions
             {
                 // The boosted flow may not be below the sum of the outlets' base flows. Otherwise
                 // the proportional split below would give outlets less than their base airflow.
-                if (pData.Qrep_modeCH_dep_saisi < lrep_vc) { throw new Exception("Le débit volumique d’air repris en mode de chauffage doit être supérieur ou égal au débit volumique en mode ventilation seule"); }
-                if (pData.Qsouf_modeCH_dep_saisi < lsouf_vc) { throw new Exception("Le débit volumique d’air soufflé en mode de chauffage doit être supérieur ou égal au débit volumique en mode ventilation seule"); }
+                if (pData.Qrep_modeCH_dep_saisi < 3600 * lrep_vc) { throw new Exception("Le débit volumique d’air repris en mode de chauffage doit être supérieur ou égal au débit volumique en mode ventilation seule"); }
+                if (pData.Qsouf_modeCH_dep_saisi < 3600 * lsouf_vc) { throw new Exception("Le débit volumique d’air soufflé en mode de chauffage doit être supérieur ou égal au débit volumique en mode ventilation seule"); }
 
                 m_Qv_modeCH_rep = pData.Qrep_modeCH_dep_saisi;
                 m_Qv_modeCH_rep_cond = pData.Qrep_modeCH_dep_saisi;
@@ -284,8 +284,8 @@ namespace BRAROTO_VMCDF_2Fonctions
 
                 if (pData.Id_mode_FR == E_Type_Mode_Boost.Pas_de_recyclage_air)
                 {
-                    if (pData.Qrep_modeFR_dep_saisi < lrep_vc) { throw new Exception("Le débit volumique d’air repris en mode de Refroidissement doit être supérieur ou égal au débit volumique en mode ventilation seule"); }
-                    if (pData.Qsouf_modeFR_dep_saisi < lsouf_vc) { throw new Exception("Le débit volumique d’air soufflé en mode de Refroidissement doit être supérieur ou égal au débit volumique en mode ventilation seule"); }
+                    if (pData.Qrep_modeFR_dep_saisi < 3600 * lrep_vc) { throw new Exception("Le débit volumique d’air repris en mode de Refroidissement doit être supérieur ou égal au débit volumique en mode ventilation seule"); }
+                    if (pData.Qsouf_modeFR_dep_saisi < 3600 * lsouf_vc) { throw new Exception("Le débit volumique d’air soufflé en mode de Refroidissement doit être supérieur ou égal au débit volumique en mode ventilation seule"); }
 
                     m_Qv_modeFR_rep = pData.Qrep_modeFR_dep_saisi;
                     m_Qv_modeFR_rep_cond = pData.Qrep_modeFR_dep_saisi;

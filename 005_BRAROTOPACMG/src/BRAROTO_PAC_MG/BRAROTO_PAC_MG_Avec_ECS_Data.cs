@@ -7,6 +7,7 @@ using System.ComponentModel.Composition;
 using RT2012.Extensions;
 using RT2012.Extensions.Enums;
 using CSTB_Data;
+using ELTAZA;
 
 namespace BRAROTO_PAC_MG
 {
@@ -232,7 +233,7 @@ namespace BRAROTO_PAC_MG
             // used by the indexing in Calcul_RecupECS_Ch.
             Matrice_Eff_ECS = new double[lNb_Temp_Aval, lNb_Temp_Amont];
 
-            if (Statut_Donnee == (int)E_Statut_ECS_Indirecte.Donnee_Catalogue)
+            if (Statut_Donnee == (int)E_Statut_ECS_Indirecte.Certifie_Ou_Justifie)
             {
                 //Valeurs catalogue
                 if (Val_Eff_ECS.GetLength(0) != lNb_Temp_Aval)
@@ -247,7 +248,7 @@ namespace BRAROTO_PAC_MG
 
             // A zero catalogue pivot is rejected because every derived cell is the pivot times a
             // slope, which would leave the matrix at zero.
-            if (Statut_Donnee == (int)E_Statut_ECS_Indirecte.Donnee_Catalogue)
+            if (Statut_Donnee == (int)E_Statut_ECS_Indirecte.Certifie_Ou_Justifie)
             {
                 //Valeurs catalogue
                 if (Val_Eff_ECS[lI, lj] == 0)
@@ -292,7 +293,7 @@ namespace BRAROTO_PAC_MG
                     }
                 }
             }
-            else if (Statut_Donnee == (int)E_Statut_ECS_Indirecte.Defaut)
+            else if (Statut_Donnee == (int)E_Statut_ECS_Indirecte.Declare_Ou_Defaut)
             {
                 if (Statut_Eff_ECS_Pivot == (int)RT_Valeur_Declaree_Defaut.Donnee_Declaree)
                 {
@@ -400,7 +401,7 @@ namespace BRAROTO_PAC_MG
 
             Matrice_Eff_ECS = new double[lNb_Temp_Aval, lNb_Temp_Amont];
 
-            if (Statut_Donnee == (int)E_Statut_ECS_Indirecte.Donnee_Catalogue)
+            if (Statut_Donnee == (int)E_Statut_ECS_Indirecte.Certifie_Ou_Justifie)
             {
                 //Valeurs catalogue
                 if (Val_Eff_ECS.GetLength(0) != lNb_Temp_Aval)
@@ -413,7 +414,7 @@ namespace BRAROTO_PAC_MG
                 }
             }
 
-            if (Statut_Donnee == (int)E_Statut_ECS_Indirecte.Donnee_Catalogue)
+            if (Statut_Donnee == (int)E_Statut_ECS_Indirecte.Certifie_Ou_Justifie)
             {
                 //Valeurs catalogue
                 if (Val_Eff_ECS[lI, lj] == 0)
@@ -446,7 +447,7 @@ namespace BRAROTO_PAC_MG
                     }
                 }
             }
-            else if (Statut_Donnee == (int)E_Statut_ECS_Indirecte.Defaut)
+            else if (Statut_Donnee == (int)E_Statut_ECS_Indirecte.Declare_Ou_Defaut)
             {
                 if (Statut_Eff_ECS_Pivot == (int)RT_Valeur_Declaree_Defaut.Donnee_Declaree)
                 {

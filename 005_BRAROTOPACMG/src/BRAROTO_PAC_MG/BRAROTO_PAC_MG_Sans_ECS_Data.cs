@@ -1,4 +1,5 @@
 using CSTB_Data;
+using ELTAZA;
 using RT2012.Extensions;
 using RT2012.Extensions.Enums;
 using System;

@@ -1,6 +1,7 @@
 using System;
 using RT2012.Extensions;
 using RT2012.Extensions.Enums;
+using ELTAZA;
 
 namespace BRAROTO_PAC_MG
 {
@@ -159,7 +160,7 @@ namespace BRAROTO_PAC_MG
                 // Initialise leaves it null.
                 Calcul_Performance_Charge_Non_Nulle_Partielle = Calcul_Performance_Charge_Non_Nulle_Partielle_Mode_Continu;
             }
-            else if (Fonct_Moteur == E_Fonctionnement_Moteur.Marche_Arret)
+            else if (Fonct_Moteur == E_Fonctionnement_Moteur.Marche_arret)
             {
                 Calcul_Performance_Charge_Non_Nulle_Partielle = Calcul_Performance_Charge_Non_Nulle_Partielle_En_Fonctionnement_Cycle_Marche_Arret;
             }

@@ -2,6 +2,7 @@ using System;
 using System.Linq;
 using RT2012.Extensions;
 using RT2012.Extensions.Enums;
+using ELTAZA;
 
 namespace BRAROTO_PAC_MG
 {
@@ -166,7 +167,7 @@ namespace BRAROTO_PAC_MG
             {
                 Calcul_Performance_Charge_Non_Nulle_Partielle = Calcul_Performance_Charge_Non_Nulle_Partielle_Mode_Continu;
             }
-            else if (this.Fonct_Moteur == E_Fonctionnement_Moteur.Marche_Arret)
+            else if (this.Fonct_Moteur == E_Fonctionnement_Moteur.Marche_arret)
             {
                 Calcul_Performance_Charge_Non_Nulle_Partielle = Calcul_Performance_Charge_Non_Nulle_Partielle_En_Fonctionnement_Cycle_Marche_Arret;
             }

@@ -81,6 +81,65 @@ namespace ELTAZA
         [XmlEnum("2")]
         Valeur_Par_Defaut = 2
     }
+
+    /// <summary>
+    /// Statut d'une valeur pivot : valeur par défaut (0) ou valeur déclarée non justifiée (1).
+    /// Les fichiers du générateur nomment ces deux choix de plusieurs façons : chaque nom y est
+    /// déclaré avec la valeur de son choix.
+    /// </summary>
+    public enum RT_Valeur_Declaree_Defaut
+    {
+        [CSTB_Data_Enum("Valeur par défaut")]
+        [XmlEnum("0")]
+        Valeur_Par_Defaut = 0,
+        [CSTB_Data_Enum("Valeur déclarée")]
+        [XmlEnum("1")]
+        Valeur_Declaree = 1,
+        Statut_Valeur_Par_Defaut = Valeur_Par_Defaut,
+        Statut_Valeur_Declaree = Valeur_Declaree,
+        Declaree_Non_Justifiee = Valeur_Declaree,
+        Donnee_Declaree = Valeur_Declaree
+    }
+
+    /// <summary>
+    /// Températures aval (air recyclé) données dans la matrice de chauffage : pc = le point pivot seul.
+    /// </summary>
+    public enum E_Temperatures_Aval_Air_Extrait_Air_Recycle
+    {
+        [CSTB_Data_Enum("Point pivot")]
+        [XmlEnum("1")]
+        pc = 1
+    }
+
+    /// <summary>
+    /// Températures amont (air extérieur) données dans la matrice de chauffage : pc = le point pivot seul.
+    /// </summary>
+    public enum E_Temperatures_Amont_Air_Extrait_Air_Recycle
+    {
+        [CSTB_Data_Enum("Point pivot")]
+        [XmlEnum("1")]
+        pc = 1
+    }
+
+    /// <summary>
+    /// Températures aval (air recyclé) données dans la matrice de refroidissement : pc = le point pivot seul.
+    /// </summary>
+    public enum E_Temperatures_Aval_Air_Exterieur_Air_Recycle_Fr
+    {
+        [CSTB_Data_Enum("Point pivot")]
+        [XmlEnum("1")]
+        pc = 1
+    }
+
+    /// <summary>
+    /// Températures amont (air extérieur) données dans la matrice de refroidissement : pc = le point pivot seul.
+    /// </summary>
+    public enum E_Temperatures_Amont_Air_Exterieur_Air_Recycle_Fr
+    {
+        [CSTB_Data_Enum("Point pivot")]
+        [XmlEnum("1")]
+        pc = 1
+    }
  #endregion
 
 }

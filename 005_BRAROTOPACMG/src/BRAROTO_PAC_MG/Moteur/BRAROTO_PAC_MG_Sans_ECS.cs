@@ -158,8 +158,8 @@ namespace BRAROTO_PAC_MG.Moteur
 
             m_Generateur_Thermo_Chauffage.Run_Ch(aQreq, aTheta_aval, aRat_puiDispo);
             Q_Cef_Ch[Id_En_Gen] = m_Generateur_Thermo_Chauffage.Q_Cef_Ch[Id_En_Gen];
-            // Electricity is the sub-generator's auxiliary consumption for the step.
-            Q_Cef_Ch[RT_Types_Energies.ELEC] = m_Generateur_Thermo_Chauffage.Waux_Pro;
+            // The sub-generator's auxiliary consumption for the step, beside its main energy.
+            Q_Cef_Ch[RT_Types_Energies.Auxiliaires] = m_Generateur_Thermo_Chauffage.Waux_Pro;
             Taux_Charge += aRat_puiDispo * m_Generateur_Thermo_Chauffage.Taux_Charge;
             m_Poste_Utilise_En_Dernier = m_Generateur_Thermo_Chauffage;
             Calcul_Final_Donnees_Sortie();
@@ -175,7 +175,7 @@ namespace BRAROTO_PAC_MG.Moteur
 
             m_Generateur_Thermo_Refroidissement.Run_Fr(aQreq, aTheta_aval, aRat_puiDispo);
             Q_Cef_Fr[Id_En_Gen] = m_Generateur_Thermo_Refroidissement.Q_Cef_Fr[Id_En_Gen];
-            Q_Cef_Fr[RT_Types_Energies.ELEC] = m_Generateur_Thermo_Refroidissement.Waux_Pro;
+            Q_Cef_Fr[RT_Types_Energies.Auxiliaires] = m_Generateur_Thermo_Refroidissement.Waux_Pro;
             Taux_Charge += aRat_puiDispo * m_Generateur_Thermo_Refroidissement.Taux_Charge;
             m_Poste_Utilise_En_Dernier = m_Generateur_Thermo_Refroidissement;
             Calcul_Final_Donnees_Sortie();
@@ -186,11 +186,12 @@ namespace BRAROTO_PAC_MG.Moteur
         {
             lGenerateur.Theta_amb = this.Theta_amb;
             lGenerateur.Source_Amont = this.Source_Amont;
+            lGenerateur.Theta_amont = this.Theta_amont;
         }
 
         private void Calcul_Final_Donnees_Sortie()
         {
-            // Waux_Pro is not copied here. Auxiliary use is reported only through the ELEC entry
+            // Waux_Pro is not copied here. Auxiliary use is reported only through the Auxiliaires entry
             // of the consumption tables.
             Q_cons = m_Poste_Utilise_En_Dernier.Q_cons;
             Q_fou = m_Poste_Utilise_En_Dernier.Q_fou;

@@ -2,6 +2,7 @@ using System;
 using System.ComponentModel.Composition;
 using RT2012.Extensions;
 using System.Xml.Serialization;
+using BRAROTO_PAC_MG;
 
 namespace ELTAZA.Moteur
 {
@@ -11,7 +12,7 @@ namespace ELTAZA.Moteur
     /// </summary>
     [Export(typeof(IMoteur_Generateur_Extension))]
 
-    [ExportMetadata("DataType", "ELTAZA.ELTAZA_Avec_ECS_Data")]
+    [ExportMetadata("DataType", "BRAROTO_PAC_MG.BRAROTO_PAC_MG_Avec_ECS_Data")]
     class ELTAZA_Avec_ECS: Moteur_Object_Base, IMoteur_Generateur_Thermodynamique_Reversible
     {
         private Gen_Thermo_MG_Chauffage m_Generateur_Thermo_Chauffage;
@@ -37,11 +38,11 @@ namespace ELTAZA.Moteur
             Q_Cef_Ecs = null;
         }
         
-        private ELTAZA_Avec_ECS_Data pData
+        private BRAROTO_PAC_MG_Avec_ECS_Data pData
         {
             // Returns null when Data is of another type, so every member that reads pData would
             // then throw.
-            get { return Data as ELTAZA_Avec_ECS_Data; }
+            get { return Data as BRAROTO_PAC_MG_Avec_ECS_Data; }
         }
 
         public RT_Types_Fonctionnements_Generateur Id_Fou_Gen
@@ -105,7 +106,7 @@ namespace ELTAZA.Moteur
         /// </summary>
         public void Initialise()
         {
-            // Data must already be a ELTAZA_Avec_ECS_Data, otherwise pData is null and this
+            // Data must already be a BRAROTO_PAC_MG_Avec_ECS_Data, otherwise pData is null and this
             // throws.
             m_Id = pData.Index;
             m_Name = pData.Name;
@@ -223,6 +224,7 @@ namespace ELTAZA.Moteur
         {
             lGenerateur.Theta_amb = Theta_amb;
             lGenerateur.Source_Amont = Source_Amont;
+            lGenerateur.Theta_amont = Theta_amont;
         }
 
         void Calcul_Final_Donnees_Sortie()

@@ -290,9 +290,6 @@ namespace T5_LORMEVEX_PAC_TS.interne.elementbase
             {
                 dCOP_LR = 0;
                 TauxCharge = 0;
-                // qFou takes dPauxChFr before it is recomputed below, so the off state reports
-                // zero consumption after the reset at the top.
-                qFou = dPauxChFr;
                 Pac_fonc_part = 0; // en W
                 Prest = Pqref; // en W
                 Qfou = 0; // en W
@@ -305,6 +302,7 @@ namespace T5_LORMEVEX_PAC_TS.interne.elementbase
                 {
                     dPauxChFr = ipRat_puiDispo * Paux_Commune;
                 }
+                qFou = dPauxChFr;
             }
             #endregion
 
@@ -735,19 +733,19 @@ namespace T5_LORMEVEX_PAC_TS.interne.elementbase
             //Calcul des Tableau_performance 
             _TableauPerformance = new double[,] { 
                 { dCOP_0 * Cnn_EER_am_32_2 * Cnn_EER_av_9_4,  dCOP_0 * Cnn_EER_am_32_12 * Cnn_EER_av_9_4, dCOP_0 * 1.2  * Cnn_EER_av_9_4, dCOP_0 * Cnn_EER_av_9_4, dCOP_0 * Cnn_EER_am_32_42  * Cnn_EER_av_9_4},
-                {dCOP_0 * Cnn_EER_am_32_2 *Cnn_EER_av_9_15, dCOP_0 * Cnn_EER_am_32_12 * Cnn_EER_av_9_15, dCOP_0 * 1.2 * Cnn_EER_av_9_15, dCOP_0 * Cnn_EER_av_9_15, dCOP_0 * Cnn_EER_am_32_42 * Cnn_EER_av_9_15},
                 {dCOP_0 * Cnn_EER_am_32_2  , dCOP_0 * Cnn_EER_am_32_12 , dCOP_0 * 1.2 ,  dCOP_0 , dCOP_0 * Cnn_EER_am_32_42 },
+                {dCOP_0 * Cnn_EER_am_32_2 *Cnn_EER_av_9_15, dCOP_0 * Cnn_EER_am_32_12 * Cnn_EER_av_9_15, dCOP_0 * 1.2 * Cnn_EER_av_9_15, dCOP_0 * Cnn_EER_av_9_15, dCOP_0 * Cnn_EER_am_32_42 * Cnn_EER_av_9_15},
                 {dCOP_0 * Cnn_EER_am_32_2 *Cnn_EER_av_9_20, dCOP_0 * Cnn_EER_am_32_12 * Cnn_EER_av_9_20,dCOP_0 * 1.2 * Cnn_EER_av_9_20,dCOP_0 * Cnn_EER_av_9_20, dCOP_0 * Cnn_EER_am_32_42 * Cnn_EER_av_9_20},
                 { dCOP_0 * Cnn_EER_am_32_2*Cnn_EER_av_9_26, dCOP_0 * Cnn_EER_am_32_12 * Cnn_EER_av_9_26,dCOP_0 * 1.2 * Cnn_EER_av_9_26 ,dCOP_0 * Cnn_EER_av_9_26, dCOP_0 * Cnn_EER_am_32_42 * Cnn_EER_av_9_26}
             };
 
-            // The pivot Pabs is read from the declared table at [1,3]. That cell lies in the 9.5
-            // row, whereas the computed table above puts factor 1 on row 2.
-            double dPabs_0 = _TableauPabs[_indexPivotTav, _indexPivotTam];
+            // The pivot Pabs is read from the declared table at [1,3], the 9.5 row that carries
+            // factor 1 above; it is in kW and converted to W like the declared matrices.
+            double dPabs_0 = _TableauPabs[_indexPivotTav, _indexPivotTam] * 1000;
                 _TableauPabs = new double[,]{
                 { dPabs_0 * Cnn_Pabs_am_32_2 * Cnn_Pabs_av_9_4,dPabs_0 * 1.2 * Cnn_Pabs_av_9_4, dPabs_0 * Cnn_Pabs_am_32_22 * Cnn_Pabs_av_9_4, dPabs_0 * Cnn_Pabs_av_9_4, dPabs_0 * 0.9 * Cnn_Pabs_av_9_4 },
-                { dPabs_0 * Cnn_Pabs_am_32_2 * Cnn_Pabs_av_9_15, dPabs_0 * 1.2 * Cnn_Pabs_av_9_15, dPabs_0 * Cnn_Pabs_am_32_22 * Cnn_Pabs_av_9_15, dPabs_0 * Cnn_Pabs_av_9_15, dPabs_0 * 0.9 * Cnn_Pabs_av_9_15 },
                 { dPabs_0 * Cnn_Pabs_am_32_2 , dPabs_0 * 1.2 , dPabs_0 * Cnn_Pabs_am_32_22 , dPabs_0 , dPabs_0 * 0.9 },
+                { dPabs_0 * Cnn_Pabs_am_32_2 * Cnn_Pabs_av_9_15, dPabs_0 * 1.2 * Cnn_Pabs_av_9_15, dPabs_0 * Cnn_Pabs_am_32_22 * Cnn_Pabs_av_9_15, dPabs_0 * Cnn_Pabs_av_9_15, dPabs_0 * 0.9 * Cnn_Pabs_av_9_15 },
                 { dPabs_0 * Cnn_Pabs_am_32_2 * Cnn_Pabs_av_9_20  , dPabs_0 * 1.2 * Cnn_Pabs_av_9_20, dPabs_0 * Cnn_Pabs_am_32_22 * Cnn_Pabs_av_9_20, dPabs_0 * Cnn_Pabs_av_9_20, dPabs_0 * 0.9 * Cnn_Pabs_av_9_20 },
                 { dPabs_0 * Cnn_Pabs_am_32_2 * Cnn_Pabs_av_9_26, dPabs_0 * 1.2 * Cnn_Pabs_av_9_26, dPabs_0 * Cnn_Pabs_am_32_22 * Cnn_Pabs_av_9_26, dPabs_0 * Cnn_Pabs_av_9_26, dPabs_0 * 0.9 * Cnn_Pabs_av_9_26 }
             };
@@ -907,8 +905,7 @@ namespace T5_LORMEVEX_PAC_TS.interne.elementbase
                 {
                     for (int i = 0; i < _TableauGenereValTempAmont.Length; i++)
                     {
-                        // Declared Pabs values are in kW and are converted to W here. The computed
-                        // non-certified branch does not perform this conversion.
+                        // Declared Pabs values are in kW and are converted to W here.
                         _TableauPabs[j, i] *= 1000; // on passe en W
                     }
                 }
