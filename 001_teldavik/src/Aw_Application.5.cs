@@ -195,7 +195,7 @@ namespace teldavik
 
 				_show_hide_results_bar_button.IsChecked = _show_results_bar;
 
-				if (AW_transfer_class.simulation_is_playing())
+				if (AW_transfer_class.isSimulationRunning())
 				{
 					_btn_aw_pause.LargeImage = _aw_btn_pause_icon[0];
 					_btn_aw_play.LargeImage = _aw_btn_play_icon[1];
@@ -236,7 +236,7 @@ namespace teldavik
 					_btn_aw_redo.Image = _aw_btn_redo_icon[1];
 				}
 
-				int aw_mode = AW_transfer_class.aw_is_running();
+				int aw_mode = AW_transfer_class.GetSelectionMode();
 
 				if (aw_mode == 5)
 				{

@@ -245,8 +245,8 @@ namespace teldavik
                             {
                                 step1 = settings.ExportComplexity;
                                 settings.ExportComplexity = EnergyExportComplexity;
-                                step2 = settings.BuildingEnvelopeSelectType;
-                                settings.BuildingEnvelopeSelectType = EnergyBuildingEnvelope;
+                                step2 = settings.BuildingEnvelopeDeterminationMethod;
+                                settings.BuildingEnvelopeDeterminationMethod = EnergyBuildingEnvelope;
                                 step3 = settings.ViewId;
                                 settings.AnalysisType = EnergyAnalysisMode;
                                 settings.ViewId = Aw_Application._translator.Translate(doc);
@@ -261,7 +261,7 @@ namespace teldavik
                             if (settings != null)
                             {
                                 settings.ExportComplexity = step1;
-                                settings.BuildingEnvelopeSelectType = step2;
+                                settings.BuildingEnvelopeDeterminationMethod = step2;
                                 settings.ViewId = step3;
                             }
 

@@ -65,8 +65,8 @@ namespace teldavik
                     // Set EnergyDataSettings:
                     gbxml_complexity = eds.ExportComplexity;
                     eds.ExportComplexity = gbXMLExportComplexity.Complex;
-                    gbxml_envelop = eds.gbXMLBuildingEnvelope;
-                    eds.gbXMLBuildingEnvelope = gbXMLExportBuildingEnvelope.IdentifyInteriorElements;
+                    gbxml_envelop = eds.BuildingEnvelopeDeterminationMethod;
+                    eds.BuildingEnvelopeDeterminationMethod = gbXMLExportBuildingEnvelope.IdentifyExteriorElements;
                     elem_id_phase = eds.ProjectPhase;
                     eds.AnalysisType = AnalysisMode.RoomsOrSpaces;
                     eds.ProjectPhase = get_active_3d_view(RevitDocument);
@@ -97,7 +97,7 @@ namespace teldavik
                 {
                     // Restore EnergyDataSettings
                     eds.ExportComplexity = gbxml_complexity;
-                    eds.gbXMLBuildingEnvelope = gbxml_envelop;
+                    eds.BuildingEnvelopeDeterminationMethod = gbxml_envelop;
                     eds.ProjectPhase = elem_id_phase;
                 }
 
@@ -656,7 +656,7 @@ namespace teldavik
                                     nodeTag.push_value(StringLookup.Lookup("", 59091), nxt_idx_element.ToString());
 
                                     // Interior wall without a neighbouring space:
-                                    if (ear.SurfaceType == EnergyAnalysisSurfaceType.InteriorWall && !has_adjacent_space)
+                                    if (ear.SurfaceType == gbXMLSurfaceType.InteriorWall && !has_adjacent_space)
                                     {
                                         Parameter showWarnings = RevitDocument.ProjectInformation.get_Parameter(Aw_Application._guid_show_warnings_parameter);
                                         if (showWarnings == null || !showWarnings.HasValue || showWarnings.AsInteger() != 0)

@@ -735,7 +735,7 @@ namespace BRAROTO_UAT
                 // This inverts T_extr3 = T_extr2 − ε·(T_extr2 − T_in) to find the inlet
                 // temperature that brings the exhaust outlet to the limit. It is divided by ε,
                 // which the guard keeps above 0.
-                m_T_e_ech_min = m_T_extr3 + (pData.T_s_ech_rep_LIM - m_T_extr3) / m_Epsilon_h;
+                m_T_e_ech_min = m_T_AN + (pData.T_s_ech_rep_LIM - m_T_extr3) / m_Epsilon_h;
                 m_T_souff_ag = Math.Max(m_T_AN, m_T_e_ech_min);
                 m_Conso_ag = m_Qm_air_neuf * m_Ca * Math.Max(0, m_T_souff_ag - m_T_AN);
             }

@@ -89,6 +89,19 @@ namespace PluginsMultiService.Tests
         }
 
         [Fact]
+        public void Stockage_tampon_charge_le_jour()
+        {
+            XDocument s = Calculer(Projet("024_PAC_Heliothermique.xml").Donnee("Ind_Stockage", 1).Donnee("Vtot", 300).Donnee("Pcircu_PAC_ball", 60));
+            // Hour 12: the heat pump serves the 2800 Wh demand and charges the 300 L buffer on top.
+            XElement h = Pas(s, 1, 12, "Ch");
+            Assert.True(Val(h, "Q_fou") > 2800);
+            Assert.Equal(0, Val(h, "Qrest"));
+            // Primary circulator: its power times the summed load ratios; counted with the compressor.
+            Assert.Equal(60 * Val(h, "Taux_Charge"), Val(h, "Waux_Pro"), 6);
+            Assert.Equal(Val(h, "Q_cons") + Val(h, "Waux_Pro"), Val(h, "Cef_Electricite"), 6);
+        }
+
+        [Fact]
         public void Matrices_declarees_au_seul_point_pivot_completees_comme_par_defaut()
         {
             // Only the (32.5 °C; 7 °C) point declared (COP 3.2, Pabs 2 kW, certified): the other cells are
