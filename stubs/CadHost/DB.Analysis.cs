@@ -226,7 +226,7 @@ namespace Autodesk.Revit.DB.Analysis
         public gbXMLBuildingType BuildingType { get; set; } = gbXMLBuildingType.Office;
         public double SliverSpaceTolerance { get; set; } = 1.0;
         public bool IncludeThermalProperties { get; set; }
-        public static EnergyDataSettings GetFromDocument(Document document) => document.AllElements.OfType<EnergyDataSettings>().First();
+        public static EnergyDataSettings GetFromDocument(Document document) => document.AllElements.OfType<EnergyDataSettings>().FirstOrDefault();
     }
 
     public class EnergyAnalysisDetailModelOptions

@@ -4,7 +4,7 @@ using System;
 
 namespace RT2012.Extensions
 {
-    /// <summary>Air exchange of a supply outlet: Qmaj, the mass of moist air exchanged (kg/h).</summary>
+    /// <summary>Air exchange of a supply outlet: Qmaj, the mass flow of air exchanged (kg/s).</summary>
     public class Echange_Air : IEchange_Air
     {
         public double Qmaj { get; set; }
@@ -14,7 +14,7 @@ namespace RT2012.Extensions
     /// Extract outlet. The project gives the base flow (Qv, m3/h; Qv_ZN and Qv_CH, the flows of the
     /// variable-air-volume modes zone need / heating need, default Qv), the indoor state and the
     /// authorisations; Calcul_Debits_Volumiques resets the flows from the base flows (duct flow =
-    /// flow x (1 + leakage ratio)), Calcul_Massique_Specifique gives Qm = Qv x Rho / 3600 (kg/s).
+    /// flow x (1 + leakage ratio), in m3/s), Calcul_Massique_Specifique gives Qm = Qv x Rho (kg/s).
     /// </summary>
     public class Bouche_Reprise : IMoteur_Ventil_Specifique_Repris_DAV
     {
@@ -47,18 +47,20 @@ namespace RT2012.Extensions
         public double Qv_rep_ZN_cond { get; set; }
         public double Qv_rep_CH_cond { get; set; }
 
+        /// <summary>The plug-ins work in m3/s with extracted flows negative (out of the zone); the design flow Qv_rep_dep_occ is positive.</summary>
         public void Calcul_Debits_Volumiques()
         {
-            Qv_rep = Qv_Base;
-            Qv_rep_fuites = Qv_Base * Ratfuitevc;
-            Qv_rep_cond = Qv_Base + Qv_rep_fuites;
-            Qv_rep_ZN_cond = Qv_ZN_Base * (1 + Ratfuitevc);
-            Qv_rep_CH_cond = Qv_CH_Base * (1 + Ratfuitevc);
+            Qv_rep = -Qv_Base / 3600.0;
+            Qv_rep_fuites = Qv_rep * Ratfuitevc;
+            Qv_rep_cond = Qv_rep + Qv_rep_fuites;
+            Qv_rep_ZN_cond = -Qv_ZN_Base / 3600.0 * (1 + Ratfuitevc);
+            Qv_rep_CH_cond = -Qv_CH_Base / 3600.0 * (1 + Ratfuitevc);
+            Qv_rep_dep_occ = Qv_Base / 3600.0;
         }
 
         public void Calcul_Massique_Specifique()
         {
-            Qm = Qv_rep * Rho_Int / 3600.0;
+            Qm = Qv_rep * Rho_Int;
         }
     }
 
@@ -100,17 +102,19 @@ namespace RT2012.Extensions
 
         public void Calcul_Debits_Volumiques()
         {
-            Qv_souf = Qv_Base;
-            Qv_souf_fuites = Qv_Base * Ratfuitevc;
-            Qv_souf_cond = Qv_Base + Qv_souf_fuites;
-            Qv_souf_ZN_cond = Qv_ZN_Base * (1 + Ratfuitevc);
-            Qv_souf_CH_cond = Qv_CH_Base * (1 + Ratfuitevc);
+            Qv_souf = Qv_Base / 3600.0;
+            Qv_souf_fuites = Qv_souf * Ratfuitevc;
+            Qv_souf_cond = Qv_souf + Qv_souf_fuites;
+            Qv_souf_ZN_cond = Qv_ZN_Base / 3600.0 * (1 + Ratfuitevc);
+            Qv_souf_CH_cond = Qv_CH_Base / 3600.0 * (1 + Ratfuitevc);
+            Qv_souf_dep_occ = Qv_souf;
         }
 
         public void Calcul_Massique_Specifique()
         {
             double lRho = Rho_Souff > 0 ? Rho_Souff : 1.2;
-            Qm = Qv_souf * lRho / 3600.0;
+            Qm = Qv_souf * lRho;
+            Echange_Air.Qmaj = Qm;
         }
     }
 }

@@ -278,6 +278,8 @@ namespace RT2012
         /// <summary>Supply and extract outlets of each ventilation unit.</summary>
         private readonly Dictionary<Element, List<Bouche_Soufflage>> m_Soufflages = new Dictionary<Element, List<Bouche_Soufflage>>();
         private readonly Dictionary<Element, List<Bouche_Reprise>> m_Reprises = new Dictionary<Element, List<Bouche_Reprise>>();
+        /// <summary>Hourly loads (Qsys_ch, Qsys_fr) of the zone each ventilation unit serves.</summary>
+        private readonly Dictionary<Element, List<XElement>> m_Charges_Ventilation = new Dictionary<Element, List<XElement>>();
 
         private void Lier_Ventilation(XElement v)
         {
@@ -313,6 +315,7 @@ namespace RT2012
             }
             Acces.EcrireSiPresent(e.Moteur, "B2nd", RT_Data_Projet.Reel(v, "B2nd", 0));
             Acces.EcrireSiPresent(e.Moteur, "Ivent", Enumerable.Repeat(RT_Data_Projet.Entier(v, "Ivent", 1), m_Projet.Duree).ToArray());
+            m_Charges_Ventilation[e] = v.Elements("Heure").ToList();
         }
 
         private List<Element> Lier_Source(XElement s)
@@ -493,7 +496,7 @@ namespace RT2012
             m_Projet = aProjet;
             m_Pas = 0;
             m_Climat = RT_Data_Projet.Ligne(aProjet.Climat, 0);
-            m_Soufflages.Clear(); m_Reprises.Clear();
+            m_Soufflages.Clear(); m_Reprises.Clear(); m_Charges_Ventilation.Clear();
             if (aProjet.Donnees.Count == 0)
                 throw new Exception("Le projet " + aProjet.Nom + " ne contient aucune donnée d'extension (<Extensions> vide).");
             m_Elements = aProjet.Donnees.Select(Lier).ToList();
@@ -521,13 +524,28 @@ namespace RT2012
 
                 foreach (Element v in m_Elements.Where(x => x.Genre == Genre.Ventilation))
                 {
+                    // The outlets' flows of the hour (before the unit's own part II), and the zone's loads of the
+                    // hour on the supply outlets, shared in proportion to their flows.
                     List<Bouche_Soufflage> lBouches;
+                    List<Bouche_Reprise> lReprises;
+                    List<XElement> lCharges;
+                    XElement lCharge = m_Charges_Ventilation.TryGetValue(v, out lCharges) && lCharges.Count > 0 ? RT_Data_Projet.Ligne(lCharges, m_Pas) : null;
+                    if (m_Reprises.TryGetValue(v, out lReprises))
+                        foreach (Bouche_Reprise r in lReprises) { r.Calcul_Debits_Volumiques(); r.Calcul_Massique_Specifique(); }
                     if (m_Soufflages.TryGetValue(v, out lBouches))
-                        foreach (Bouche_Soufflage s in lBouches) { s.Qsys_ch = 0; s.Qsys_fr = 0; s.Echange_Air.Qmaj = 0; }
+                    {
+                        double lTotal = lBouches.Sum(s => s.Qv_Base);
+                        foreach (Bouche_Soufflage s in lBouches)
+                        {
+                            double lPart = lTotal > 0 ? s.Qv_Base / lTotal : 1.0 / lBouches.Count;
+                            s.Calcul_Debits_Volumiques(); s.Calcul_Massique_Specifique();
+                            s.Qsys_ch = lPart * RT_Data_Projet.Reel(lCharge, "Qsys_ch", 0);
+                            s.Qsys_fr = lPart * RT_Data_Projet.Reel(lCharge, "Qsys_fr", 0);
+                        }
+                    }
                     Cycle(v, "Init", null); Cycle(v, "Run", null); Cycle(v, "Calcul_Debits_PartieII", null);
                     XElement l = new XElement("Pas", new XAttribute("t", m_Pas));
                     Ajouter_Sorties(l, v.Moteur, s_Sorties_Vent);
-                    List<Bouche_Reprise> lReprises;
                     if (m_Soufflages.TryGetValue(v, out lBouches))
                         foreach (Bouche_Soufflage s in lBouches) { XElement b = new XElement("Soufflage"); Ajouter_Sorties(b, s, s_Sorties_Soufflage); l.Add(b); }
                     if (m_Reprises.TryGetValue(v, out lReprises))

@@ -21,7 +21,10 @@
 //   <Ventilation Unite="2" B2nd="0" Ivent="1">       ventilation unit (data Index 2) and its outlets
 //     <Reprise Qv="120" Temp_Int="20" W_Int="0.007" Rho_Int="1.2" Ratfuitevc="0" Aut_Ch_Int="1" Aut_Fr_Int="0" Groupe="1"/>
 //     <Soufflage Qv="120" Temp_Int="20" W_Int="0.007" Rho_Souff="1.2" Ratfuitevc="0" Groupe="1"/>
-//   </Ventilation>                                   flows m3/h; Qv_ZN / Qv_CH (variable air volume, zone need /
+//     <Heure Qsys_ch="800" Qsys_fr="0"/>             heating / cooling (negative) load of the zone, W, per step (cyclic),
+//   </Ventilation>                                   shared by the supply outlets in proportion to their flows;
+//                                                    flows m3/h (the outlets hold them in m3/s, extraction negative);
+//                                                    Qv_ZN / Qv_CH (variable air volume, zone need /
 //                                                    heating need) default to Qv; Ivent 1 = ventilated every step
 //   <Source_Amont Source="3" Ventilation="2" Generateurs="1 4" Theta_ET="15" B2nd="0"/>
 //                                                    upstream source (data Index 3) linked to the extraction unit

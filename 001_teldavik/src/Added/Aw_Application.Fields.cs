@@ -120,13 +120,22 @@ namespace teldavik
         public static Autodesk.Windows.RibbonToggleButton _solar_imagery_button;
         public static Autodesk.Windows.RibbonToggleButton _shadows_button;
         public static List<Autodesk.Windows.RibbonToggleButton> _btn_aw_selection_list;
-        public static List<BitmapImage> _aw_btn_selection_icons_list;
-        public static BitmapImage[] _aw_btn_play_icon;
-        public static BitmapImage[] _aw_btn_pause_icon;
-        public static BitmapImage[] _aw_btn_undo_icon;
-        public static BitmapImage[] _aw_btn_redo_icon;
-        public static BitmapImage _aw_icon;
-        public static BitmapImage _aw_off_icon;
+        // The ribbon images are kept in a nested holder so that the application class itself loads where the
+        // image library is missing (the holder is loaded only when an image is used).
+        public static List<BitmapImage> _aw_btn_selection_icons_list { get => RibbonImages.selection; set => RibbonImages.selection = value; }
+        public static BitmapImage[] _aw_btn_play_icon { get => RibbonImages.play; set => RibbonImages.play = value; }
+        public static BitmapImage[] _aw_btn_pause_icon { get => RibbonImages.pause; set => RibbonImages.pause = value; }
+        public static BitmapImage[] _aw_btn_undo_icon { get => RibbonImages.undo; set => RibbonImages.undo = value; }
+        public static BitmapImage[] _aw_btn_redo_icon { get => RibbonImages.redo; set => RibbonImages.redo = value; }
+        public static BitmapImage _aw_icon { get => RibbonImages.on; set => RibbonImages.on = value; }
+        public static BitmapImage _aw_off_icon { get => RibbonImages.off; set => RibbonImages.off = value; }
+
+        private static class RibbonImages
+        {
+            public static List<BitmapImage> selection;
+            public static BitmapImage[] play, pause, undo, redo;
+            public static BitmapImage on, off;
+        }
         public static Autodesk.Revit.UI.TextBox _section_box_step;
         public static System.Drawing.Icon _icon;
 

@@ -1,0 +1,70 @@
+using System;
+using System.Xml.Linq;
+using Xunit;
+
+namespace PluginsAirAndStorage.Tests
+{
+    /// <summary>032 rooftop air-handling unit (Init, Run, Calcul_Debits_PartieII) through the engine stand-in.</summary>
+    public class UniteToitureTests
+    {
+        const string Balise = "BRAROTO_UAT";
+
+        [Fact]
+        public void Une_heure_froide_chauffe_par_la_batterie_avec_antigel_de_l_echangeur()
+        {
+            XElement s = Moteur.Executer(Moteur.Projet("UAT"));
+
+            // 0 h, -12 °C, 8000 W heating load, nominal flows 1 m3/s supplied (1.2 kg/s), 0.833 m3/s extracted;
+            // fresh air at its minimum (zone flow 0.5 m3/s) below T_ENC.
+            // Extract after its fan: 20 + 0.8 x 900 / 1006 = 20.7157 °C; through the exchanger (eps 0.6) the exhaust
+            // would be 20.7157 - 0.6 x 32.7157 = 1.086 °C < 2 °C: fresh air is preheated by (2 - 1.086) / 0.6 = 1.523 K,
+            // the exhaust is held at 2 °C. Second pass (supply density 351.6 / 288.272 = 1.21968):
+            // preheat = 0.60984 kg/s x 1006 x 1.52287 = 934.3 W.
+            XElement h = s.Pas("Ventilation", 0);
+            Assert.Equal(2.0, h.Val("T_Extrait"), 6);
+            Assert.Equal(934.29, h.Val("Q_Chaud_Antigel"), 1);
+            Assert.Equal(h.Val("Q_Chaud_Antigel"), h.Val("Q_Chaud"));
+            // Rejected air = extract + supply - fresh air = -1 + 1.21968 - 0.60984 kg/s.
+            Assert.Equal(-0.39016, h.Val("Qm_Air_Extrait"), 5);
+            // Fans 900 + 1200 W at nominal flow, exchanger 50 W.
+            Assert.Equal(2150, h.Val("C_Vent"), 9);
+            // Coil: supply needed at the outlet 20 + (8000 + P_ZN) / (1015.15 x 1.21968) = 21.7336 °C from 15.2595 °C.
+            Assert.Equal(8015.9, h.Element("Soufflage").Val("Qsys_ch"), 0);
+        }
+
+        [Fact]
+        public void Antigel_economiseur_et_volets_selon_les_donnees()
+        {
+            XElement s = Moteur.Executer(Moteur.Projet("UAT"));
+            // 22 h, -4 °C: the exhaust 20.7157 - 0.6 x 24.7157 = 5.886 °C stays above 2 °C: no preheat.
+            Assert.Equal(0, s.Pas("Ventilation", 22).Val("Q_Chaud_Antigel"));
+            Assert.Equal(5.8863, s.Pas("Ventilation", 22).Val("T_Extrait"), 4);
+
+            // 15 h, 15 °C = T_ENF, below the 20 °C indoor: standard regulation keeps the minimum fresh air,
+            // optimised regulation takes all fresh air (nothing recycled, rejected = extract).
+            // Rejected = extract + supply - fresh air = -1 + rho (1 - 0.5) with the standard minimum.
+            XElement n = s.Pas("Ventilation", 15);
+            Assert.Equal(-1 + 0.5 * n.Element("Soufflage").Val("Rho_Souff"), n.Val("Qm_Air_Extrait"), 9);
+            XElement o = Moteur.Executer(Moteur.Projet("UAT").Donnee(Balise, "Type_regul_AN", 1));
+            Assert.Equal(-1, o.Pas("Ventilation", 15).Val("Qm_Air_Extrait"), 9);
+
+            // Two dampers: no exchanger, no rejected air.
+            XElement d = Moteur.Executer(Moteur.Projet("UAT").Donnee(Balise, "Id_Type_UT_DF", 0));
+            Assert.Equal(-99, d.Pas("Ventilation", 0).Val("T_Extrait"));
+            Assert.Equal(0, d.Pas("Ventilation", 0).Val("Qm_Air_Extrait"));
+        }
+
+        [Fact]
+        public void Rafraichissement_nocturne_incoherent_ou_bouches_de_deux_groupes_refuses()
+        {
+            XDocument p = Moteur.Projet("UAT").Donnee(Balise, "Is_Raf_noc", 1).Donnee(Balise, "Param_Rafnoc_Ete", "12 6 26 22 2 12");
+            Exception e = Assert.ThrowsAny<Exception>(() => Moteur.Executer(p));
+            Assert.Contains("début de période de rafraichissement nocturne", e.Message);
+
+            p = Moteur.Projet("UAT");
+            p.Root.Element("Ventilation").Element("Soufflage").SetAttributeValue("Groupe", 2);
+            e = Assert.ThrowsAny<Exception>(() => Moteur.Executer(p));
+            Assert.Contains("qu’un groupe", e.Message);
+        }
+    }
+}
