@@ -48,6 +48,21 @@ namespace PluginsAirAndStorage.Tests
             XElement o = Moteur.Executer(Moteur.Projet("UAT").Donnee(Balise, "Type_regul_AN", 1));
             Assert.Equal(-1, o.Pas("Ventilation", 15).Val("Qm_Air_Extrait"), 9);
 
+            // Night cooling all year on a mild night (+20 K, 12 °C at 23 h): the exchanger is bypassed (exhaust =
+            // extract after its fan, 20.7157 °C) and the supply is all fresh air (rejected = extract).
+            XDocument p = Moteur.Projet("UAT").Donnee(Balise, "Is_Raf_noc", 2);
+            p.Donnee(Balise, "Param_Rafnoc_Ete", "22 6 19 18 2 5").Donnee(Balise, "Param_Rafnoc_MiSaison", "22 6 19 18 2 5");
+            foreach (XElement c in p.Root.Element("Climat").Elements()) c.SetAttributeValue("Text", (double)c.Attribute("Text") + 20);
+            XElement r = Moteur.Executer(p).Pas("Ventilation", 23);
+            Assert.Equal(20.7157, r.Val("T_Extrait"), 4);
+            Assert.Equal(-1, r.Val("Qm_Air_Extrait"), 9);
+
+            // Two extract outlets at 20 °C: the extract is at 20 °C (mean, not sum), 2 kg/s after its fan
+            // 20 + 0.8 x 900 / (1006 x 2) = 20.3579 °C, exhaust 20.3579 - 0.6 x 24.3579 = 5.7431 °C at 22 h.
+            p = Moteur.Projet("UAT");
+            p.Root.Element("Ventilation").Element("Reprise").AddAfterSelf(new XElement(p.Root.Element("Ventilation").Element("Reprise")));
+            Assert.Equal(5.7431, Moteur.Executer(p).Pas("Ventilation", 22).Val("T_Extrait"), 4);
+
             // Two dampers: no exchanger, no rejected air.
             XElement d = Moteur.Executer(Moteur.Projet("UAT").Donnee(Balise, "Id_Type_UT_DF", 0));
             Assert.Equal(-99, d.Pas("Ventilation", 0).Val("T_Extrait"));

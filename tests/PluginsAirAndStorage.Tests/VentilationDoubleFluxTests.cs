@@ -36,7 +36,7 @@ namespace PluginsAirAndStorage.Tests
         }
 
         [Fact]
-        public void L_efficacite_du_mode_chauffage_suit_son_certificat()
+        public void Efficacite_et_fuites_suivent_certificat_et_classe_d_etancheite()
         {
             // T_extrait at 0 h = 4 + (1 - eps) x 16.3976 for: declared min(0.8 x 0.75, 0.5) = 0.5; justified 0.9 x 0.75;
             // default: certified unit eps 0.8 x (1 - 0.4 ln(240 / 120)) = 0.57819.
@@ -45,6 +45,14 @@ namespace PluginsAirAndStorage.Tests
             {
                 XElement s = Moteur.Executer(Moteur.Projet("VMC_DoubleFlux").Donnee(Balise, "Certificat_Efficacite_Echangeur_Ch", c));
                 Assert.Equal(4 + (1 - lEps[c]) * 16.39761, s.Pas("Ventilation", 0).Val("T_Extrait"), 4);
+            }
+            // Recycling duct leakage by class A, B, C, default: K = 27, 9, 3, 67.5 (x 1e-6); in the cooling hour by
+            // recycling the supply is 120 + 200 recycled + 3600 x 0.02 x 200 x 80^0.667 x K m3/h.
+            double[] lK = { 27e-6, 9e-6, 3e-6, 67.5e-6 };
+            for (int c = 0; c < 4; c++)
+            {
+                XElement s = Moteur.Executer(Moteur.Projet("VMC_DoubleFlux").Donnee(Balise, "Classe_Etancheite_Recyclage", c));
+                Assert.Equal((320 + 3600 * 0.02 * 200 * Math.Pow(80, 0.667) * lK[c]) / 3600, s.Pas("Ventilation", 14).Element("Soufflage").Val("Qv_souf"), 9);
             }
             // Recycled air taken on the extraction side is removed from the extract flow (cooling hour).
             XElement r = Moteur.Executer(Moteur.Projet("VMC_DoubleFlux").Donnee(Balise, "Qrecycle_FR_ext", 36));
