@@ -30,13 +30,13 @@ public partial class Aw_Application : IExternalApplication {
 		Category curentCategory2 = Category.GetCategory(document, BuiltInCategory.OST_MEPSpaces);
 
 		// NOTE;PERFORM: set the boundary category when none is set
-		if (energyDataSetting.GetSpatialElementBoundaryLevelCategory() == ElementId.InvalidElementId) {
+		if (energyDataSetting.ExportCategory == ElementId.InvalidElementId) {
 			// NOTE: modify EnergySetting
 			using (Transaction transaction = new Transaction(document)) {
 				if (transaction.Start("") == TransactionStatus.Started) {
 					try {
 						// NOTE: update settings
-						energyDataSetting.SetSpatialElementBoundaryLevelCategory(curentCategory.Id);
+						energyDataSetting.ExportCategory = curentCategory.Id;
 						transaction.Commit();
 					}
 					catch (Exception e) {
@@ -47,7 +47,7 @@ public partial class Aw_Application : IExternalApplication {
 			}
 		}
 
-		ElementId boundaryCategoryId = energyDataSetting.GetSpatialElementBoundaryLevelCategory();
+		ElementId boundaryCategoryId = energyDataSetting.ExportCategory;
 
 		if (boundaryCategoryId == curentCategory.Id) {
 			var rooms = new FilteredElementCollector(document)

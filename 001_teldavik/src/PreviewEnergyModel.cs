@@ -237,7 +237,7 @@ namespace teldavik
                         // compute the energy model of the current document
                         gbXMLExportComplexity step1 = 0;
                         gbXMLExportBuildingEnvelope step2 = 0;
-                        ElementId step3 = ElementId.InvalidElementId;
+                        bool step3 = false;
                         EnergyDataSettings settings = EnergyDataSettings.GetFromDocument(doc);
                         try
                         {
@@ -247,9 +247,9 @@ namespace teldavik
                                 settings.ExportComplexity = EnergyExportComplexity;
                                 step2 = settings.BuildingEnvelopeDeterminationMethod;
                                 settings.BuildingEnvelopeDeterminationMethod = EnergyBuildingEnvelope;
-                                step3 = settings.ViewId;
+                                step3 = settings.UseCurrentViewOnly;
                                 settings.AnalysisType = EnergyAnalysisMode;
-                                settings.ViewId = Aw_Application._translator.Translate(doc);
+                                settings.UseCurrentViewOnly = Aw_Application._translator.Translate(doc) == doc.ActiveView.Id;
                             }
 
                             EnergyAnalysisDetailModelOptions opt = new EnergyAnalysisDetailModelOptions(); //just use default for other parameters
@@ -262,7 +262,7 @@ namespace teldavik
                             {
                                 settings.ExportComplexity = step1;
                                 settings.BuildingEnvelopeDeterminationMethod = step2;
-                                settings.ViewId = step3;
+                                settings.UseCurrentViewOnly = step3;
                             }
 
                             if (t.Commit() != TransactionStatus.Committed || model is null)
@@ -653,7 +653,7 @@ namespace teldavik
                 }
 
                 /***********get the open document windows and arrange them************/
-                MFCMDIChildFrameControl[] acts = Autodesk.Windows.ComponentManager.DockablePaneProviderManager.GetActivities();
+                MFCMDIChildFrameControl[] acts = WindowsHandleMethods.GetMDIChildFrameControls(WindowsHandleMethods.GetRevitMainWindow());
                 List<LayoutDocument> active_v = new List<LayoutDocument>();
                 LayoutDocument target = new LayoutDocument();
                 foreach (MFCMDIChildFrameControl act in acts)
@@ -686,7 +686,7 @@ namespace teldavik
                     return Result.Succeeded;
                 }
 
-                DockingManager dm = Autodesk.Windows.ComponentManager.DockablePaneProviderManager.GetDockingManager(acts.FirstOrDefault(c => object.Equals(c.DataContext, target))) as DockingManager;
+                DockingManager dm = Function.getParentx(acts.FirstOrDefault(c => object.Equals(c.DataContext, target))) as DockingManager;
                 LayoutDocumentPaneGroup ldoc_pg = GetLayoutDocumentPaneGroup(dm.Layout);
                 ldoc_pg.Children.Clear();
                 LayoutDocumentPane ldoc_p = new LayoutDocumentPane(target);

@@ -420,6 +420,9 @@ namespace RT2012
             if (!aTheta_Amont_Source.TryGetValue(b.Gen, out lAmont))
                 lAmont = RT_Data_Projet.Reel(h, "Theta_amont", RT_Data_Projet.Reel(b.Def, "Theta_amont", Valeur_Climat(RT_Types_SortiesClimat.Text)));
             Acces.EcrireSiPresent(g, "Theta_amont", lAmont);
+            // A double-service generator shows the engine its inner heating and hot-water generators: their upstream temperature too.
+            IMoteur_Generateur_Thermodynamique_Double_service lDs = g as IMoteur_Generateur_Thermodynamique_Double_service;
+            if (lDs != null) { lDs.Generateur_Thermo_Chauffage.Theta_amont = lAmont; lDs.Generateur_Thermo_ECS.Theta_amont = lAmont; }
             if (b.Service == "Ecs") Acces.EcrireSiPresent(g, "IdEcs_Seul", RT_Data_Projet.Entier(b.Def, "IdEcs_Seul", 1));
             // Solar loop: irradiance on the collector plane this hour (W/m2).
             if (g is Extensions.Boucle_Solaire.IMoteur_Boucle_Solaire) Acces.EcrireSiPresent(g, "Isr_star", RT_Data_Projet.Reel(m_Climat, "Isr", 0));

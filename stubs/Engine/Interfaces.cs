@@ -33,7 +33,8 @@ namespace RT2012.Extensions
 
     public interface IData_Service_ECS { }
 
-    public interface IData_Service_Chauffage { }
+    /// <summary>Heating service of a generator's data (a data class listing it answers the generator members anew, e.g. Id_Fou_Gen).</summary>
+    public interface IData_Service_Chauffage : ICOMETH_Data_Generateur { }
 
     public interface ICOMETH_Data_Source_Amont
     {
