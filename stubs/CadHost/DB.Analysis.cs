@@ -226,6 +226,7 @@ namespace Autodesk.Revit.DB.Analysis
         public gbXMLBuildingType BuildingType { get; set; } = gbXMLBuildingType.Office;
         public double SliverSpaceTolerance { get; set; } = 1.0;
         public bool IncludeThermalProperties { get; set; }
+        public bool UseCurrentViewOnly { get; set; }
         public static EnergyDataSettings GetFromDocument(Document document) => document.AllElements.OfType<EnergyDataSettings>().FirstOrDefault();
     }
 
