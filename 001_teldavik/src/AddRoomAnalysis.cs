@@ -47,7 +47,7 @@ namespace teldavik
 			}
 
 			bool is3DMapping = roomAnalysisConfigForm.get3DMapping();
-			Transaction transaction = new Transaction(document, "");
+			Transaction transaction = new Transaction(document, "Room analysis");
 			transaction.Start();
 			try
 			{

@@ -176,11 +176,16 @@ namespace teldavik
                 _icon = Icon.FromHandle(icon.GetHicon());
             }
 
-            this.InstallKeyboardHook();
+            try { this.InstallKeyboardHook(); } catch (DllNotFoundException) { } catch (EntryPointNotFoundException) { } // a system without the Win32 hook API: no hook
 
             this.InitializePlugin(application, ref result);
 
             this.CreateRibbonPanel(application, ref result);
+
+            _aw_bar_guid = new DockablePaneId(new System.Guid("3c7adc25-56d9-4bcc-b14f-bcf3d72f2084"));
+            _aw_main_window_guid = new DockablePaneId(new System.Guid("897dbe4e-759f-4680-b357-68a110abe5ae"));
+            AWBar.Create(application);
+            AWMainWindow.Create(application);
 
             return result;
         }
@@ -188,7 +193,7 @@ namespace teldavik
         public Result OnShutdown(UIControlledApplication application)
         {
             Result result = Result.Succeeded;
-            this.StopMouseHook();
+            try { this.StopMouseHook(); } catch (DllNotFoundException) { } catch (EntryPointNotFoundException) { } // a system without the Win32 hook API: no hook was set
             return result;
         }
 
@@ -210,6 +215,7 @@ namespace teldavik
             }
             this.UpdateRoomParameters(args.Document);
             this.CreateSharedParameters(args.Document);
+            add_buttons_showing_results_from_aw_existing_folder();
         }
 
         public void application_DocumentCreated(object sender, DocumentCreatedEventArgs args)

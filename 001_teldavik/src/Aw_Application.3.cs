@@ -121,7 +121,7 @@ public partial class Aw_Application : Autodesk.Revit.UI.IExternalApplication
         {
             AW_transfer_class = new AWLinkClass();
 
-            IntPtr app_window_handle = System.Diagnostics.Process.GetCurrentProcess().MainWindowHandle;
+            IntPtr app_window_handle = AWMainWindow.GetWindowHandle(System.Diagnostics.Process.GetCurrentProcess().MainWindowHandle);
 
             update_ribbon_delegate = new UpdateRibbonLayoutDelegate(UpdateRibbonLayout);
             _update_event_delegate = new UpdateEventDelegate(UpdateEvent);

@@ -80,6 +80,7 @@ namespace teldavik
 
                 _model_path = "";
                 _open_model_available = false;
+                AnalysisResultData.CleanResultsData(args.Document);
 
                 _btn_aw_selection_list[0].IsEnabled = true;
                 _btn_aw_selection_list[1].IsEnabled = false;
@@ -131,6 +132,7 @@ namespace teldavik
                         aw_data.LogMessage("application_DocumentSaving.encodeData", ex.ToString());
                     }
                 }
+                AnalysisResultData.SaveResults(args.Document, args.Document.PathName);
             }
 
             aw_data.LogMessage(args.Document, args.Document.PathName);
@@ -177,6 +179,7 @@ namespace teldavik
                         aw_data.LogMessage("application_DocumentSavingAs.encodeData", ex.ToString());
                     }
                 }
+                AnalysisResultData.SaveResults(args.Document, args.PathName);
             }
 
             aw_data.LogMessage(args.Document, args.PathName);

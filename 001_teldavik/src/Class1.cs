@@ -6,7 +6,7 @@ using Autodesk.Revit.DB.Architecture;
 using Autodesk.Revit.DB.Mechanical;
 using Autodesk.Revit.UI;
 using Autodesk.Revit.UI.Selection;
-using System.Windows;
+using System.Windows.Forms;
 
 namespace teldavik
 {

@@ -280,6 +280,7 @@ namespace teldavik
                     }
                 }
 
+                Aw_Application.CreateAnalyticalSurfaceSharedParameters(doc);
                 ElementId _guid_analytical_surface_room_parameter = ElementId.InvalidElementId;
                 ElementId _guid_analytical_surface_adjacent_room_parameter = ElementId.InvalidElementId;
                 ElementId _guid_analytical_surface_reference_level_parameter = ElementId.InvalidElementId;
@@ -652,6 +653,21 @@ namespace teldavik
                     uidoc.ActiveView = v3D;
                 }
 
+                return ArrangeDocumentWindows(scheudle_name, scheudle_name2);
+            }
+            catch (Exception e)
+            {
+                message = e.ToString();
+                Debug.Print("Failed. " + e.Message);
+                return Result.Failed;
+            }
+        }
+
+        // The host's docking windows (WPF) are reached in a method of their own, so that the model work above
+        // runs on a host without WPF; there the call fails into Execute's catch.
+        private Result ArrangeDocumentWindows(string scheudle_name, string scheudle_name2)
+        {
+            {
                 /***********get the open document windows and arrange them************/
                 MFCMDIChildFrameControl[] acts = WindowsHandleMethods.GetMDIChildFrameControls(WindowsHandleMethods.GetRevitMainWindow());
                 List<LayoutDocument> active_v = new List<LayoutDocument>();
@@ -727,12 +743,6 @@ namespace teldavik
                 ldoc_pg.Children.Add(ldoc_pg_h);
 
                 return Result.Succeeded;
-            }
-            catch (Exception e)
-            {
-                message = e.ToString();
-                Debug.Print("Failed. " + e.Message);
-                return Result.Failed;
             }
         }
     }

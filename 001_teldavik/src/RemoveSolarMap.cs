@@ -12,7 +12,7 @@ namespace teldavik
 		{
 			Result restit_l1_0 = default(Result);
 			Document doc_l1 = commandData.Application.ActiveUIDocument.Document;
-			Transaction trans_l1 = new Transaction(doc_l1, "");
+			Transaction trans_l1 = new Transaction(doc_l1, "Remove solar map");
 			trans_l1.Start();
 			try
 			{

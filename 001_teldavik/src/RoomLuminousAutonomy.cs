@@ -39,7 +39,7 @@ namespace teldavik
 
 				tempPath_l1 = parentFolder_l1 + System.IO.Path.DirectorySeparatorChar + "tmp";
 
-				trans_l1 = new Transaction(doc_l1, "");
+				trans_l1 = new Transaction(doc_l1, "Room luminous autonomy");
 				trans_l1.Start();
 			}
 			catch (Exception ex)

@@ -58,6 +58,8 @@ namespace teldavik
 
                         foreach (NodeParamUpdate p in Temporary_State)
                         {
+                            AWBar.UpdateParameters(p);
+
                             if (p._node_name == "Aw_Path()")
                             {
                                 if (p._parameter_name == "_name")

@@ -132,7 +132,7 @@ namespace teldavik {
                     Aw_Application._guid_texture_material_parameter);
                 if (param != null) {
                     if (!param.IsReadOnly) {
-                        material_category_name = param.AsString();
+                        material_category_name = param.AsString() ?? material_category_name;
                     }
                 }
                 param = Aw_Application.getMaterialParameter(revitMaterial,

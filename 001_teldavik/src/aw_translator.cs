@@ -114,7 +114,7 @@ namespace teldavik
         //这个函数是用于配置能源的材料的
         public void open_material_config(Autodesk.Revit.DB.Document document)
         {
-            Transaction transaction = new Transaction(document, "");
+            Transaction transaction = new Transaction(document, Properties.Resources.material_config_title);
             transaction.Start();
 
             try

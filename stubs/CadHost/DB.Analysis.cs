@@ -331,6 +331,12 @@ namespace Autodesk.Revit.DB.Analysis
                     Name = se.Name, SpaceName = se.Name, CADObjectUniqueId = se.UniqueId, SpatialElementId = se.Id,
                     Area = se.Area, AnalyticalVolume = solid.Volume, OwnerViewId = ElementId.InvalidElementId
                 });
+                // The space's own parameters the host schedules (ids as the host numbers them): its room's number and
+                // name, the room across (none for a room space) and its level.
+                space.BuiltIn((BuiltInParameter)(-1114825), StorageType.String).Set(se.Number ?? string.Empty);
+                space.BuiltIn((BuiltInParameter)(-1114820), StorageType.String).Set(se.Name);
+                space.BuiltIn((BuiltInParameter)(-1114821), StorageType.String).Set(string.Empty);
+                space.BuiltIn((BuiltInParameter)(-1114817), StorageType.String).Set((document.GetElement(se.LevelId) as Level)?.Name ?? string.Empty);
                 spaces.Add((space, solid.GetBoundingBox()));
             }
 
@@ -401,6 +407,10 @@ namespace Autodesk.Revit.DB.Analysis
                         Tilt = Math.Acos(Math.Max(-1, Math.Min(1, -a.face.FaceNormal.Z))),
                         Azimuth = Math.Atan2(-a.face.FaceNormal.X, -a.face.FaceNormal.Y)
                     });
+                    // The surface's own scheduled sizes: area, volume (none for a surface) and perimeter.
+                    surface.BuiltIn((BuiltInParameter)(-1114246), StorageType.Double).Set(new PlanarFace(a.poly).Area);
+                    surface.BuiltIn((BuiltInParameter)(-1114400), StorageType.Double).Set(0.0);
+                    surface.BuiltIn((BuiltInParameter)(-1114247), StorageType.Double).Set(a.poly.Select((p, k) => p.DistanceTo(a.poly[(k + 1) % a.poly.Count])).Sum());
                     var grown = new BoundingBoxXYZ { Min = bb.Min - new XYZ(1, 1, 1), Max = bb.Max + new XYZ(1, 1, 1) };
                     foreach (var insert in inserts.Where(f => f.HostId == host.Id && f.Location is LocationPoint lp && grown.Contains(lp.Point)).ToList())
                     {

@@ -54,7 +54,12 @@ namespace CadHost
             Category Cat(BuiltInCategory c) => doc.Settings.Categories.get_Item(c);
             T Ref<T>(string key) where T : Element
                 => a.TryGetValue(key, out var k) ? (ids.TryGetValue(k, out var e) ? e as T : throw new InvalidDataException("unknown id " + k)) : null;
-            void Keep(Element e) { if (a.TryGetValue("id", out var k)) ids[k] = e; }
+            void Keep(Element e)
+            {
+                if (a.TryGetValue("id", out var k)) ids[k] = e;
+                // Model elements are made in the project's phase, as the host's are.
+                if (e.CreatedPhaseId == ElementId.InvalidElementId && e.Category?.CategoryType == CategoryType.Model) e.CreatedPhaseId = doc.Phases.get_Item(0).Id;
+            }
             string Name(string fallback) => a.TryGetValue("name", out var n) ? n : fallback;
 
             switch (kind)
@@ -200,6 +205,9 @@ namespace CadHost
                     if (host is Wall hw) fi.FacingOrientation = hw.Orientation;
                     var w = Num(a, "width", 1) * M / 2; var h = Num(a, "height", 1.2) * M;
                     fi.Box = new BoundingBoxXYZ { Min = at - new XYZ(w, w, 0), Max = at + new XYZ(w, w, h) };
+                    // The instance's own shape: the box of the opening.
+                    XYZ b0 = fi.Box.Min, b1 = new XYZ(fi.Box.Max.X, b0.Y, b0.Z), b2 = new XYZ(fi.Box.Max.X, fi.Box.Max.Y, b0.Z), b3 = new XYZ(b0.X, fi.Box.Max.Y, b0.Z);
+                    fi.Shape.Add(GeometryCreationUtilities.CreateExtrusionGeometry(new[] { CurveLoop.Create(new List<Curve> { Line.CreateBound(b0, b1), Line.CreateBound(b1, b2), Line.CreateBound(b2, b3), Line.CreateBound(b3, b0) }) }, XYZ.BasisZ, h));
                     doc.AddElement(fi);
                     // The rooms on either side of the opening.
                     var rooms = doc.AllElements.OfType<Room>().Where(r => r.Box != null).ToList();

@@ -244,6 +244,7 @@ namespace Autodesk.Revit.UI
                 var item = Make(d);
                 Items.Add(item);
                 made.Add(item);
+                if (row.Items.Count > 0) row.Items.Add(new Autodesk.Windows.RibbonRowBreak());
                 row.Items.Add(item.Win);
             }
             Target.Add(row);

@@ -19,11 +19,12 @@ namespace Autodesk.Windows
 
         private object _largeImage, _orientation;
 
-        public string Id { get => (string)GetValue(IdProperty); set => SetValue(IdProperty, value); }
+        // (Mono's dependency properties refuse a null value: null clears the property instead.)
+        public string Id { get => (string)GetValue(IdProperty); set { if (value == null) ClearValue(IdProperty); else SetValue(IdProperty, value); } }
         public string Name { get; set; }
         public string Text { get; set; }
         public object ToolTip { get; set; }
-        public ImageSource Image { get => (ImageSource)GetValue(ImageProperty); set => SetValue(ImageProperty, value); }
+        public ImageSource Image { get => (ImageSource)GetValue(ImageProperty); set { if (value == null) ClearValue(ImageProperty); else SetValue(ImageProperty, value); } }
         public ImageSource LargeImage { get => (ImageSource)_largeImage; set => _largeImage = value; }
         public Orientation Orientation { get => _orientation == null ? default(Orientation) : (Orientation)_orientation; set => _orientation = value; }
         public RibbonItemSize Size { get; set; } = RibbonItemSize.Standard;
@@ -44,6 +45,9 @@ namespace Autodesk.Windows
     public class RibbonItemCollection : ObservableCollection<RibbonItem> { }
 
     public class RibbonSeparator : RibbonItem { }
+
+    /// <summary>Ends a row of a row panel: stacked items sit in one row panel with a break between each two.</summary>
+    public class RibbonRowBreak : RibbonItem { }
 
     public class RibbonButton : RibbonItem
     {

@@ -3,6 +3,7 @@
 // (UTF-16, as made by Marshal.StringToCoTaskMemUni), and returns text as a CoTaskMem block the wrapper frees.
 using System;
 using System.Collections.Generic;
+using System.Linq;
 using System.Reflection;
 using System.Runtime.InteropServices;
 
@@ -69,8 +70,8 @@ namespace NativeViewer
             return v != null && !(v.Standard || v.Professional || v.Premium || v.Education || v.Dev);
         }
 
-        public static bool AWLink_WebGl2_IsRecupProjet(fi* p) { return false; }
-        public static bool AWLink_WebGl2_IsPocProjet(fi* p) { return false; }
+        public static bool AWLink_WebGl2_IsRecupProjet(fi* p) { return Find(p)?.RecupProjet == true; }
+        public static bool AWLink_WebGl2_IsPocProjet(fi* p) { return Find(p)?.PocProjet == true; }
 
         public static void AWLink_WebGl2_GetAppInfo(fi* p, void** version, void** release, void** appname)
         {
@@ -280,7 +281,8 @@ namespace NativeViewer
         public static void AWLink_WebGl2_SetThermalBridgeUids(fi* p, void* ids, void* uids) { Viewer v = Find(p); if (v != null) v.ThermalBridgeUids = new[] { S(ids) ?? "", S(uids) ?? "" }; }
         public static void AWLink_WebGl2_SetOpeningUids(fi* p, void* ids, void* uids) { Viewer v = Find(p); if (v != null) v.OpeningUids = new[] { S(ids) ?? "", S(uids) ?? "" }; }
         public static void AWLink_WebGl2_SetPanelUids(fi* p, void* ids, void* uids) { Viewer v = Find(p); if (v != null) v.PanelUids = new[] { S(ids) ?? "", S(uids) ?? "" }; }
-        public static void* AWLink_WebGl2_GetThermalBridgeGuids(fi* p) { return Find(p) is Viewer v ? T(v.ThermalBridgeUids[1]) : null; }
+        // The model's thermal bridges; a model without any answers the uids last pushed.
+        public static void* AWLink_WebGl2_GetThermalBridgeGuids(fi* p) { return Find(p) is Viewer v ? T(v.ThermalBridges.Count > 0 ? string.Join(";", v.ThermalBridges) : v.ThermalBridgeUids[1]) : null; }
 
         public static void AWLink_WebGl2_AddSolarReceiver(fi* p, void* positions, void* normals, void* uids, void* widths, void* heights, void* distances)
         {
@@ -300,8 +302,26 @@ namespace NativeViewer
         }
 
         public static void* AWLink_WebGl2_GetSolarDescription(fi* p) { return null; }
-        public static void* AWLink_WebGl2_RetrieveHeatMap(fi* p, void* ids, double spacing) { return null; }
-        public static void* AWLink_WebGl2_GetPVPanelFamily(fi* p) { return null; }
-        public static void* AWLink_WebGl2_GetConstructionsMissingThermalAsset(fi* p) { return null; }
+        /// <summary>The heat maps of the rooms with these result ids ('_'-separated), one row (':'-separated) each.</summary>
+        public static void* AWLink_WebGl2_RetrieveHeatMap(fi* p, void* ids, double spacing)
+        {
+            Viewer v = Find(p);
+            if (v == null)
+                return null;
+            var rows = new List<string>();
+            foreach (string id in (S(ids) ?? "").Split('_'))
+            {
+                string row;
+                if (v.HeatMaps.TryGetValue(id, out row))
+                    rows.Add(row);
+            }
+            return T(string.Join(":", rows));
+        }
+
+        public static void* AWLink_WebGl2_GetPVPanelFamily(fi* p) { return Find(p) is Viewer v ? T(string.Join(";", v.PVPanels)) : null; }
+        public static void* AWLink_WebGl2_GetConstructionsMissingThermalAsset(fi* p)
+        {
+            return Find(p) is Viewer v ? T(string.Join("\a", v.MissingThermalAssets.Select(m => string.Join("\a", m)))) : null;
+        }
     }
 }

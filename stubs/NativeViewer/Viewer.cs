@@ -40,6 +40,14 @@ namespace NativeViewer
         public string MaterialUids = "";
         public string[] ThermalBridgeUids = { "", "" }, OpeningUids = { "", "" }, PanelUids = { "", "" };
         public readonly List<string[]> SolarReceivers = new List<string[]>();
+        // Project state (off: neither a recovered nor a proof-of-concept project) and model data the CAD side reads:
+        // thermal bridges ("id~name~connexion~{..}~{..}~{..}~xs~ys~zs~xe~ye~ze"), PV panels (one '~' record each),
+        // constructions lacking a thermal asset (9 fields each), room heat maps by result id ("x y z;x y z;...").
+        public bool RecupProjet, PocProjet;
+        public readonly List<string> ThermalBridges = new List<string>();
+        public readonly List<string> PVPanels = new List<string>();
+        public readonly List<string[]> MissingThermalAssets = new List<string[]>();
+        public readonly Dictionary<string, string> HeatMaps = new Dictionary<string, string>();
         public double[] Camera = new double[7];
 
         // Model data: node path -> objects, each with its key (CAD unique id or element id) and parameters.
@@ -305,7 +313,7 @@ namespace NativeViewer
         // ---- solar ----
 
         /// <summary>
-        /// One value per point from space-separated "x,y,z" normals, when the solar module is licensed:
+        /// One value per point of the normals, when the solar module is licensed:
         /// the sky view factor (1 + nz/|n|) / 2 of a surface with that normal.
         /// </summary>
         public string AnalyzeSurfaces(string positions, string normals)
@@ -313,11 +321,23 @@ namespace NativeViewer
             if (!LicensedModules.Contains("Solar Map"))
                 return null;
             var values = new List<string>();
-            foreach (string n in (normals ?? "").Split(new[] { ' ' }, StringSplitOptions.RemoveEmptyEntries))
+            // The CAD side opens each point with '{' ("{x,y,z") and writes a point it skips as "0 ": a space closes a
+            // skipped point (its '0' may have been cut off as the list's first character).
+            string[] chunks = (normals ?? "").Split(' ');
+            for (int i = 0; i < chunks.Length; i++)
             {
-                double[] c = n.Split(',').Select(x => double.Parse(x, CultureInfo.InvariantCulture)).ToArray();
-                double len = Math.Sqrt(c.Sum(x => x * x));
-                values.Add((len == 0 ? 0 : (1 + c[c.Length - 1] / len) / 2).ToString(CultureInfo.InvariantCulture));
+                string chunk = chunks[i];
+                bool closesSkipped = i < chunks.Length - 1;
+                if (closesSkipped && chunk.EndsWith("0"))
+                    chunk = chunk.Substring(0, chunk.Length - 1);
+                foreach (string n in chunk.Split(new[] { '{' }, StringSplitOptions.RemoveEmptyEntries))
+                {
+                    double[] c = n.Split(',').Select(x => double.Parse(x, CultureInfo.InvariantCulture)).ToArray();
+                    double len = Math.Sqrt(c.Sum(x => x * x));
+                    values.Add((len == 0 ? 0 : (1 + c[c.Length - 1] / len) / 2).ToString(CultureInfo.InvariantCulture));
+                }
+                if (closesSkipped)
+                    values.Add("0");
             }
             return string.Join(" ", values);
         }

@@ -97,14 +97,13 @@ namespace aw
 
 namespace Common
 {
-    /// <summary>Host-window state the commands toggle.</summary>
+    /// <summary>Host-window panes the commands toggle.</summary>
     public static class Revit
     {
-        public static bool StatusBarVisible = true;
-
+        /// <summary>The add-in's status (results) bar, docked at the bottom of the host window: shown or hidden.</summary>
         public static void Toggle_status_bar()
         {
-            StatusBarVisible = !StatusBarVisible;
+            AWBar.ToggleDisplay();
         }
     }
 }

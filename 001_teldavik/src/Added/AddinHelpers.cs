@@ -187,10 +187,30 @@ namespace teldavik
     /// <summary>Hands the model to the viewer.</summary>
     public static class AwPipeJSONClass
     {
+        /// <summary>
+        /// Full: the open model is translated into the viewer's node tree (aw_translator.translate_full_context) and
+        /// written, node after node as the viewer's XML, to the document's temporary file (%TEMP%/title, removed on
+        /// closing), and the document becomes the viewer's model. State: only the model state is signalled.
+        /// </summary>
         public static bool ResponseModel(AWLinkClass link, bool full)
         {
+            Document document = Aw_Application._current_document;
+            if (link == null || document == null)
+                return false;
             Log.Write("model sent to the viewer (" + (full ? "full" : "state") + ")");
-            return link != null;
+            if (!full)
+                return true;
+            aw_node tree = new aw_translator().translate_full_context(document.Application, document, true, new List<string>(), new System.Diagnostics.Stopwatch(), "", true);
+            if (tree == null)
+                return false;
+            int id = 0;
+            tree.fill_ids(ref id);
+            List<aw_node> nodes = new List<aw_node>();
+            tree.flatten(nodes);
+            File.WriteAllText(Path.Combine(Path.GetTempPath(), document.Title + ""), string.Join(Environment.NewLine, nodes.Select(n => n.write_to_xml_string())));
+            Aw_Application._model_path = document.PathName;
+            Aw_Application._model_title = document.Title;
+            return true;
         }
     }
 
@@ -216,6 +236,7 @@ namespace teldavik
             Aw_Application._show_results_bar = visible;
             if (Aw_Application._show_hide_results_bar_button != null)
                 Aw_Application._show_hide_results_bar_button.IsChecked = visible;
+            AWBar.SetVisible(visible, reset);
         }
     }
 

@@ -18,7 +18,8 @@ namespace teldavik
         public static string _aw_selection;
         public static string dll_path;
         public static string qtconf_rcc_file;
-        public static string app_datapath;
+        /// <summary>The add-in's application data folder, handed to the viewer when the link starts (InitAppData creates it).</summary>
+        public static string app_datapath = System.IO.Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.ApplicationData), "teldavik");
 
         // State flags
         public static bool _plugin_locked;

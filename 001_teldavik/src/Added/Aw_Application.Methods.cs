@@ -201,20 +201,28 @@ namespace teldavik
         public static void UpdateDisplayState()
         {
             UpdateRibbonLayout();
+            AWBar.UpdateAvailability();
         }
 
         /// <summary>The viewer has started: show it and refresh the ribbon.</summary>
         public static void VisualisationStartup()
         {
+            // The viewer's modules start: the module shared parameters of the open document are made afresh.
+            if (_current_document != null)
+            {
+                ResetModuleSharedParameters(_current_document);
+                CreateModuleSharedParameters(_current_document);
+            }
             _aw_view_visible = AW_transfer_class != null && AW_transfer_class.IsVisible();
             UpdateContextState4visu();
             UpdateRibbonLayout();
+            AWBar.UpdateAvailability();
         }
 
+        /// <summary>The results bar shows the play/pause state the ribbon shows.</summary>
         public static void UpdatePlayPauseIcons(BitmapImage play, BitmapImage pause)
         {
-            if (_btn_aw_play != null) _btn_aw_play.LargeImage = play;
-            if (_btn_aw_pause != null) _btn_aw_pause.LargeImage = pause;
+            AWBar.SetSimulationStatus(play, pause);
         }
 
         /// <summary>Ctrl+S: send the model to the viewer.</summary>
@@ -230,11 +238,12 @@ namespace teldavik
             _aw_btn_selection_icons_list = new System.Collections.Generic.List<BitmapImage>();
         }
 
-        /// <summary>Results saved next to an open model are shown again (nothing is open at start-up).</summary>
+        /// <summary>Results saved next to an open model (in its results folder, where SaveResults puts them) are shown
+        /// again: at start-up (nothing is open yet) and when a document is opened.</summary>
         private static void add_buttons_showing_results_from_aw_existing_folder()
         {
             if (_current_document != null && !string.IsNullOrEmpty(_current_document.PathName))
-                AnalysisResultData.LoadResults(_current_document, Path.GetDirectoryName(_current_document.PathName), false);
+                AnalysisResultData.LoadResults(_current_document, Path.Combine(Path.GetDirectoryName(_current_document.PathName), uHelper.GetResultPath(_current_document)), false);
         }
     }
 }

@@ -98,8 +98,24 @@ namespace teldavik
     internal static class SelfHolder259 { public static IList<aw_node> j() => new List<aw_node>(); }
     internal static class SelfHolder260 { public static Dictionary<string, string> j() => new Dictionary<string, string>(); }
     internal static class SelfHolder261 { public static void j(Dictionary<string, string> d, string k, string v) => d[k] = v; }
-    internal static class SelfHolder283 { public static Autodesk.Revit.UI.RibbonItem j(Autodesk.Revit.UI.PushButtonData data) => Utils.RevitRibbonHelper.CreateButton(data); }
-    internal static class SelfHolder310 { public static Autodesk.Windows.RibbonItem j(Autodesk.Revit.UI.RibbonItem item) => Utils.RevitRibbonHelper.GetRibbonItem(item); }
+    // A button of the host's ribbon library made from button data (a toggle for toggle data), not yet placed: the ribbon
+    // code puts it on a library panel itself. Built through the library's public classes, not the host's private members.
+    internal static class SelfHolder283
+    {
+        public static Autodesk.Windows.RibbonButton j(Autodesk.Revit.UI.PushButtonData data)
+        {
+            Autodesk.Windows.RibbonButton button = data is Autodesk.Revit.UI.ToggleButtonData ? new Autodesk.Windows.RibbonToggleButton()
+                : new UIFramework.ExternalCommandRibbonButton { ExternalCommandAssembly = data.AssemblyName, ExternalCommandName = data.ClassName, ExternalCommandDisplayName = data.Text };
+            button.Id = data.Name;
+            button.Name = data.Name;
+            button.Text = data.Text;
+            button.ToolTip = data.ToolTip;
+            button.Image = data.Image;
+            button.LargeImage = data.LargeImage;
+            return button;
+        }
+    }
+    internal static class SelfHolder310 { public static Autodesk.Windows.RibbonItem j(Autodesk.Windows.RibbonItem item) => item; }
     internal static class SelfRefHolder355 { public static string j(Skylight s, string file) => Path.Combine(Skylight.SkylightFolder ?? string.Empty, file); }
     internal static class SelfRefHolder356 { public static string j(string path) => File.ReadAllText(path); }
     internal static class SelfRefHolder358 { public static aw_node j(string xml) => aw_node.Create(xml); }
@@ -121,5 +137,6 @@ internal static class kl { public static System.Drawing.Image j(System.IO.Stream
 internal static class km { public static void j(System.Windows.Forms.PictureBox p, System.Drawing.Image i) => p.Image = i; }
 internal static class mz { public static void j(System.Windows.Forms.Form f, bool v) => f.TopMost = v; }
 internal static class akl { public static double j() => 1.0; }
-internal static class ain { public static Autodesk.Windows.RibbonPanel j(Autodesk.Revit.UI.RibbonPanel panel) => Utils.RevitRibbonHelper.GetRibbonPanel(panel); }
+// The host ribbon library's panel of an add-in panel, found by its name on the library's ribbon (public classes only).
+internal static class ain { public static Autodesk.Windows.RibbonPanel j(Autodesk.Revit.UI.RibbonPanel panel) => System.Linq.Enumerable.FirstOrDefault(System.Linq.Enumerable.SelectMany(Autodesk.Windows.ComponentManager.Ribbon.Tabs, t => t.Panels), w => w.Source.Name == panel.Name); }
 internal static class p { public static string j(string folder) => System.Reflection.Assembly.GetExecutingAssembly().Location; }

@@ -45,8 +45,9 @@ namespace teldavik
     /// <summary>Names of the viewer node parameters of a material.</summary>
     public static class awnames
     {
-        public const string material_name = "material_name";
-        public const string material_category = "material_category";
+        // The names under which the translator's material nodes hold them (BuildMaterialNode, WriteMaterialCategory).
+        public static readonly string material_name = StringLookup.Lookup("", 58842);
+        public const string material_category = "Category";
     }
 
     /// <summary>Keys of the viewer's data tables.</summary>

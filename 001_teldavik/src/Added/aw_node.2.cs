@@ -9,33 +9,13 @@ namespace teldavik
             return new aw_node(type);
         }
 
-        /// <summary>Sets an attribute of the node (added when it is missing).</summary>
-        public void aw_set_attibute(string name, string value)
-        {
-            foreach (aw_parameter a in _attributes)
-            {
-                if (a._name == name)
-                {
-                    a._value = value;
-                    return;
-                }
-            }
-            add_attribute(name, value);
-        }
+        /// <summary>Sets a value of the node (added when it is missing): a node parameter, as the viewer and the
+        /// material dialog read it back (get_parameter) and as node references are written (set_parameter).</summary>
+        public void aw_set_attibute(string name, string value) => set_parameter(name, value);
 
-        public void aw_set_attibute(string name, aw_node value)
-        {
-            aw_parameter a = new aw_parameter(name);
-            a._node_value = value;
-            _attributes.Add(a);
-        }
+        public void aw_set_attibute(string name, aw_node value) => set_parameter(name, value);
 
-        public void aw_set_attibute(string name, System.Collections.Generic.IList<aw_node> values)
-        {
-            aw_parameter a = new aw_parameter(name);
-            a._node_value_array = values;
-            _attributes.Add(a);
-        }
+        public void aw_set_attibute(string name, System.Collections.Generic.IList<aw_node> values) => set_parameter(name, values);
 
         /// <summary>The first child holding a parameter of this value, or null.</summary>
         public aw_node FindNodeByValue(string value)

@@ -1,0 +1,381 @@
+// Issue 12: the add-in's commands that write analysis results and elements into the model, each run as the host
+// stand-in presses its button on a small hand-made model after start-up, and checked on the model afterwards.
+using System;
+using System.Collections.Generic;
+using System.IO;
+using System.Linq;
+using Autodesk.Revit.DB;
+using Autodesk.Revit.DB.Analysis;
+using Autodesk.Revit.DB.Architecture;
+using Autodesk.Revit.UI;
+using teldavik;
+using Xunit;
+
+namespace Teldavik.Tests
+{
+    public class AnalysisCommandTests
+    {
+        // Two rooms side by side (6 m x 4 m, 3 m high) under a flat roof at level 1; lengths in metres.
+        private const string Box = @"project name=Box latitude=48.85 longitude=2.35 angle=0
+level id=L0 name=""Level 0"" elevation=0
+level id=L1 name=""Level 1"" elevation=3
+material id=MC name=Concrete color=128,128,128 conductivity=1.75 density=2400 specificheat=880
+material id=MB name=Brick color=150,60,40
+walltype id=WT name=""Wall 20"" layers=MC:0.2
+floortype id=FT name=""Slab 20"" layers=MC:0.2
+rooftype id=RT name=""Roof 20"" layers=MC:0.2
+wall id=W1 type=WT level=L0 from=0,0 to=6,0 height=3
+wall id=W2 type=WT level=L0 from=6,0 to=6,4 height=3
+wall id=W3 type=WT level=L0 from=6,4 to=0,4 height=3
+wall id=W4 type=WT level=L0 from=0,4 to=0,0 height=3
+wall id=W5 type=WT level=L0 from=3,0 to=3,4 height=3
+floor id=F1 type=FT level=L0 outline=0,0;6,0;6,4;0,4
+roof id=R1 type=RT level=L1 outline=0,0;6,0;6,4;0,4
+room id=K name=Kitchen number=1 level=L0 min=0,0,0 max=3,4,3
+room id=B name=Bedroom number=2 level=L0 min=3,0,0 max=6,4,3
+window id=G1 host=W1 at=1.5,0,1 width=1.2 height=1.4
+plan id=P0 level=L0 name=""Level 0""
+view3d name=""{3D}"" active=1
+";
+
+        // The add-in's shared parameters the model was given: generic-model type and reference, room lighting diagram
+        // and luminous autonomy.
+        private static string Shared =>
+            $@"shared guid={Aw_Application._guid_generic_model_type_parameter} name=AWType type=integer categories=GenericModel
+shared guid={Aw_Application._guid_generic_model_reference_uid_parameter} name=AWReference type=text categories=GenericModel
+shared guid={Aw_Application._guid_lighting_diagram_room_parameter} name=AWLightingDiagram type=image categories=Rooms
+shared guid={Aw_Application._guid_luminous_autonomy_room_parameter} name=AWLuminousAutonomy type=number categories=Rooms
+";
+
+        private static readonly string Dir = Path.Combine(Path.GetTempPath(), "teldavik-analysis");
+
+        // A started add-in with the box model (written to a folder of its own) open and its viewer link made.
+        private static AddinSession Booted()
+        {
+            if (Directory.Exists(Dir)) Directory.Delete(Dir, true);
+            Directory.CreateDirectory(Dir);
+            File.WriteAllText(Path.Combine(Dir, "box.model"), Box + Shared);
+            var s = new AddinSession();
+            try
+            {
+                s.Open(Path.Combine(Dir, "box.model"));
+                Assert.True(Aw_Application.InitAW(s.ActiveUIDocument));
+                s.Idle();
+                return s;
+            }
+            catch (Exception)
+            {
+                s.Dispose();
+                throw;
+            }
+        }
+
+        private static T[] All<T>(Document doc) => new FilteredElementCollector(doc).OfClass(typeof(T)).Cast<T>().ToArray();
+        private static Element Named(Document doc, string name) => new FilteredElementCollector(doc).WhereElementIsNotElementType().First(e => e.Name == name);
+
+        // ---- solar map ----
+
+        private static void SolarModule(AddinSession s)
+        {
+            s.Viewer.LicensedModules.Add("Solar Map");
+            foreach (var kv in new Dictionary<string, string> { ["AW_SOLAR_ID"] = "7", ["AW_SOLAR_TYPE"] = "0", ["AW_SOLAR_PRECISION"] = "1",
+                         ["AW_SOLAR_POWER"] = "[0,1000]", ["AW_SOLAR_UNIT"] = "[0,0,0,255,50,0,255,0,100,255,0,0]" })
+                s.Viewer.Environment["Solar Map/" + kv.Key] = kv.Value;
+        }
+
+        [Fact]
+        public void AddSolarMap_shows_the_viewer_values_on_the_faces_of_the_3D_view_and_RemoveSolarMap_removes_them()
+        {
+            using (var s = Booted())
+            {
+                SolarModule(s);
+                var view = s.Document.ActiveView;
+                Assert.True(s.Run("AddSolarMap", out var message) == Result.Succeeded, message + string.Join("\n", s.Host.Dialogs));
+                var manager = SpatialFieldManager.GetSpatialFieldManager(view);
+                Assert.NotNull(manager);
+                Assert.Single(manager.GetRegisteredResults());
+                Assert.Equal(1, AnalysisResultData.CountResults(s.Document, AnalysisResultType.SolarMap));
+
+                Assert.Equal(Result.Succeeded, s.Run("RemoveSolarMap"));
+                Assert.Equal(0, AnalysisResultData.CountResults(s.Document, AnalysisResultType.SolarMap));
+            }
+        }
+
+        [Fact]
+        public void AddSolarMap_needs_an_active_3D_view_and_the_licensed_solar_module()
+        {
+            using (var s = Booted())
+            {
+                Assert.Equal(Result.Succeeded, s.Run("AddSolarMap"));
+                Assert.Contains(s.Host.Dialogs, d => d.Contains(AWLink.Message.WRONG_AEC_VERSION));
+                Assert.Null(SpatialFieldManager.GetSpatialFieldManager(s.Document.ActiveView));
+
+                SolarModule(s);
+                s.ActiveUIDocument.ActiveView = All<ViewPlan>(s.Document)[0];
+                Assert.Equal(Result.Failed, s.Run("AddSolarMap"));
+            }
+        }
+
+        [Fact]
+        public void Solar_sampling_gives_one_viewer_value_per_point_of_each_face_of_the_chosen_elements()
+        {
+            using (var s = Booted())
+            {
+                s.Viewer.LicensedModules.Add("Solar Map");
+                var walls = All<Wall>(s.Document).Take(2).Cast<Element>().ToList();
+                var refs = new List<Reference>();
+                var uvs = new List<UV>();
+                var pos = new System.Text.StringBuilder();
+                var nor = new System.Text.StringBuilder();
+                int points = 0;
+                Aw_Application._global_progress_bar = new aw_global_progress_bar();
+                AddSolarMap.GetSolarMapPoints(Transform.Identity, refs, uvs, pos, nor, s.Document, walls, ref points, 1, false, false);
+                Assert.True(points > 0);
+                Assert.Equal(points, uvs.Count(uv => uv != null));
+                Assert.Equal(refs.Count, uvs.Count(uv => uv == null));
+                Assert.Null(uvs.Last());
+                // What the command sends (its first character cut) gets one value back per point.
+                var values = s.Viewer.AnalyzeSurfaces(pos.ToString().Substring(1), nor.ToString().Substring(1)).Split(' ');
+                Assert.Equal(points, values.Length);
+            }
+        }
+
+        [Fact]
+        public void Solar_rules_grid_step_by_precision_and_colour_scale_from_the_viewer_ranges()
+        {
+            Assert.Equal(0.2, SolarMapData.GetPrecision(3, 1.5));
+            Assert.Equal(1, SolarMapData.GetPrecision(0, 5));
+            Assert.Equal(3.5, SolarMapData.GetPrecision(0, 5, isMass: true));
+            Assert.Equal(2, SolarMapData.GetPrecision(2, 60));
+
+            var colours = new AnalysisDisplayColorSettings();
+            SolarMapData.ApplyGradient("[0,500]", "[0,0,0,255,50,0,255,0,100,255,0,0]", 2, colours);
+            Assert.Equal(255, colours.MinColor.Blue);
+            Assert.Equal(255, colours.MaxColor.Red);
+            var middle = colours.GetIntermediateColors().Single();
+            Assert.Equal(255, middle.Color.Green);
+            Assert.Equal(500, middle.Value, 6);
+        }
+
+        // ---- room analysis ----
+
+        [Fact]
+        public void AddRoomAnalysis_keeps_to_the_project_state_gate_and_RemoveRoomAnalysis_and_RemoveLightMap_clear_the_room_floors()
+        {
+            using (var s = Booted())
+            {
+                Assert.Equal(Result.Succeeded, s.Run("AddRoomAnalysis"));
+                Assert.Empty(All<DirectShape>(s.Document));
+
+                Assert.Equal(Result.Succeeded, s.Run("RemoveRoomAnalysis"));
+                Assert.Equal(Result.Succeeded, s.Run("RemoveLightMap"));
+            }
+        }
+
+        [Fact]
+        public void AddRoomAnalysis_colours_a_floor_shape_per_room_from_the_viewer_heat_map_for_a_project_it_allows()
+        {
+            using (var s = Booted())
+            {
+                var v = s.Viewer;
+                v.PocProjet = true;
+                using (var t = new Transaction(s.Document, "values"))
+                {
+                    t.Start();
+                    foreach (var room in All<SpatialElement>(s.Document).OfType<Room>())
+                        Assert.True(room.get_Parameter(Aw_Application._guid_luminous_autonomy_room_parameter).Set(room.Name == "Kitchen" ? 40.0 : 70.0));
+                    t.Commit();
+                }
+                // The heat maps lie on the slab's underside: the code takes the floor shape's face lying below zero.
+                foreach (var (room, id, colour, contour) in new[] { ("Kitchen", "11", "RGB0.50 - 0.25 - 1.00", "0 0 -0.2;3 0 -0.2;3 4 -0.2;0 4 -0.2;0 0 -0.2"), ("Bedroom", "12", "RGB1.00 - 0.00 - 0.00", "3 0 -0.2;6 0 -0.2;6 4 -0.2;3 4 -0.2;3 0 -0.2") })
+                {
+                    v.Write(Aw_Application.AnalysisString, Aw_Application.CategoryHeader, room, room);
+                    v.Write(Aw_Application.AnalysisString, Aw_Application.ResultIDHeader, id, room);
+                    v.Write(Aw_Application.AnalysisString, Aw_Application.PremiereHeader + ".", colour, room);
+                    v.HeatMaps[id] = contour;
+                }
+                Assert.True(s.Run("AddRoomAnalysis", out var message) == Result.Succeeded, message + string.Join("\n", s.Host.Dialogs));
+                var floors = All<DirectShape>(s.Document).Where(d => AWGenericModel.GetType(d) == AWGenericModelType.RoomFloor).ToList();
+                Assert.Equal(2, floors.Count);
+                Assert.Equal(1, AnalysisResultData.CountResults(s.Document, AnalysisResultType.RoomAnalysis));
+
+                Assert.Equal(Result.Succeeded, s.Run("RemoveRoomAnalysis"));
+                Assert.Empty(All<DirectShape>(s.Document));
+            }
+        }
+
+        // ---- thermal bridges ----
+
+        private static void BridgeFamilies()
+        {
+            foreach (var path in new[] { ThermalBridgeData.VerticalThermalBridgePath, ThermalBridgeData.HorizontalThermalBridgePath })
+            {
+                Directory.CreateDirectory(Path.GetDirectoryName(path));
+                File.WriteAllText(path, "family");
+            }
+        }
+
+        [Fact]
+        public void AddThermalBridge_places_the_viewer_bridges_at_the_nearest_level_and_RemoveThermalBridge_deletes_them()
+        {
+            using (var s = Booted())
+            {
+                BridgeFamilies();
+                Assert.Equal(Result.Succeeded, s.Run("AddThermalBridge"));
+                Assert.DoesNotContain(All<Family>(s.Document), f => f.Name == ThermalBridgeData.HorizontalThermalBridgeName);
+
+                s.Viewer.Write("Transfer", "Name", "Box", "box");
+                s.Viewer.ThermalBridges.Add("7~Roof edge~W1~{1}~{0.5}~{0,1}~0~0~2.6~6~0~2.6");
+                Assert.Equal(Result.Succeeded, s.Run("AddThermalBridge"));
+                var bridge = All<FamilyInstance>(s.Document).Single(f => f.Symbol.FamilyName == ThermalBridgeData.HorizontalThermalBridgeName);
+                Assert.Equal("Level 1", s.Document.GetElement(bridge.LevelId).Name);
+                Assert.Contains(bridge.UniqueId, s.Viewer.ThermalBridgeUids[1]);
+
+                Assert.Equal(Result.Succeeded, s.Run("RemoveThermalBridge"));
+                Assert.DoesNotContain(All<FamilyInstance>(s.Document), f => f.Symbol.FamilyName == ThermalBridgeData.HorizontalThermalBridgeName);
+            }
+        }
+
+        // ---- PV panels ----
+
+        [Fact]
+        public void AddPVPanels_refuses_an_unlicensed_viewer_and_places_panels_on_the_roof_for_a_professional_one()
+        {
+            using (var s = Booted())
+            {
+                s.Viewer.PVPanels.Add("PV1~3~2~3.3~0.8~1.2~0.06~0~0~1~0~0.1~12~");
+                Assert.Equal(Result.Succeeded, s.Run("AddPVPanels"));
+                Assert.Contains(s.Host.Dialogs, d => d.Contains("Profesyonel"));
+                Assert.DoesNotContain(All<FamilyInstance>(s.Document), f => f.Symbol.FamilyName == PVPanelData.PVPanelName);
+
+                s.Viewer.Professional = true;
+                Directory.CreateDirectory(Path.GetDirectoryName(PVPanelData.PVPanelPath));
+                File.WriteAllText(PVPanelData.PVPanelPath, "family");
+                Assert.Equal(Result.Succeeded, s.Run("AddPVPanels"));
+                var panel = All<FamilyInstance>(s.Document).Single(f => f.Symbol.FamilyName == PVPanelData.PVPanelName);
+                Assert.Equal("8012010", panel.Symbol.Name);
+                Assert.Equal(Named(s.Document, "Roof 20").Id, panel.Host.Id);
+                Assert.Equal(new[] { "12", panel.UniqueId }, s.Viewer.PanelUids);
+            }
+        }
+
+        // ---- wall set ----
+
+        [Fact]
+        public void AddWallSet_shows_each_energy_surface_the_viewer_knows_in_its_type_colour_and_RemoveWallSet_deletes_them()
+        {
+            using (var s = Booted())
+            {
+                using (var t = new Transaction(s.Document, "energy model"))
+                {
+                    t.Start();
+                    EnergyAnalysisDetailModel.Create(s.Document, new EnergyAnalysisDetailModelOptions());
+                    t.Commit();
+                }
+                var surfaces = All<EnergyAnalysisSurface>(s.Document);
+                foreach (var surface in surfaces)
+                    s.Viewer.Write(StringTable.Lookup("", 62307), StringTable.Lookup("", 61506), surface.SurfaceType.ToString(), surface.UniqueId);
+
+                Assert.Equal(Result.Succeeded, s.Run("AddWallSet"));
+                var shapes = All<DirectShape>(s.Document);
+                Assert.Equal(surfaces.Length, shapes.Length);
+                var roof = shapes.Single(d => AWGenericModel.GetGenericModelReference(d) == surfaces.First(x => x.SurfaceType == gbXMLSurfaceType.Roof).UniqueId);
+                var colour = s.Document.ActiveView.GetElementOverrides(roof.Id).SurfaceForegroundPatternColor;
+                Assert.Equal(new byte[] { 38, 15, 153 }, new[] { colour.Red, colour.Green, colour.Blue });
+
+                Assert.Equal(Result.Succeeded, s.Run("RemoveWallSet"));
+                Assert.Empty(All<DirectShape>(s.Document));
+            }
+        }
+
+        // ---- materials ----
+
+        [Fact]
+        public void ImportMaterials_gives_the_listed_materials_their_parameters_and_a_thermal_asset_and_tells_the_viewer()
+        {
+            using (var s = Booted())
+            {
+                s.Viewer.MissingThermalAssets.Add(new[] { "Brick", "I", "H", "brick.png", "0.8", "1800", "0.2", "840", "3" });
+                Assert.Equal(Result.Succeeded, s.Run("ImportMaterials"));
+                var brick = (Material)Named(s.Document, "Brick");
+                var asset = ((PropertySetElement)s.Document.GetElement(brick.ThermalAssetId)).GetThermalAsset();
+                Assert.Equal(0.8, UnitUtils.ConvertFromInternalUnits(asset.ThermalConductivity, UnitTypeId.WattsPerMeterKelvin), 6);
+                Assert.Equal("brick.png", brick.get_Parameter(Aw_Application._guid_texture_material_parameter).AsString());
+                Assert.Contains(brick.UniqueId + "\u0007Brick", s.Viewer.Log);
+            }
+        }
+
+        // ---- luminous autonomy ----
+
+        [Fact]
+        public void RoomLuminousAutonomy_stores_each_room_overheat_image_and_fails_for_a_room_without_one()
+        {
+            using (var s = Booted())
+            {
+                var tmp = Path.Combine(Dir, "box", "tmp");
+                Directory.CreateDirectory(Path.Combine(tmp, "Kitchen"));
+                File.WriteAllText(Path.Combine(tmp, "Kitchen", "overheat.hdr"), "#?RADIANCE");
+                Assert.Equal(Result.Failed, s.Run("RoomLuminousAutonomy"));
+                Assert.Empty(All<ImageType>(s.Document));
+
+                Directory.CreateDirectory(Path.Combine(tmp, "Bedroom"));
+                File.WriteAllText(Path.Combine(tmp, "Bedroom", "overheat.hdr"), "#?RADIANCE");
+                Assert.Equal(Result.Succeeded, s.Run("RoomLuminousAutonomy"));
+                foreach (var room in All<SpatialElement>(s.Document).OfType<Room>())
+                {
+                    var image = (ImageType)s.Document.GetElement(room.get_Parameter(Aw_Application._guid_lighting_diagram_room_parameter).AsElementId());
+                    Assert.Equal(Path.Combine(tmp, room.Name, "overheat.hdr"), image.Path);
+                }
+            }
+        }
+
+        // ---- energy model preview ----
+
+        [Fact]
+        public void PreviewEnergyModel_makes_the_solar_3D_view_the_energy_model_and_its_two_schedules()
+        {
+            using (var s = Booted())
+            {
+                // The last step, tiling the host's document windows, needs its WPF docking windows: it fails here into
+                // the command's catch, after the model work checked below.
+                s.Run("PreviewEnergyModel");
+                Assert.Equal("3D Solar (Design Glazing)", s.Document.ActiveView.Name);
+                Assert.True(AreaVolumeSettings.GetAreaVolumeSettings(s.Document).ComputeVolumes);
+                Assert.NotNull(EnergyAnalysisDetailModel.GetMainEnergyAnalysisDetailModel(s.Document));
+                Assert.Equal(new[] { "3D Solar (Analytical Aperture)", "3D Solar (Analytical Surface)" }, All<ViewSchedule>(s.Document).Select(v => v.Name).OrderBy(n => n));
+                var surface = All<EnergyAnalysisSurface>(s.Document).First();
+                Assert.Equal(surface.GetAnalyticalSpace().SpaceName, surface.get_Parameter(Aw_Application._guid_analytical_surface_room_parameter).AsString());
+                Assert.Equal("Level 0", surface.get_Parameter(Aw_Application._guid_analytical_surface_reference_level_parameter).AsString());
+                Assert.Equal(4, All<ViewSchedule>(s.Document).Single(v => v.Name == "3D Solar (Analytical Surface)").Definition.GetFieldCount() - 2);
+            }
+        }
+
+        // ---- updaters ----
+
+        [Fact]
+        public void Updaters_send_room_names_and_material_values_to_the_viewer_and_flag_a_moved_site()
+        {
+            using (var s = Booted())
+            {
+                var kitchen = (Room)Named(s.Document, "Kitchen");
+                var concrete = (Material)Named(s.Document, "Concrete");
+                s.Viewer.Write("material_update_g_value", "mat_update_conductivity", "1.75", concrete.Id.ToString());
+                using (var t = new Transaction(s.Document, "edit"))
+                {
+                    t.Start();
+                    kitchen.Name = "Cuisine";
+                    var assetElement = (PropertySetElement)s.Document.GetElement(concrete.ThermalAssetId);
+                    var asset = assetElement.GetThermalAsset();
+                    asset.ThermalConductivity = UnitUtils.ConvertToInternalUnits(2.0, UnitTypeId.WattsPerMeterKelvin);
+                    assetElement.SetThermalAsset(asset);
+                    s.Document.ActiveProjectLocation.GetSiteLocation().Latitude = 0.5;
+                    s.Document.ActiveProjectLocation.SetProjectPosition(XYZ.Zero, new ProjectPosition(0, 0, 0, 0.1));
+                    t.Commit();
+                }
+                Assert.Equal("Cuisine", s.Viewer.ReadByKey("update_data", "update_room_name", kitchen.Id.ToString()));
+                Assert.NotEqual("1.75", s.Viewer.ReadByKey("material_update_g_value", "mat_update_conductivity", concrete.Id.ToString()));
+                Assert.True(Aw_Application._project_location_changed);
+            }
+        }
+    }
+}
