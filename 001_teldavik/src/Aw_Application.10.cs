@@ -239,9 +239,9 @@ namespace teldavik
             InstanceBinding instanceBinding_material_category = application.Create.NewInstanceBinding(categorySet);
             DefinitionGroup definitionGroup = parafile.Groups.Create("Fentelin");
 
-            //Material category parameter
+            //Material category parameter (an index: every reader and writer takes it as an integer)
             ExternalDefinitionCreationOptions option = new ExternalDefinitionCreationOptions(
-                "Category", SpecTypeId.String.Text);
+                "Category", SpecTypeId.Int.Integer);
             option.GUID = Aw_Application._guid_material_category_parameter;
             option.UserModifiable = false;
             option.Visible = false;

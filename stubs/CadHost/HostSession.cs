@@ -111,6 +111,8 @@ namespace CadHost
             var command = (IExternalCommand)Activator.CreateInstance(type);
             var data = new ExternalCommandData(UIApplication);
             var elements = new ElementSet();
+            // The user at the host answers each WinForms dialog the command shows with its default (Enter).
+            System.Windows.Forms.Application.Idle += AnswerDialogs;
             try
             {
                 var r = command.Execute(data, ref message, elements);
@@ -127,6 +129,17 @@ namespace CadHost
                 RecordDialog("Error: " + ex.GetType().Name + ": " + ex.Message);
                 return Result.Failed;
             }
+            finally
+            {
+                System.Windows.Forms.Application.Idle -= AnswerDialogs;
+            }
+        }
+
+        private static void AnswerDialogs(object sender, EventArgs e)
+        {
+            foreach (var form in System.Windows.Forms.Application.OpenForms.Cast<System.Windows.Forms.Form>().Where(f => f.Modal).ToList())
+                if (form.AcceptButton != null) form.AcceptButton.PerformClick();
+                else form.DialogResult = System.Windows.Forms.DialogResult.OK;
         }
 
         /// <summary>The host goes idle: pending external events run, then Idling is raised.</summary>

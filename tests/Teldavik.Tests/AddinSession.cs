@@ -54,20 +54,7 @@ namespace Teldavik.Tests
         /// <summary>Runs a command class of the add-in by name ("SetRoomMode" or "teldavik.SetRoomMode").</summary>
         public Result Run(string commandClass) => Run(commandClass, out _);
 
-        public Result Run(string commandClass, out string message)
-        {
-            // A user at the host answers each WinForms dialog the command shows with its default (Enter).
-            System.Windows.Forms.Application.Idle += AnswerDialogs;
-            try { return Host.RunCommand(Addin, FullName(commandClass), out message); }
-            finally { System.Windows.Forms.Application.Idle -= AnswerDialogs; }
-        }
-
-        private static void AnswerDialogs(object sender, EventArgs e)
-        {
-            foreach (var form in System.Windows.Forms.Application.OpenForms.Cast<System.Windows.Forms.Form>().Where(f => f.Modal).ToList())
-                if (form.AcceptButton != null) form.AcceptButton.PerformClick();
-                else form.DialogResult = System.Windows.Forms.DialogResult.OK;
-        }
+        public Result Run(string commandClass, out string message) => Host.RunCommand(Addin, FullName(commandClass), out message);
 
         /// <summary>What an availability class of the add-in answers now ("AccessibilityCheck" or full name).</summary>
         public bool IsAvailable(string availabilityClass) => Host.IsAvailable(Addin, FullName(availabilityClass));

@@ -35,6 +35,7 @@ room id=K name=Kitchen number=1 level=L0 min=0,0,0 max=3,4,3
 room id=B name=Bedroom number=2 level=L0 min=3,0,0 max=6,4,3
 window id=G1 host=W1 at=1.5,0,1 width=1.2 height=1.4
 plan id=P0 level=L0 name=""Level 0""
+view3d name=Other
 view3d name=""{3D}"" active=1
 ";
 
@@ -54,10 +55,10 @@ shared guid={Aw_Application._guid_luminous_autonomy_room_parameter} name=AWLumin
         {
             if (Directory.Exists(Dir)) Directory.Delete(Dir, true);
             Directory.CreateDirectory(Dir);
-            File.WriteAllText(Path.Combine(Dir, "box.model"), Box + Shared);
             var s = new AddinSession();
             try
             {
+                File.WriteAllText(Path.Combine(Dir, "box.model"), Box + Shared); // the parameters' GUIDs are set at start-up
                 s.Open(Path.Combine(Dir, "box.model"));
                 Assert.True(Aw_Application.InitAW(s.ActiveUIDocument));
                 s.Idle();
@@ -160,20 +161,18 @@ shared guid={Aw_Application._guid_luminous_autonomy_room_parameter} name=AWLumin
         // ---- room analysis ----
 
         [Fact]
-        public void AddRoomAnalysis_keeps_to_the_project_state_gate_and_RemoveRoomAnalysis_and_RemoveLightMap_clear_the_room_floors()
+        public void AddRoomAnalysis_keeps_to_the_project_state_gate()
         {
             using (var s = Booted())
             {
                 Assert.Equal(Result.Succeeded, s.Run("AddRoomAnalysis"));
+                Assert.NotEmpty(s.Viewer.Log);
                 Assert.Empty(All<DirectShape>(s.Document));
-
-                Assert.Equal(Result.Succeeded, s.Run("RemoveRoomAnalysis"));
-                Assert.Equal(Result.Succeeded, s.Run("RemoveLightMap"));
             }
         }
 
         [Fact]
-        public void AddRoomAnalysis_colours_a_floor_shape_per_room_from_the_viewer_heat_map_for_a_project_it_allows()
+        public void AddRoomAnalysis_colours_a_floor_shape_per_room_from_the_viewer_heat_map_RemoveLightMap_leaves_them_and_RemoveRoomAnalysis_removes_them()
         {
             using (var s = Booted())
             {
@@ -198,6 +197,9 @@ shared guid={Aw_Application._guid_luminous_autonomy_room_parameter} name=AWLumin
                 var floors = All<DirectShape>(s.Document).Where(d => AWGenericModel.GetType(d) == AWGenericModelType.RoomFloor).ToList();
                 Assert.Equal(2, floors.Count);
                 Assert.Equal(1, AnalysisResultData.CountResults(s.Document, AnalysisResultType.RoomAnalysis));
+
+                Assert.Equal(Result.Succeeded, s.Run("RemoveLightMap"));
+                Assert.Equal(2, All<DirectShape>(s.Document).Length);
 
                 Assert.Equal(Result.Succeeded, s.Run("RemoveRoomAnalysis"));
                 Assert.Empty(All<DirectShape>(s.Document));
@@ -279,9 +281,16 @@ shared guid={Aw_Application._guid_luminous_autonomy_room_parameter} name=AWLumin
                 Assert.Equal(Result.Succeeded, s.Run("AddWallSet"));
                 var shapes = All<DirectShape>(s.Document);
                 Assert.Equal(surfaces.Length, shapes.Length);
-                var roof = shapes.Single(d => AWGenericModel.GetGenericModelReference(d) == surfaces.First(x => x.SurfaceType == gbXMLSurfaceType.Roof).UniqueId);
-                var colour = s.Document.ActiveView.GetElementOverrides(roof.Id).SurfaceForegroundPatternColor;
-                Assert.Equal(new byte[] { 38, 15, 153 }, new[] { colour.Red, colour.Green, colour.Blue });
+                // Colour by surface type: roof, exterior wall, interior wall, floor on grade.
+                var colours = new Dictionary<gbXMLSurfaceType, string> { [gbXMLSurfaceType.Roof] = "38,15,153", [gbXMLSurfaceType.ExteriorWall] = "133,178,44",
+                    [gbXMLSurfaceType.InteriorWall] = "195,229,126", [gbXMLSurfaceType.SlabOnGrade] = "101,81,204" };
+                foreach (var shape in shapes)
+                {
+                    var type = surfaces.Single(x => x.UniqueId == AWGenericModel.GetGenericModelReference(shape)).SurfaceType;
+                    var colour = s.Document.ActiveView.GetElementOverrides(shape.Id).SurfaceForegroundPatternColor;
+                    Assert.Equal(colours[type], $"{colour.Red},{colour.Green},{colour.Blue}");
+                }
+                Assert.Equal(4, shapes.Select(d => s.Document.ActiveView.GetElementOverrides(d.Id).SurfaceForegroundPatternColor.Red).Distinct().Count());
 
                 Assert.Equal(Result.Succeeded, s.Run("RemoveWallSet"));
                 Assert.Empty(All<DirectShape>(s.Document));
@@ -353,7 +362,7 @@ shared guid={Aw_Application._guid_luminous_autonomy_room_parameter} name=AWLumin
         // ---- updaters ----
 
         [Fact]
-        public void Updaters_send_room_names_and_material_values_to_the_viewer_and_flag_a_moved_site()
+        public void Updaters_send_room_names_and_material_values_to_the_viewer_flag_a_moved_site_and_pass_a_section_box_on()
         {
             using (var s = Booted())
             {
@@ -370,11 +379,14 @@ shared guid={Aw_Application._guid_luminous_autonomy_room_parameter} name=AWLumin
                     assetElement.SetThermalAsset(asset);
                     s.Document.ActiveProjectLocation.GetSiteLocation().Latitude = 0.5;
                     s.Document.ActiveProjectLocation.SetProjectPosition(XYZ.Zero, new ProjectPosition(0, 0, 0, 0.1));
+                    Aw_Application._section_box_toggle_button.IsChecked = true;
+                    All<View3D>(s.Document).Single(v => v.Name == "Other").get_Parameter(BuiltInParameter.VIEWER_BOUND_OFFSET_FAR).Set(10.0);
                     t.Commit();
                 }
                 Assert.Equal("Cuisine", s.Viewer.ReadByKey("update_data", "update_room_name", kitchen.Id.ToString()));
                 Assert.NotEqual("1.75", s.Viewer.ReadByKey("material_update_g_value", "mat_update_conductivity", concrete.Id.ToString()));
                 Assert.True(Aw_Application._project_location_changed);
+                Assert.NotNull(SectionBoxUpdateListener.Copypaste.Box);
             }
         }
     }

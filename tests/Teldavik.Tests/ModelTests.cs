@@ -58,16 +58,17 @@ namespace Teldavik.Tests
 
         /// <summary>A dialog box of the host makes the add-in send the model state, and the next idle sends the full model:
         /// the open model translated into the viewer's node tree, written as the viewer's XML to the document's temporary file.</summary>
-        private static string SyncThroughDialogBoxAndIdle(AddinSession s)
+        private static string SyncThroughDialogBoxAndIdle(AddinSession s, out int materialDialogs)
         {
             var temp = Path.Combine(Path.GetTempPath(), s.Document.Title);
             File.Delete(temp);
             using (var export = new Answer<ExportConfigForm>(f => f.DialogResult = DialogResult.OK))
-            using (new Answer<MaterialConfig>(f => f.DialogResult = DialogResult.OK))
+            using (var materials = new Answer<MaterialConfig>(f => f.DialogResult = DialogResult.OK))
             {
                 s.Host.ShowDialogBox("TaskDialog_Save_File");
                 s.Idle();
                 Assert.Equal(1, export.Count);
+                materialDialogs = materials.Count;
             }
             return File.ReadAllText(temp);
         }
@@ -80,8 +81,9 @@ namespace Teldavik.Tests
                 s.Open();
                 Assert.Equal(Autodesk.Revit.UI.Result.Succeeded, s.Run("SetObjectMode"));
                 s.Idle();
-                string xml = SyncThroughDialogBoxAndIdle(s);
+                string xml = SyncThroughDialogBoxAndIdle(s, out int materialDialogs);
 
+                Assert.Equal(1, materialDialogs);   // the energy model's materials lack their category: the material dialog asks
                 Assert.StartsWith("<node id=\"0\" type=\"Document\"", xml);
                 foreach (var name in new[] { "Kitchen", "Living room", "Wall 30", "Slab 20", "Roof 25", "Window 120", "Concrete", "Mineral wool", "TriangleMesh_VertexIndices" })
                     Assert.Contains(name, xml);
@@ -99,7 +101,7 @@ namespace Teldavik.Tests
                 s.Open(path);
                 s.Run("SetObjectMode");
                 s.Idle();
-                string xml = SyncThroughDialogBoxAndIdle(s);
+                string xml = SyncThroughDialogBoxAndIdle(s, out _);
 
                 Assert.Contains("type=\"Building\"", xml);
                 Assert.Contains("Wall 30", xml);
