@@ -664,7 +664,7 @@ namespace teldavik
         }
 
         // The host's docking windows (WPF) are reached in a method of their own, so that the model work above
-        // runs on a host without WPF; there the call fails into Execute's catch.
+        // does not depend on them.
         private Result ArrangeDocumentWindows(string scheudle_name, string scheudle_name2)
         {
             {

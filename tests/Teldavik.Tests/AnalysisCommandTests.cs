@@ -48,7 +48,7 @@ shared guid={Aw_Application._guid_lighting_diagram_room_parameter} name=AWLighti
 shared guid={Aw_Application._guid_luminous_autonomy_room_parameter} name=AWLuminousAutonomy type=number categories=Rooms
 ";
 
-        private static readonly string Dir = Path.Combine(Path.GetTempPath(), "teldavik-analysis");
+        private static readonly string Dir = Path.Combine(Path.GetTempPath(), "teldavik-analysis-" + Guid.NewGuid().ToString("N"));
 
         // A started add-in with the box model (written to a folder of its own) open and its viewer link made.
         private static AddinSession Booted()
@@ -345,9 +345,7 @@ shared guid={Aw_Application._guid_luminous_autonomy_room_parameter} name=AWLumin
         {
             using (var s = Booted())
             {
-                // The last step, tiling the host's document windows, needs its WPF docking windows: it fails here into
-                // the command's catch, after the model work checked below.
-                s.Run("PreviewEnergyModel");
+                Assert.True(s.Run("PreviewEnergyModel", out string msg) == Result.Succeeded, msg);
                 Assert.Equal("3D Solar (Design Glazing)", s.Document.ActiveView.Name);
                 Assert.True(AreaVolumeSettings.GetAreaVolumeSettings(s.Document).ComputeVolumes);
                 Assert.NotNull(EnergyAnalysisDetailModel.GetMainEnergyAnalysisDetailModel(s.Document));

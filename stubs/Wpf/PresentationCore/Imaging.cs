@@ -89,6 +89,7 @@ namespace System.Windows
     public abstract class PresentationSource
     {
         public static PresentationSource FromVisual(System.Windows.Media.Visual visual) => null;
+        public System.Windows.Media.Visual RootVisual => null;
     }
 }
 
@@ -98,5 +99,17 @@ namespace System.Windows.Interop
     public abstract class HwndSource : System.Windows.PresentationSource
     {
         public IntPtr Handle => IntPtr.Zero;
+        public static HwndSource FromHwnd(IntPtr hwnd) => null;
+    }
+}
+
+namespace System.Windows.Media
+{
+    /// <summary>Walks the visual tree; elements here have no visual children.</summary>
+    public static class VisualTreeHelper
+    {
+        public static int GetChildrenCount(DependencyObject reference) => 0;
+        public static DependencyObject GetChild(DependencyObject reference, int childIndex) => throw new ArgumentOutOfRangeException(nameof(childIndex));
+        public static DependencyObject GetParent(DependencyObject reference) => null;
     }
 }

@@ -9,6 +9,23 @@ namespace System.Windows
 {
     public class FrameworkElement : UIElement
     {
+        public object DataContext { get; set; }
+    }
+
+    public enum GridUnitType
+    {
+        Auto = 0,
+        Pixel = 1,
+        Star = 2
+    }
+
+    /// <summary>A row or column size: a value and its unit.</summary>
+    public struct GridLength
+    {
+        public GridLength(double value, GridUnitType type) { Value = value; GridUnitType = type; }
+
+        public double Value { get; }
+        public GridUnitType GridUnitType { get; }
     }
 }
 
