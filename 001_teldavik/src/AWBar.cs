@@ -1007,7 +1007,7 @@ namespace teldavik
 
                 string table = StringLookup.Lookup("", 59315);
                 string value = "";
-                int count = Aw_Application.AW_transfer_class.getEntryCount(table, "", "");
+                int count = Aw_Application.AW_transfer_class.GetNodeCount(table, "", "");
                 List<string> entries = new List<string>();
 
                 for (int index = 0; index < count; index++)
@@ -1592,7 +1592,7 @@ namespace teldavik
                 return;
             }
 
-            Aw_Application.AW_transfer_class.startSimulation();
+            Aw_Application.AW_transfer_class.RunSimulations();
             Aw_Application._btn_aw_pause.LargeImage = Aw_Application._aw_btn_pause_icon[1];
             Aw_Application._btn_aw_play.LargeImage = Aw_Application._aw_btn_play_icon[0];
             _btn_aw_pause.GetImage().Source = Aw_Application._aw_btn_pause_icon[1];
@@ -1606,7 +1606,7 @@ namespace teldavik
                 return;
             }
 
-            Aw_Application.AW_transfer_class.pauseSimulation();
+            Aw_Application.AW_transfer_class.PauseSimulations();
             Aw_Application._btn_aw_pause.LargeImage = Aw_Application._aw_btn_pause_icon[0];
             Aw_Application._btn_aw_play.LargeImage = Aw_Application._aw_btn_play_icon[1];
             _btn_aw_pause.GetImage().Source = Aw_Application._aw_btn_pause_icon[0];

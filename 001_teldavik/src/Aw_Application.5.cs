@@ -218,7 +218,7 @@ namespace teldavik
 					}
 				}
 
-				if (AW_transfer_class.have_solar_simulations_to_undo())
+				if (AW_transfer_class.CanUndo())
 				{
 					_btn_aw_undo.Image = _aw_btn_undo_icon[0];
 				}
@@ -227,7 +227,7 @@ namespace teldavik
 					_btn_aw_undo.Image = _aw_btn_undo_icon[1];
 				}
 
-				if (AW_transfer_class.have_solar_simulations_to_redo())
+				if (AW_transfer_class.CanRedo())
 				{
 					_btn_aw_redo.Image = _aw_btn_redo_icon[0];
 				}

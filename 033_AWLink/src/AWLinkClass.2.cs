@@ -177,34 +177,6 @@ namespace AWLink
             return result;
         }
 
-        [return: MarshalAs(UnmanagedType.U1)]
-        public unsafe bool have_solar_simulations_to_undo()
-        {
-            void* pWebGl2 = p_webgl2;
-            if (pWebGl2 == null)
-            {
-                return false;
-            }
-
-            bool result = AWLink_WebGl2_CanUndo((fi*)pWebGl2);
-            SingletonSlotAf.o(this);
-            return result;
-        }
-
-        [return: MarshalAs(UnmanagedType.U1)]
-        public unsafe bool have_solar_simulations_to_redo()
-        {
-            void* pWebGl2 = p_webgl2;
-            if (pWebGl2 == null)
-            {
-                return false;
-            }
-
-            bool result = AWLink_WebGl2_CanRedo((fi*)pWebGl2);
-            SingletonSlotAf.o(this);
-            return result;
-        }
-
         // ---- state read as properties ----
 
         /// <summary>The CAD model has been sent to the viewer.</summary>
@@ -270,28 +242,6 @@ namespace AWLink
             if (pAW != null)
             {
                 AWLink_WebGl2_Trigger2DMirrored((fi*)pAW);
-            }
-
-            SingletonSlotAf.o(this);
-        }
-
-        public unsafe void startSimulation()
-        {
-            void* pAW = p_webgl2;
-            if (pAW != null)
-            {
-                AWLink_WebGl2_RunSimulations((fi*)pAW);
-            }
-
-            SingletonSlotAf.o(this);
-        }
-
-        public unsafe void pauseSimulation()
-        {
-            void* pAW = p_webgl2;
-            if (pAW != null)
-            {
-                AWLink_WebGl2_PauseSimulations((fi*)pAW);
             }
 
             SingletonSlotAf.o(this);
@@ -642,11 +592,6 @@ namespace AWLink
         public void getEntryValue(string table, string parameter_name, ref string value, string filter_name, string filter_value, int index)
         {
             GetObject(table, parameter_name, ref value, filter_name, filter_value, index);
-        }
-
-        public int getEntryCount(string table, string filter_name, string filter_value)
-        {
-            return GetNodeCount(table, filter_name, filter_value);
         }
 
         public void DataRead(string node_name, string parameter_name, ref string value)
