@@ -8,7 +8,6 @@ namespace LicenseUtility.GUI
     /// </summary>
     public class MWFFilterProperties : DataContextBase
     {
-        private LicenseManagerPageDataContext parent;
         private string searchLicenseInfo = string.Empty;
         private bool isSearchingForMWFLicenses;
         private string minYearMWFLicenses;
@@ -16,7 +15,6 @@ namespace LicenseUtility.GUI
 
         public MWFFilterProperties(LicenseManagerPageDataContext parent)
         {
-            this.parent = parent;
         }
 
         public string SearchLicenseInfo

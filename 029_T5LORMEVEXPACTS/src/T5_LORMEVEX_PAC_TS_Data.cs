@@ -5,6 +5,7 @@ using T5_LORMEVEX_PAC_TS.interne.element;
 using T5_LORMEVEX_PAC_TS.interne.elementbase;
 using T5_LORMEVEX_PAC_TS.interne;
 using RT2012.Extensions;
+using CSTB_Data;
 
 namespace T5_LORMEVEX_PAC_TS
 {

@@ -116,19 +116,16 @@ static int run_rt2012(MonoDomain *domain, char **argv)
 
 int main(int argc, char **argv)
 {
-    if (argc == 6 && strcmp(argv[1], "rt2012") == 0) {
-        mono_config_parse(NULL);
-        MonoDomain *rt_domain = mono_jit_init("monohost");
-        register_internal_calls();
-        return run_rt2012(rt_domain, argv);
-    }
-    if (argc != 4) {
+    int rt2012 = argc == 6 && strcmp(argv[1], "rt2012") == 0;
+    if (!rt2012 && argc != 4) {
         fprintf(stderr, "usage: %s <assembly folder> <input.xml> <output.xml>\n", argv[0]);
         return 2;
     }
     mono_config_parse(NULL);
     MonoDomain *domain = mono_jit_init("monohost");
     register_internal_calls();
+    if (rt2012)
+        return run_rt2012(domain, argv);
 
     MonoImage *engine = open_image(domain, argv[1], "VELLATRO.exe");
     MonoImage *tools = open_image(domain, argv[1], "VELLATROTools.dll");

@@ -23,11 +23,7 @@ namespace Autodesk.Revit.ApplicationServices
         public Autodesk.Revit.Creation.Application Create { get; }
         public string SharedParametersFilename { get; set; } = string.Empty;
         public double ShortCurveTolerance => 1.0 / 256.0;
-        public double VertexTolerance => 1.0 / 1024.0;
         public string VersionNumber => "2024";
-        public string VersionName => "2024";
-        public string VersionBuild => "24.0.0.0";
-        public string SubVersionNumber => "2024.0";
         public LanguageType Language { get; internal set; } = LanguageType.English_USA;
         public string RecordingJournalFilename { get; internal set; } = string.Empty;
         public string Username { get; internal set; } = Environment.UserName;
@@ -45,14 +41,6 @@ namespace Autodesk.Revit.ApplicationServices
         public event EventHandler<DocumentSavingEventArgs> DocumentSaving;
         public event EventHandler<ProgressChangedEventArgs> ProgressChanged;
 
-        /// <summary>A new empty project (the template is not read: the stand-in's projects start empty).</summary>
-        public Document NewProjectDocument(string templateFileName)
-        {
-            var doc = new Document(this, string.Empty, null);
-            _documents.Add(doc);
-            DocumentCreated?.Invoke(this, new DocumentCreatedEventArgs(doc, RevitAPIEventStatus.Succeeded));
-            return doc;
-        }
 
         /// <summary>Opens a model file through the reader the host session has (see CadHost.HostSession.ModelReader).</summary>
         public Document OpenDocumentFile(string fileName)
@@ -163,9 +151,7 @@ namespace Autodesk.Revit.Creation
         public CategorySet NewCategorySet() => new CategorySet();
         public InstanceBinding NewInstanceBinding(CategorySet categorySet) => new InstanceBinding(categorySet);
         public InstanceBinding NewInstanceBinding() => new InstanceBinding(new CategorySet());
-        public TypeBinding NewTypeBinding(CategorySet categorySet) => new TypeBinding(categorySet);
         public Options NewGeometryOptions() => new Options();
-        public XYZ NewXYZ(double x, double y, double z) => new XYZ(x, y, z);
     }
 
     public class ItemFactoryBase

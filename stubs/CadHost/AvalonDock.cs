@@ -79,14 +79,11 @@ namespace Xceed.Wpf.AvalonDock.Layout
         public event EventHandler ChildrenCollectionChanged;
 
         public GridLength DockWidth { get => _dockWidth == null ? new GridLength(1, GridUnitType.Star) : (GridLength)_dockWidth; set => _dockWidth = value; }
-        public GridLength DockHeight { get => _dockHeight == null ? new GridLength(1, GridUnitType.Star) : (GridLength)_dockHeight; set => _dockHeight = value; }
         public double ActualWidth { get; set; }
         public double ActualHeight { get; set; }
 
         public void InsertChildAt(int index, ILayoutElement element) => Children.Insert(index, (T)element);
         public void RemoveChild(ILayoutElement element) => Children.Remove((T)element);
-        public void RemoveChildAt(int childIndex) => Children.RemoveAt(childIndex);
-        public int IndexOfChild(ILayoutElement element) => Children.IndexOf(element as T);
         public void ReplaceChild(ILayoutElement oldElement, ILayoutElement newElement)
         {
             var i = Children.IndexOf((T)oldElement);
@@ -106,7 +103,6 @@ namespace Xceed.Wpf.AvalonDock.Layout
     {
         public LayoutDocumentPane() { }
         public LayoutDocumentPane(LayoutContent firstChild) { Children.Add(firstChild); }
-        public LayoutContent SelectedContent => Children.FirstOrDefault(c => c.IsSelected);
     }
 
     public class LayoutDocumentPaneGroup : LayoutGroup<ILayoutDocumentPane>, ILayoutDocumentPane, ILayoutPositionableElementWithActualSize
@@ -127,7 +123,6 @@ namespace Xceed.Wpf.AvalonDock.Layout
         public int ChildrenCount => _rootPanel == null ? 0 : 1;
         public void RemoveChild(ILayoutElement element) { if (element == _rootPanel) _rootPanel = null; }
         public void ReplaceChild(ILayoutElement oldElement, ILayoutElement newElement) { if (oldElement == _rootPanel) RootPanel = (LayoutPanel)newElement; }
-        public LayoutContent ActiveContent => this.Descendents().OfType<LayoutContent>().FirstOrDefault(c => c.IsActive);
     }
 
     public abstract class LayoutContent : LayoutElement
@@ -146,7 +141,6 @@ namespace Xceed.Wpf.AvalonDock.Layout
         }
         public bool IsFloating { get; internal set; }
         public double FloatingHeight { get; set; }
-        public double FloatingWidth { get; set; }
         public ImageSource IconSource { get => (ImageSource)_iconSource; set => _iconSource = value; }
         public event EventHandler Closed;
         public event EventHandler IsActiveChanged;

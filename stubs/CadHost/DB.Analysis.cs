@@ -35,7 +35,6 @@ namespace Autodesk.Revit.DB.Analysis
     {
         public AnalysisDisplayColoredSurfaceSettings() { }
         public bool ShowGridLines { get; set; }
-        public bool ShowContourLines { get; set; }
         public int Transparency { get; set; }
     }
 
@@ -44,14 +43,10 @@ namespace Autodesk.Revit.DB.Analysis
         public AnalysisDisplayLegendSettings() { }
         public bool ShowLegend { get; set; } = true;
         public bool ShowDataDescription { get; set; } = true;
-        public bool ShowDataName { get; set; } = true;
-        public bool ShowUnits { get; set; } = true;
         public double Rounding { get; set; }
         public int NumberOfSteps { get; set; } = 10;
         public ElementId TextTypeId { get; set; } = ElementId.InvalidElementId;
         public double Width { get; set; }
-        public double ColorRangeHeight { get; set; }
-        public double ColorRangeWidth { get; set; }
     }
 
     public class AnalysisDisplayLegend : Element
@@ -76,9 +71,7 @@ namespace Autodesk.Revit.DB.Analysis
 
         public AnalysisDisplayColorSettings GetColorSettings() => _colors == null ? null : new AnalysisDisplayColorSettings(_colors);
         public void SetColorSettings(AnalysisDisplayColorSettings colorSettings) { _colors = colorSettings; Touch(null); }
-        public AnalysisDisplayColoredSurfaceSettings GetColoredSurfaceSettings() => _surface;
         public void SetColoredSurfaceSettings(AnalysisDisplayColoredSurfaceSettings coloredSurfaceSettings) { _surface = coloredSurfaceSettings; Touch(null); }
-        public AnalysisDisplayLegendSettings GetLegendSettings() => _legend;
         public void SetLegendSettings(AnalysisDisplayLegendSettings legendSettings) { _legend = legendSettings; Touch(null); }
     }
 
@@ -91,15 +84,11 @@ namespace Autodesk.Revit.DB.Analysis
         public string Description { get; set; }
         public ElementId AnalysisDisplayStyleId { get; set; } = ElementId.InvalidElementId;
         public bool IsVisible { get; set; } = true;
-        public int CurrentUnits { get; set; }
         public void SetUnits(IList<string> names, IList<double> multipliers)
         {
             if (names.Count != multipliers.Count) throw new Autodesk.Revit.Exceptions.ArgumentException("names and multipliers differ in size.");
             _unitNames = names.ToList(); _multipliers = multipliers.ToList();
         }
-        public int GetNumberOfUnits() => _unitNames.Count;
-        public string GetUnitsName(int index) => _unitNames[index];
-        public double GetUnitsMultiplier(int index) => _multipliers[index];
         internal AnalysisResultSchema Copy() => (AnalysisResultSchema)MemberwiseClone();
     }
 
@@ -144,7 +133,6 @@ namespace Autodesk.Revit.DB.Analysis
         private AnalysisDisplayLegend _legend;
 
         public int NumberOfMeasurements { get; private set; }
-        public ElementId ViewId => OwnerViewId;
 
         public static SpatialFieldManager GetSpatialFieldManager(View view)
             => view.Document.FieldManagers.TryGetValue(view.Id.Value, out var m) && m.IsValidObject ? m : null;
@@ -166,14 +154,12 @@ namespace Autodesk.Revit.DB.Analysis
         public IList<int> GetRegisteredResults() => Enumerable.Range(0, _schemas.Count).Where(i => _schemas[i] != null).ToList();
         public AnalysisResultSchema GetResultSchema(int idx) => _schemas[idx].Copy();
         public void SetResultSchema(int idx, AnalysisResultSchema resultSchema) { _schemas[idx] = resultSchema.Copy(); Touch(null); }
-        public bool IsResultSchemaNameUnique(string name, int resultIndexToSkip) => !_schemas.Where((s, i) => i != resultIndexToSkip && s != null).Any(s => s.Name == name);
 
         public void SetMeasurementNames(IList<string> names)
         {
             if (names.Count != NumberOfMeasurements) throw new Autodesk.Revit.Exceptions.ArgumentException("One name per measurement is needed.");
             _measurementNames = names.ToList();
         }
-        public IList<string> GetMeasurementNames() => _measurementNames.ToList();
 
         public int AddSpatialFieldPrimitive() => AddSpatialFieldPrimitive(null);
         public int AddSpatialFieldPrimitive(Reference reference)
@@ -224,8 +210,6 @@ namespace Autodesk.Revit.DB.Analysis
         public gbXMLExportComplexity ExportComplexity { get; set; } = gbXMLExportComplexity.Simple;
         public gbXMLExportBuildingEnvelope BuildingEnvelopeDeterminationMethod { get; set; } = gbXMLExportBuildingEnvelope.UseFunctionParameter;
         public gbXMLBuildingType BuildingType { get; set; } = gbXMLBuildingType.Office;
-        public double SliverSpaceTolerance { get; set; } = 1.0;
-        public bool IncludeThermalProperties { get; set; }
         public bool UseCurrentViewOnly { get; set; }
         public static EnergyDataSettings GetFromDocument(Document document) => document.AllElements.OfType<EnergyDataSettings>().FirstOrDefault();
     }
@@ -237,7 +221,6 @@ namespace Autodesk.Revit.DB.Analysis
         public EnergyModelType EnergyModelType { get; set; } = EnergyModelType.SpatialElement;
         public bool ExportMullions { get; set; } = true;
         public bool IncludeShadingSurfaces { get; set; }
-        public bool SimplifyCurtainSystems { get; set; }
     }
 
     public class Polyloop
@@ -245,16 +228,13 @@ namespace Autodesk.Revit.DB.Analysis
         private readonly List<XYZ> _points;
         internal Polyloop(IEnumerable<XYZ> points) { _points = points.ToList(); }
         public IList<XYZ> GetPoints() => _points.ToList();
-        public int NumberOfPoints => _points.Count;
         public XYZ GetCenter() => _points.Aggregate(XYZ.Zero, (a, p) => a + p) / Math.Max(1, _points.Count);
-        public XYZ GetNormal() => new PlanarFace(_points).FaceNormal;
         public double CalculatePerimeter()
         {
             double s = 0;
             for (int i = 0; i < _points.Count; i++) s += _points[i].DistanceTo(_points[(i + 1) % _points.Count]);
             return s;
         }
-        public double CalculateArea() => new PlanarFace(_points).Area;
     }
 
     public class EnergyAnalysisSpace : Element
@@ -262,10 +242,8 @@ namespace Autodesk.Revit.DB.Analysis
         internal ElementId SpatialElementId = ElementId.InvalidElementId;
         public string CADObjectUniqueId { get; internal set; } = string.Empty;
         public string SpaceName { get; internal set; } = string.Empty;
-        public string ComposedName => SpaceName;
         public double Area { get; internal set; }
         public double AnalyticalVolume { get; internal set; }
-        public ElementId GetSpatialElementId() => SpatialElementId;
         public IList<EnergyAnalysisSurface> GetAnalyticalSurfaces()
             => Document.AllElements.OfType<EnergyAnalysisSurface>().Where(s => s.SpaceId == Id || s.AdjacentSpaceId == Id).ToList();
     }
@@ -285,7 +263,6 @@ namespace Autodesk.Revit.DB.Analysis
         public double Height { get; internal set; }
         public double Tilt { get; internal set; }
         public double Azimuth { get; internal set; }
-        public string SurfaceName => Name;
         public EnergyAnalysisSpace GetAnalyticalSpace() => Document.GetElement(SpaceId) as EnergyAnalysisSpace;
         public EnergyAnalysisSpace GetAdjacentAnalyticalSpace() => Document.GetElement(AdjacentSpaceId) as EnergyAnalysisSpace;
         public IList<Polyloop> GetPolyloops() => Loop == null ? new List<Polyloop>() : new List<Polyloop> { Loop };
@@ -299,8 +276,6 @@ namespace Autodesk.Revit.DB.Analysis
         public string CADObjectUniqueId { get; internal set; } = string.Empty;
         public string CADLinkUniqueId { get; internal set; } = string.Empty;
         public gbXMLOpeningType OpeningType { get; internal set; }
-        public string OpeningName => Name;
-        public EnergyAnalysisSurface GetAnalyticalSurface() => Document.GetElement(SurfaceId) as EnergyAnalysisSurface;
     }
 
     /// <summary>
@@ -485,6 +460,5 @@ namespace Autodesk.Revit.DB.Analysis
         public IList<EnergyAnalysisSpace> GetAnalyticalSpaces() => Document.AllElements.OfType<EnergyAnalysisSpace>().ToList();
         public IList<EnergyAnalysisSurface> GetAnalyticalSurfaces() => Document.AllElements.OfType<EnergyAnalysisSurface>().ToList();
         public IList<EnergyAnalysisOpening> GetAnalyticalOpenings() => Document.AllElements.OfType<EnergyAnalysisOpening>().ToList();
-        public IList<EnergyAnalysisSurface> GetAnalyticalShadingSurfaces() => new List<EnergyAnalysisSurface>();
     }
 }

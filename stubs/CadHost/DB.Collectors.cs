@@ -101,16 +101,9 @@ namespace Autodesk.Revit.DB
 
         public FilteredElementCollector OfClass(Type type) { _filters.Add(new ElementClassFilter(type)); return this; }
         public FilteredElementCollector OfCategory(BuiltInCategory category) { _filters.Add(new ElementCategoryFilter(category)); return this; }
-        public FilteredElementCollector OfCategoryId(ElementId categoryId) { _filters.Add(new ElementCategoryFilter(categoryId)); return this; }
         public FilteredElementCollector WhereElementIsNotElementType() { _filters.Add(new ElementIsElementTypeFilter(true)); return this; }
         public FilteredElementCollector WhereElementIsElementType() { _filters.Add(new ElementIsElementTypeFilter(false)); return this; }
         public FilteredElementCollector WherePasses(ElementFilter filter) { _filters.Add(filter); return this; }
-        public FilteredElementCollector Excluding(ICollection<ElementId> idsToExclude)
-        {
-            var ids = new HashSet<long>(idsToExclude.Select(i => i.Value));
-            _filters.Add(new PredicateFilter(e => !ids.Contains(e.Id.Value)));
-            return this;
-        }
         public FilteredElementCollector UnionWith(FilteredElementCollector other) { _unions.Add(other); return this; }
 
         private IEnumerable<Element> Run()
@@ -129,9 +122,6 @@ namespace Autodesk.Revit.DB
 
         public IList<Element> ToElements() => Run().ToList();
         public ICollection<ElementId> ToElementIds() => Run().Select(e => e.Id).ToList();
-        public Element FirstElement() => Run().FirstOrDefault();
-        public ElementId FirstElementId() => FirstElement()?.Id ?? ElementId.InvalidElementId;
-        public int GetElementCount() => Run().Count();
         public IEnumerator<Element> GetEnumerator() => Run().GetEnumerator();
         IEnumerator IEnumerable.GetEnumerator() => GetEnumerator();
         public void Dispose() { }

@@ -40,7 +40,6 @@ namespace Autodesk.Revit.DB
     {
         public WorksetId(int id) { IntegerValue = id; }
         public int IntegerValue { get; }
-        public static WorksetId InvalidWorksetId { get; } = new WorksetId(-1);
     }
 
     public enum ElementOnPhaseStatus { None, Past, Existing, Demolished, New, Temporary, Future }
@@ -159,9 +158,6 @@ namespace Autodesk.Revit.DB
         }
 
         public static ChangeType GetChangeTypeAny() => new ChangeType(0);
-        public static ChangeType GetChangeTypeElementAddition() => new ChangeType(1);
-        public static ChangeType GetChangeTypeElementDeletion() => new ChangeType(2);
-        public static ChangeType GetChangeTypeGeometry() => new ChangeType(4);
         public static ChangeType GetChangeTypeParameter(ElementId parameterId) => new ChangeType(3, parameterId);
         public static ChangeType GetChangeTypeParameter(Parameter parameter) => new ChangeType(3, parameter.Id);
 
@@ -348,7 +344,6 @@ namespace Autodesk.Revit.DB
         internal Definition(string name) { Name = name; }
         public string Name { get; }
         public ForgeTypeId GetDataType() => DataType;
-        public ForgeTypeId GetGroupTypeId() => GroupTypeId.General;
 
         internal StorageType Storage
         {
@@ -399,7 +394,6 @@ namespace Autodesk.Revit.DB
     {
         internal ExternalDefinition Definition;
         public Guid GuidValue => Definition.GUID;
-        public InternalDefinition GetDefinition() => new InternalDefinition(Definition.Name, Definition.GetDataType());
 
         public static SharedParameterElement Lookup(Document document, Guid guid)
             => document.AllElements.OfType<SharedParameterElement>().FirstOrDefault(s => s.GuidValue == guid);

@@ -75,8 +75,6 @@ namespace Autodesk.Revit.DB
         public bool IsFamilyDocument { get; internal set; }
         public bool IsReadOnly { get; internal set; }
         public bool IsModified { get; internal set; }
-        public bool IsModifiable => OpenTransaction != null;
-        public bool IsLinked { get; internal set; }
         public bool IsValidObject => !_closed;
         public View ActiveView { get; internal set; }
 

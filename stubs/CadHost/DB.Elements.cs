@@ -21,20 +21,16 @@ namespace Autodesk.Revit.DB
     public class Level : Element
     {
         public double Elevation { get; set; }
-        public double ProjectElevation => Elevation;
     }
 
     public class HostObject : Element
     {
-        public IList<ElementId> FindInserts(bool addRectOpenings, bool includeShadows, bool includeEmbeddedWalls, bool includeSharedEmbeddedInserts)
-            => Document.AllElements.OfType<FamilyInstance>().Where(f => f.HostId == Id).Select(f => f.Id).ToList();
     }
 
     public class HostObjAttributes : ElementType
     {
         internal CompoundStructure Structure;
         public CompoundStructure GetCompoundStructure() => Structure;
-        public void SetCompoundStructure(CompoundStructure structure) { Structure = structure; Touch(null); }
         internal override void CopyStateTo(Element copy) { ((HostObjAttributes)copy).Structure = Structure; }
     }
 
@@ -56,7 +52,6 @@ namespace Autodesk.Revit.DB
         public WallType WallType => Document?.GetElement(TypeId) as WallType;
         public double Width => WallType?.Width ?? 0.0;
         public CurtainGrid CurtainGrid { get; internal set; }
-        public bool Flipped { get; internal set; }
         public XYZ Orientation { get; internal set; } = XYZ.BasisY;
     }
 
@@ -87,7 +82,6 @@ namespace Autodesk.Revit.DB
         public double Width { get; set; }
         public MaterialFunctionAssignment Function { get; set; }
         public ElementId MaterialId { get; set; } = ElementId.InvalidElementId;
-        public int LayerId { get; internal set; }
     }
 
     public class CompoundStructure : APIObject
@@ -96,7 +90,6 @@ namespace Autodesk.Revit.DB
         private CompoundStructure(IList<CompoundStructureLayer> layers) { _layers = layers.ToList(); }
         public static CompoundStructure CreateSimpleCompoundStructure(IList<CompoundStructureLayer> layers) => new CompoundStructure(layers);
         public IList<CompoundStructureLayer> GetLayers() => _layers.ToList();
-        public int LayerCount => _layers.Count;
         public double GetWidth() => _layers.Sum(l => l.Width);
     }
 
@@ -122,8 +115,6 @@ namespace Autodesk.Revit.DB
     {
         internal readonly List<ElementId> SymbolIds = new List<ElementId>();
         public ISet<ElementId> GetFamilySymbolIds() => new HashSet<ElementId>(SymbolIds.Where(i => Document.GetElement(i) != null));
-        public Category FamilyCategory => Category;
-        public bool IsInPlace => false;
     }
 
     public class FamilySymbol : ElementType
@@ -170,19 +161,8 @@ namespace Autodesk.Revit.DB
         public Autodesk.Revit.DB.Architecture.Room ToRoom => Document?.GetElement(ToRoomId) as Autodesk.Revit.DB.Architecture.Room;
         public Autodesk.Revit.DB.Architecture.Room Room => FromRoom ?? ToRoom;
         public XYZ FacingOrientation { get; internal set; } = XYZ.BasisY;
-        public XYZ HandOrientation { get; internal set; } = XYZ.BasisX;
         public Autodesk.Revit.DB.Structure.StructuralType StructuralType { get; internal set; }
 
-        public Transform GetTransform()
-        {
-            var t = Transform.Identity;
-            if (Location is LocationPoint lp)
-            {
-                t = Transform.CreateRotation(XYZ.BasisZ, lp.Rotation);
-                t.Origin = lp.Point;
-            }
-            return t;
-        }
     }
 
     public class PanelType : ElementType { }
@@ -204,13 +184,9 @@ namespace Autodesk.Revit.DB
 
         public Color Color { get => _color; set { _color = value; Touch(null); } }
         public int Transparency { get; set; }
-        public int Shininess { get; set; }
-        public int Smoothness { get; set; }
         public string MaterialCategory { get; set; } = string.Empty;
         public string MaterialClass { get; set; } = string.Empty;
         public ElementId ThermalAssetId { get => _thermalAssetId; set { _thermalAssetId = value ?? ElementId.InvalidElementId; Touch(null); } }
-        public ElementId StructuralAssetId { get; set; } = ElementId.InvalidElementId;
-        public ElementId AppearanceAssetId { get; set; } = ElementId.InvalidElementId;
         public ElementId SurfaceForegroundPatternId { get; set; } = ElementId.InvalidElementId;
 
         public static ElementId Create(Document document, string name)
@@ -244,11 +220,7 @@ namespace Autodesk.Revit.DB
         public double ThermalConductivity { get; set; }
         public double SpecificHeat { get; set; }
         public double Density { get; set; }
-        public double Emissivity { get; set; }
         public double Permeability { get; set; }
-        public double Porosity { get; set; }
-        public double Reflectivity { get; set; }
-        public double ElectricalResistivity { get; set; }
         public bool TransmitsLight { get; set; }
         internal ThermalAsset Copy() => (ThermalAsset)MemberwiseClone();
     }
@@ -298,7 +270,6 @@ namespace Autodesk.Revit.DB
     {
         public string Number { get => BuiltIn(BuiltInParameter.PROJECT_NUMBER, StorageType.String).AsString(); set => BuiltIn(BuiltInParameter.PROJECT_NUMBER, StorageType.String).Set(value); }
         public string Address { get => BuiltIn(BuiltInParameter.PROJECT_ADDRESS, StorageType.String).AsString(); set => BuiltIn(BuiltInParameter.PROJECT_ADDRESS, StorageType.String).Set(value); }
-        public string BuildingName { get => BuiltIn(BuiltInParameter.PROJECT_BUILDING_NAME, StorageType.String).AsString(); set => BuiltIn(BuiltInParameter.PROJECT_BUILDING_NAME, StorageType.String).Set(value); }
     }
 
     public class SiteLocation : Element
@@ -309,7 +280,6 @@ namespace Autodesk.Revit.DB
         /// <summary>Radians.</summary>
         public double Longitude { get => _longitude; set { _longitude = value; Touch(null); } }
         public double Elevation { get; set; }
-        public double TimeZone { get; set; }
         public string PlaceName { get; set; } = string.Empty;
     }
 
@@ -437,8 +407,6 @@ namespace Autodesk.Revit.DB
             var cat = Category.GetCategory(document, categoryId) ?? throw new Autodesk.Revit.Exceptions.ArgumentException("Not a category of this document.");
             return document.AddElement(new DirectShape { Category = cat, Name = string.Empty });
         }
-        public string ApplicationId { get; set; } = string.Empty;
-        public string ApplicationDataId { get; set; } = string.Empty;
         public void SetShape(IList<GeometryObject> shape)
         {
             Shape.Clear();
@@ -446,7 +414,6 @@ namespace Autodesk.Revit.DB
             foreach (var s in shape.OfType<Solid>()) s.SetOwner(this);
             Touch(null);
         }
-        public void AppendShape(IList<GeometryObject> shape) { Shape.AddRange(shape); foreach (var s in shape.OfType<Solid>()) s.SetOwner(this); Touch(null); }
     }
 
     public class CurveElement : Element
@@ -460,7 +427,6 @@ namespace Autodesk.Revit.DB
     public class SketchPlane : Element
     {
         internal Plane PlaneData;
-        public Plane GetPlane() => PlaneData;
         public static SketchPlane Create(Document document, Plane plane) => document.AddElement(new SketchPlane { PlaneData = plane, Name = string.Empty });
     }
 
@@ -526,6 +492,5 @@ namespace Autodesk.Revit.DB
         public AddInId(Guid val) { GUID = val; }
         public Guid GUID { get; }
         public Guid GetGUID() => GUID;
-        public string GetAddInName() => string.Empty;
     }
 }

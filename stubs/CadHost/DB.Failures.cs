@@ -37,12 +37,9 @@ namespace Autodesk.Revit.DB
 
     public class FailureMessage
     {
-        private readonly List<ElementId> _failing = new List<ElementId>();
         public FailureMessage(FailureDefinitionId id) { FailureDefinitionId = id; }
         public FailureDefinitionId FailureDefinitionId { get; }
-        public FailureMessage SetFailingElement(ElementId id) { _failing.Clear(); _failing.Add(id); return this; }
-        public FailureMessage SetFailingElements(ICollection<ElementId> idsToSet) { _failing.Clear(); _failing.AddRange(idsToSet); return this; }
-        public ICollection<ElementId> GetFailingElements() => _failing.ToList();
+        public FailureMessage SetFailingElement(ElementId id) => this;
         public FailureSeverity GetSeverity()
             => FailureDefinition.Registry.TryGetValue(FailureDefinitionId.Guid, out var d) ? d.Severity : FailureSeverity.Warning;
         public string GetDescriptionText()
@@ -61,8 +58,6 @@ namespace Autodesk.Revit.DB
         internal FailureMessageAccessor(FailureMessage message) { _message = message; }
         public FailureSeverity GetSeverity() => _message.GetSeverity();
         public string GetDescriptionText() => _message.GetDescriptionText();
-        public FailureDefinitionId GetFailureDefinitionId() => _message.FailureDefinitionId;
-        public ICollection<ElementId> GetFailingElementIds() => _message.GetFailingElements();
         internal FailureMessage Message => _message;
     }
 
@@ -74,9 +69,7 @@ namespace Autodesk.Revit.DB
         public IList<FailureMessageAccessor> GetFailureMessages() => _document.PostedFailures.Select(m => new FailureMessageAccessor(m)).ToList();
         public IList<FailureMessageAccessor> GetFailureMessages(FailureSeverity severity) => GetFailureMessages().Where(m => m.GetSeverity() == severity).ToList();
         public void DeleteWarning(FailureMessageAccessor failure) => _document.PostedFailures.Remove(failure.Message);
-        public void DeleteAllWarnings() => _document.PostedFailures.RemoveAll(m => m.GetSeverity() == FailureSeverity.Warning);
         public FailureSeverity GetSeverity() => _document.PostedFailures.Count == 0 ? FailureSeverity.None : _document.PostedFailures.Max(m => m.GetSeverity());
-        public string GetTransactionName() => _document.OpenTransaction?.GetName() ?? string.Empty;
     }
 
     public interface IFailuresPreprocessor
@@ -89,9 +82,6 @@ namespace Autodesk.Revit.DB
         internal IFailuresPreprocessor Preprocessor;
         internal FailureHandlingOptions() { }
         public FailureHandlingOptions SetFailuresPreprocessor(IFailuresPreprocessor preprocessor) { Preprocessor = preprocessor; return this; }
-        public IFailuresPreprocessor GetFailuresPreprocessor() => Preprocessor;
-        public FailureHandlingOptions SetClearAfterRollback(bool clearAfterRollback) => this;
-        public FailureHandlingOptions SetForcedModalHandling(bool forcedModal) => this;
     }
 
     // ---- updaters ----
@@ -107,7 +97,6 @@ namespace Autodesk.Revit.DB
         public AddInId AddInId { get; }
         public Guid Guid { get; }
         public Guid GetGUID() => Guid;
-        public AddInId GetAddInId() => AddInId;
         public override bool Equals(object obj) => obj is UpdaterId o && o.Guid == Guid;
         public override int GetHashCode() => Guid.GetHashCode();
     }
@@ -133,7 +122,6 @@ namespace Autodesk.Revit.DB
         public ICollection<ElementId> GetAddedElementIds() => _added.ToList();
         public ICollection<ElementId> GetModifiedElementIds() => _modified.ToList();
         public ICollection<ElementId> GetDeletedElementIds() => _deleted.ToList();
-        public bool IsChangeTriggered(ElementId id, ChangeType type) => _added.Contains(id) || _modified.Contains(id) || _deleted.Contains(id);
     }
 
     /// <summary>Keeps the registered updaters and their triggers; runs them when a transaction commits.</summary>
@@ -162,12 +150,8 @@ namespace Autodesk.Revit.DB
 
         public static void RegisterUpdater(IUpdater updater, Document document, bool isOptional) => RegisterUpdater(updater, isOptional);
 
-        public static bool IsUpdaterRegistered(UpdaterId id) => Entries.ContainsKey(id.Guid);
-        public static bool IsUpdaterEnabled(UpdaterId id) => Get(id).Enabled;
-        public static void UnregisterUpdater(UpdaterId id) => Entries.Remove(id.Guid);
         public static void AddTrigger(UpdaterId id, ElementFilter filter, ChangeType change) => Get(id).Triggers.Add((filter, change));
         public static void AddTrigger(UpdaterId id, Document document, ElementFilter filter, ChangeType change) => AddTrigger(id, filter, change);
-        public static void RemoveAllTriggers(UpdaterId id) => Get(id).Triggers.Clear();
         public static void EnableUpdater(UpdaterId id) => Get(id).Enabled = true;
         public static void DisableUpdater(UpdaterId id) => Get(id).Enabled = false;
 

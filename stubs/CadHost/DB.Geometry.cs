@@ -30,7 +30,6 @@ namespace Autodesk.Revit.DB
         public double GetLength() => Math.Sqrt(X * X + Y * Y + Z * Z);
         public double DistanceTo(XYZ source) => Subtract(source).GetLength();
         public bool IsZeroLength() => GetLength() < 1e-9;
-        public bool IsUnitLength() => Math.Abs(GetLength() - 1.0) < 1e-9;
         public bool IsAlmostEqualTo(XYZ source) => DistanceTo(source) < 1e-9;
         public bool IsAlmostEqualTo(XYZ source, double tolerance) => DistanceTo(source) < tolerance;
         public XYZ Normalize() { var l = GetLength(); return l < 1e-12 ? new XYZ(0, 0, 0) : Divide(l); }
@@ -85,7 +84,6 @@ namespace Autodesk.Revit.DB
         public XYZ BasisX { get; set; } = XYZ.BasisX;
         public XYZ BasisY { get; set; } = XYZ.BasisY;
         public XYZ BasisZ { get; set; } = XYZ.BasisZ;
-        public bool IsIdentity => Origin.IsZeroLength() && BasisX.IsAlmostEqualTo(XYZ.BasisX) && BasisY.IsAlmostEqualTo(XYZ.BasisY) && BasisZ.IsAlmostEqualTo(XYZ.BasisZ);
 
         public static Transform Identity => new Transform();
 
@@ -165,7 +163,6 @@ namespace Autodesk.Revit.DB
     {
         internal Element Owner;
         public ElementId GraphicsStyleId { get; internal set; } = ElementId.InvalidElementId;
-        public bool IsElementGeometry => true;
         public Visibility Visibility => Visibility.Visible;
     }
 
@@ -183,7 +180,6 @@ namespace Autodesk.Revit.DB
             return a + (b - a) * t;
         }
         public abstract Curve CreateTransformed(Transform transform);
-        public IList<XYZ> Tessellate() => new List<XYZ> { GetEndPoint(0), GetEndPoint(1) };
     }
 
     public class Line : Curve
@@ -254,9 +250,6 @@ namespace Autodesk.Revit.DB
             return loop;
         }
         public void Append(Curve curve) => _curves.Add(curve);
-        public int NumberOfCurves() => _curves.Count;
-        public double GetExactLength() => _curves.Sum(c => c.Length);
-        public bool IsOpen() => _curves.Count == 0 || !_curves[0].GetEndPoint(0).IsAlmostEqualTo(_curves[_curves.Count - 1].GetEndPoint(1), 1e-6);
         internal List<XYZ> Points() => _curves.Select(c => c.GetEndPoint(0)).ToList();
         public IEnumerator<Curve> GetEnumerator() => _curves.GetEnumerator();
         IEnumerator IEnumerable.GetEnumerator() => GetEnumerator();
@@ -390,7 +383,6 @@ namespace Autodesk.Revit.DB
             foreach (var f in faces) { f.Index = i++; Faces.Items.Add(f); }
         }
         public FaceArray Faces { get; } = new FaceArray();
-        public double SurfaceArea => Faces.Items.Sum(f => f.Area);
         public double Volume
         {
             get
@@ -446,7 +438,6 @@ namespace Autodesk.Revit.DB
         private readonly uint[] _index;
         internal MeshTriangle(Mesh mesh, int a, int b, int c) { _mesh = mesh; _index = new[] { (uint)a, (uint)b, (uint)c }; }
         public uint get_Index(int idx) => _index[idx];
-        public XYZ get_Vertex(int idx) => _mesh.VerticesList[(int)_index[idx]];
     }
 
     public class GeometryElement : GeometryObject, IEnumerable<GeometryObject>
@@ -463,7 +454,6 @@ namespace Autodesk.Revit.DB
         private readonly GeometryElement _symbolGeometry;
         internal GeometryInstance(GeometryElement symbolGeometry, Transform transform) { _symbolGeometry = symbolGeometry; Transform = transform; }
         public Transform Transform { get; }
-        public GeometryElement GetSymbolGeometry() => _symbolGeometry;
         public GeometryElement GetInstanceGeometry() => _symbolGeometry.GetTransformed(Transform);
     }
 
@@ -473,7 +463,6 @@ namespace Autodesk.Revit.DB
     {
         public Options() { }
         public bool ComputeReferences { get; set; }
-        public bool IncludeNonVisibleObjects { get; set; }
         public ViewDetailLevel DetailLevel { get; set; } = ViewDetailLevel.Medium;
         public View View { get; set; }
     }
@@ -519,11 +508,6 @@ namespace Autodesk.Revit.DB
             e.Location?.Rotate(axis, angle);
         }
 
-        public static void MoveElement(Document document, ElementId elementId, XYZ translation)
-        {
-            var e = document.GetElement(elementId) ?? throw new Autodesk.Revit.Exceptions.ArgumentException("The element does not exist in the document.");
-            e.Location?.Move(translation);
-        }
     }
 
     public static class GeometryCreationUtilities
@@ -569,7 +553,6 @@ namespace Autodesk.Revit.DB
         }
         public Reference(Element element) : this(element, -1) { }
         public ElementId ElementId { get; }
-        public ElementId LinkedElementId => ElementId.InvalidElementId;
         public XYZ GlobalPoint { get; internal set; }
         public UV UVPoint { get; internal set; }
         public ElementReferenceType ElementReferenceType => FaceIndex >= 0 ? ElementReferenceType.REFERENCE_TYPE_SURFACE : ElementReferenceType.REFERENCE_TYPE_NONE;
@@ -592,7 +575,6 @@ namespace Autodesk.Revit.DB
         internal ReferenceWithContext(Reference reference, double proximity) { _reference = reference; Proximity = proximity; }
         public double Proximity { get; }
         public Reference GetReference() => _reference;
-        public Transform GetInstanceTransform() => Transform.Identity;
     }
 
     /// <summary>Casts rays against the planar faces of the elements that pass the filter and are shown in the 3D view.</summary>

@@ -41,7 +41,6 @@ namespace Autodesk.Revit.DB.Events
         public ICollection<ElementId> GetModifiedElementIds() => _modified.ToList();
         public ICollection<ElementId> GetModifiedElementIds(ElementFilter filter) => _modified.Where(i => filter.PassesFilter(_document.GetElement(i))).ToList();
         public ICollection<ElementId> GetDeletedElementIds() => _deleted.ToList();
-        public ICollection<string> GetTransactionNames() => _transactionName == null ? new List<string>() : new List<string> { _transactionName };
     }
 
     public class DocumentOpeningEventArgs : RevitAPIPreEventArgs
@@ -69,7 +68,6 @@ namespace Autodesk.Revit.DB.Events
     {
         internal DocumentClosingEventArgs(Document document) { Document = document; Cancellable = true; }
         public Document Document { get; }
-        public int DocumentId => Document.GetHashCode();
     }
 
     public class DocumentSavingEventArgs : RevitAPIPreEventArgs
@@ -94,7 +92,6 @@ namespace Autodesk.Revit.DB.Events
         public ProgressStage Stage { get; }
         public int Position { get; }
         public int UpperRange { get; }
-        public int LowerRange => 0;
     }
 }
 
@@ -102,8 +99,6 @@ namespace Autodesk.Revit.DB.Architecture
 {
     public class Room : SpatialElement
     {
-        public double UnboundedHeight { get; internal set; }
-        public bool IsPointInRoom(XYZ point) => SolidOf()?.GetBoundingBox().Contains(point) ?? false;
     }
 }
 
@@ -139,9 +134,4 @@ namespace Autodesk.Revit.DB.ExternalService
 namespace Autodesk.Revit.DB.ExtensibleStorage
 {
     public class Schema { }
-}
-
-namespace Autodesk.Revit.DB.Visual
-{
-    public class Asset { }
 }

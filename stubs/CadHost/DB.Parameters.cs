@@ -42,8 +42,6 @@ namespace Autodesk.Revit.DB
         public BuiltInCategory BuiltInCategory { get; }
         public CategoryType CategoryType { get; }
         public Material Material { get; set; }
-        public bool AllowsBoundParameters => CategoryType == CategoryType.Model || BuiltInCategory == BuiltInCategory.OST_Materials || BuiltInCategory == BuiltInCategory.OST_ProjectInformation || CategoryType == CategoryType.AnalyticalModel;
-        public bool IsVisibleInUI => true;
         public Category Parent => null;
 
         public bool get_AllowsVisibilityControl(View view) => CategoryType == CategoryType.Model || CategoryType == CategoryType.AnalyticalModel || CategoryType == CategoryType.Annotation;
@@ -90,7 +88,6 @@ namespace Autodesk.Revit.DB
             return true;
         }
         public bool Contains(Category category) => category != null && _items.Any(c => c.Id == category.Id);
-        public int Erase(Category category) => _items.RemoveAll(c => c.Id == category.Id);
         public void Clear() => _items.Clear();
         public IEnumerator GetEnumerator() => _items.GetEnumerator();
     }
@@ -188,7 +185,6 @@ namespace Autodesk.Revit.DB
         public Guid GUID { get; set; } = Guid.Empty;
         public bool Visible { get; set; } = true;
         public bool UserModifiable { get; set; } = true;
-        public bool HideWhenNoValue { get; set; }
         public string Description { get; set; } = string.Empty;
     }
 
@@ -330,8 +326,6 @@ namespace Autodesk.Revit.DB
         public static ForgeTypeId General { get; } = new ForgeTypeId("group:general");
         public static ForgeTypeId Data { get; } = new ForgeTypeId("group:data");
         public static ForgeTypeId Text { get; } = new ForgeTypeId("group:text");
-        public static ForgeTypeId IdentityData { get; } = new ForgeTypeId("group:identitydata");
-        public static ForgeTypeId EnergyAnalysis { get; } = new ForgeTypeId("group:energyanalysis");
     }
 
     public static class SpecTypeId
@@ -429,7 +423,6 @@ namespace Autodesk.Revit.DB
             return u;
         }
 
-        public static bool IsUnit(ForgeTypeId unitTypeId) => unitTypeId != null && Units.ContainsKey(unitTypeId.TypeId);
 
         public static double ConvertToInternalUnits(double value, ForgeTypeId unitTypeId)
         {

@@ -45,7 +45,6 @@ namespace Autodesk.Revit.DB
         public OverrideGraphicSettings SetSurfaceForegroundPatternColor(Color color) { SurfaceForegroundPatternColor = color; return this; }
         public OverrideGraphicSettings SetSurfaceForegroundPatternId(ElementId fillPatternId) { SurfaceForegroundPatternId = fillPatternId; return this; }
         public OverrideGraphicSettings SetSurfaceForegroundPatternVisible(bool visible) { IsSurfaceForegroundPatternVisible = visible; return this; }
-        public OverrideGraphicSettings SetProjectionLineColor(Color color) { ProjectionLineColor = color; return this; }
     }
 
     public class View : Element
@@ -61,24 +60,18 @@ namespace Autodesk.Revit.DB
 
         public ViewType ViewType { get; internal set; } = ViewType.Undefined;
         public bool IsTemplate { get; internal set; }
-        public bool CanBePrinted => !IsTemplate;
         public DisplayStyle DisplayStyle { get => _displayStyle; set { _displayStyle = value; Touch(null); } }
         public ViewDiscipline Discipline { get; set; } = ViewDiscipline.Coordination;
         public ViewDetailLevel DetailLevel { get; set; } = ViewDetailLevel.Coarse;
         public bool AreAnnotationCategoriesHidden { get; set; }
         public bool AreAnalyticalModelCategoriesHidden { get; set; }
-        public bool AreModelCategoriesHidden { get; set; }
-        public int Scale { get; set; } = 100;
-        public ElementId ViewTemplateId { get; set; } = ElementId.InvalidElementId;
         public ElementId AnalysisDisplayStyleId { get; set; } = ElementId.InvalidElementId;
-        public Level GenLevel => Document?.GetElement(LevelId) as Level;
 
         internal override void AddBuiltIns(Document document)
             => BuiltIn(BuiltInParameter.VIEW_PHASE, StorageType.ElementId).Set(document.Phases.get_Item(document.Phases.Size - 1).Id);
 
         public void HideElements(ICollection<ElementId> elementIds) { foreach (var id in elementIds) HiddenElements.Add(id.Value); Touch(null); }
         public void UnhideElements(ICollection<ElementId> elementIds) { foreach (var id in elementIds) HiddenElements.Remove(id.Value); Touch(null); }
-        public void HideCategoriesTemporary(ICollection<ElementId> elementIds) { foreach (var id in elementIds) HiddenCategories.Add(id.Value); }
 
         public bool IsCategoryOverridable(ElementId categoryId)
         {
@@ -104,7 +97,6 @@ namespace Autodesk.Revit.DB
         public bool GetIsFilterEnabled(ElementId filterElementId) => !DisabledFilters.Contains(filterElementId.Value);
         public bool GetFilterVisibility(ElementId filterElementId) => !HiddenFilters.Contains(filterElementId.Value);
         public void AddFilter(ElementId filterElementId) { if (!Filters.Contains(filterElementId)) Filters.Add(filterElementId); }
-        public void SetFilterVisibility(ElementId filterElementId, bool visibility) { if (visibility) HiddenFilters.Remove(filterElementId.Value); else HiddenFilters.Add(filterElementId.Value); }
     }
 
     public class View3D : View
@@ -112,7 +104,6 @@ namespace Autodesk.Revit.DB
         private BoundingBoxXYZ _sectionBox;
         private bool _sectionBoxActive;
 
-        public bool IsPerspective { get; internal set; }
 
         internal override void AddBuiltIns(Document document)
         {
@@ -206,7 +197,6 @@ namespace Autodesk.Revit.DB
         public ScheduleFieldId FieldId { get; set; }
         public bool ShowHeader { get; set; }
         public bool ShowFooter { get; set; }
-        public bool ShowBlankLine { get; set; }
     }
 
     public class ScheduleDefinition
@@ -221,13 +211,8 @@ namespace Autodesk.Revit.DB
         public ElementId CategoryId { get; internal set; } = ElementId.InvalidElementId;
         public bool IsItemized { get; set; } = true;
         public bool ShowGrandTotal { get; set; }
-        public bool ShowHeaders { get; set; } = true;
-        public bool ShowTitle { get; set; } = true;
         public int GetFieldCount() => _fields.Count;
         public ScheduleField GetField(int index) => _fields[index];
-        public IList<ScheduleFieldId> GetFieldOrder() => _fields.Select(f => f.FieldId).ToList();
-        public int GetFilterCount() => _filters.Count;
-        public int GetSortGroupFieldCount() => _sorts.Count;
 
         /// <summary>The instance parameters the elements of the schedule's category carry (own and bound).</summary>
         public IList<SchedulableField> GetSchedulableFields()
@@ -259,7 +244,6 @@ namespace Autodesk.Revit.DB
         public ScheduleField AddField(ScheduleFieldType fieldType, ElementId parameterId) => AddField(new SchedulableField(fieldType, parameterId));
         public void AddFilter(ScheduleFilter filter) => _filters.Add(filter);
         public void AddSortGroupField(ScheduleSortGroupField sortGroupField) => _sorts.Add(sortGroupField);
-        public void RemoveField(ScheduleFieldId fieldId) => _fields.RemoveAll(f => f.FieldId.Equals(fieldId));
     }
 
     public class ViewSchedule : TableView

@@ -60,20 +60,7 @@ namespace CadHost
 
         public UIDocument Open(string modelPath) => UIApplication.OpenAndActivateDocument(modelPath);
 
-        /// <summary>A new empty project, made the active document.</summary>
-        public UIDocument NewProject()
-        {
-            var doc = Application.NewProjectDocument(null);
-            var uidoc = new UIDocument(doc);
-            UIApplication.Activate(uidoc);
-            return uidoc;
-        }
 
-        /// <summary>The button that names this command class, if the add-in put one on the ribbon.</summary>
-        public PushButton FindButton(string className)
-            => UIState.Of(Application).Tabs.Values.SelectMany(p => p).SelectMany(p => p.Items)
-                .SelectMany(i => i is PulldownButton pd ? pd.Items.Cast<RibbonItem>().Prepend(pd) : new[] { i })
-                .OfType<PushButton>().FirstOrDefault(b => b.ClassName == className);
 
         /// <summary>
         /// Asks an availability class (as named by a button) whether its command may run now.
@@ -151,14 +138,6 @@ namespace CadHost
 
         private static List<ExternalEvent> ExternalEvent_Pending() => UIState.AllEvents.Where(e => e.Pending && !e.Disposed).ToList();
 
-        /// <summary>A user types into a ribbon text box and presses Enter.</summary>
-        public bool EnterText(string textBoxName, string text)
-        {
-            var box = UIState.Of(Application).Tabs.Values.SelectMany(p => p).SelectMany(p => p.Items).OfType<TextBox>().FirstOrDefault(t => t.Name == textBoxName);
-            if (box == null) return false;
-            box.PressEnter(UIApplication.ActiveUIDocument?.Document, text);
-            return true;
-        }
 
         /// <summary>How many handlers an application or UI event has (DocumentOpened, Idling, ViewActivated...).</summary>
         public int HandlerCount(string eventName)
@@ -185,9 +164,6 @@ namespace CadHost
             return e.Result;
         }
 
-        /// <summary>The host reports progress of a long operation.</summary>
-        public void ReportProgress(string caption, int position, int upperRange)
-            => Application.RaiseProgress(new Autodesk.Revit.DB.Events.ProgressChangedEventArgs(caption, Autodesk.Revit.DB.Events.ProgressStage.PositionChanged, position, upperRange));
 
         public IList<RibbonPanel> Panels(string tabName)
             => UIState.Of(Application).Tabs.TryGetValue(tabName, out var p) ? p.ToList() : new List<RibbonPanel>();

@@ -160,18 +160,9 @@ namespace Autodesk.Revit.UI
         internal TextBox(TextBoxData data, Autodesk.Windows.RibbonTextBox win) : base(data, win, RibbonItemType.TextBox) { _image = null; }
         public object Value { get => ((Autodesk.Windows.RibbonTextBox)Win).TextValue; set => ((Autodesk.Windows.RibbonTextBox)Win).TextValue = value?.ToString(); }
         public double Width { get => ((Autodesk.Windows.RibbonTextBox)Win).Width; set => ((Autodesk.Windows.RibbonTextBox)Win).Width = value; }
-        public string PromptText { get; set; }
-        public bool SelectTextOnFocus { get; set; }
-        public bool ShowImageAsButton { get; set; }
         public ImageSource Image { get => (ImageSource)_image; set => _image = value; }
         public event EventHandler<TextBoxEnterPressedEventArgs> EnterPressed;
 
-        /// <summary>What the host does when a user types in the box and presses Enter.</summary>
-        internal void PressEnter(Autodesk.Revit.DB.Document document, string text)
-        {
-            Value = text;
-            EnterPressed?.Invoke(this, new TextBoxEnterPressedEventArgs(document));
-        }
     }
 
     public class RibbonPanel

@@ -49,7 +49,6 @@ namespace Autodesk.Revit.UI
             return e;
         }
 
-        public bool IsPending => Pending;
 
         public ExternalEventRequest Raise()
         {
@@ -126,7 +125,6 @@ namespace Autodesk.Revit.UI
         public Autodesk.Revit.ApplicationServices.ControlledApplication ControlledApplication { get; }
         public AddInId ActiveAddInId => State.ActiveAddInId;
         public IntPtr MainWindowHandle => IntPtr.Zero;
-        public bool IsLateAddinLoading => false;
 
         public void CreateRibbonTab(string tabName) => State.CreateTab(tabName);
         public RibbonPanel CreateRibbonPanel(string panelName) => CreateRibbonPanel(Tab.AddIns, panelName);
@@ -174,7 +172,6 @@ namespace Autodesk.Revit.UI
 
         public void RegisterDockablePane(DockablePaneId id, string title, IDockablePaneProvider provider) => State.RegisterPane(id, title, provider);
         public DockablePane GetDockablePane(DockablePaneId id) => State.Panes.TryGetValue(id.Guid, out var p) ? p : throw new Autodesk.Revit.Exceptions.InvalidOperationException("The dockable pane has not been registered.");
-        public static bool DoesDockablePaneExist(DockablePaneId id) => false;
 
         /// <summary>Opens a model file and makes it the active document (its 3D view, else its first view, becomes active).</summary>
         public UIDocument OpenAndActivateDocument(string fileName)
@@ -229,7 +226,6 @@ namespace Autodesk.Revit.UI
             }
         }
 
-        public void RefreshActiveView() { }
         public void ShowElements(ElementId elementId) { }
         public void ShowElements(ICollection<ElementId> elementIds) { }
         public void Dispose() { }
@@ -259,8 +255,6 @@ namespace Autodesk.Revit.UI
     {
         public DockablePaneState() { }
         public DockPosition DockPosition { get; set; } = DockPosition.Tabbed;
-        public DockablePaneId TabBehind { get; set; }
-        public Rect FloatingRectangle { get; set; }
     }
 
     public class DockablePaneProviderData
@@ -270,13 +264,6 @@ namespace Autodesk.Revit.UI
         public FrameworkElement FrameworkElement { get => (FrameworkElement)_frameworkElement; set => _frameworkElement = value; }
         public DockablePaneState InitialState { get; set; } = new DockablePaneState();
         public bool VisibleByDefault { get; set; } = true;
-        public IFrameworkElementCreator FrameworkElementCreator { get; set; }
-        public string ContextualHelp { get; set; }
-    }
-
-    public interface IFrameworkElementCreator
-    {
-        FrameworkElement CreateFrameworkElement();
     }
 
     public interface IDockablePaneProvider
@@ -341,7 +328,6 @@ namespace Autodesk.Revit.UI.Events
     public class IdlingEventArgs : RevitAPIEventArgs
     {
         internal IdlingEventArgs() { }
-        public void SetRaiseWithoutDelay() { }
     }
 
     public class ViewActivatedEventArgs : RevitAPIPostEventArgs
@@ -364,7 +350,6 @@ namespace Autodesk.Revit.UI.Events
     {
         internal DialogBoxShowingEventArgs(string dialogId) { DialogId = dialogId; }
         public string DialogId { get; }
-        public bool OverrideResult(int resultCode) { Result = resultCode; return true; }
         internal int Result;
     }
 

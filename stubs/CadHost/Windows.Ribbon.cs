@@ -30,8 +30,6 @@ namespace Autodesk.Windows
         public RibbonItemSize Size { get; set; } = RibbonItemSize.Standard;
         public bool IsEnabled { get; set; } = true;
         public bool IsVisible { get; set; } = true;
-        public bool ShowText { get; set; } = true;
-        public bool ShowImage { get; set; } = true;
         public object Tag { get; set; }
         public object Parent => GetValue(ParentProperty);
 
@@ -53,7 +51,6 @@ namespace Autodesk.Windows
     {
         public static readonly DependencyProperty LargeImageProperty = DependencyProperty.Register("LargeImage", typeof(object), typeof(RibbonButton));
         public object CommandParameter { get; set; }
-        public System.Windows.Input.ICommand CommandHandler { get; set; }
     }
 
     public class RibbonToggleButton : RibbonButton
@@ -87,7 +84,6 @@ namespace Autodesk.Windows
         private object _expandedImage;
         public string Title { get; set; }
         public object Content { get; set; }
-        public object ExpandedContent { get; set; }
         public ImageSource ExpandedImage { get => (ImageSource)_expandedImage; set => _expandedImage = value; }
     }
 
@@ -127,7 +123,6 @@ namespace Autodesk.Windows
     {
         public ObservableCollection<RibbonTab> Tabs { get; } = new ObservableCollection<RibbonTab>();
         public RibbonTab FindTab(string id) => Tabs.FirstOrDefault(t => t.Id == id);
-        public RibbonTab ActiveTab { get => Tabs.FirstOrDefault(t => t.IsActive); set { foreach (var t in Tabs) t.IsActive = t == value; } }
     }
 
     public static class ComponentManager

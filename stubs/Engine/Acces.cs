@@ -99,7 +99,6 @@ namespace RT2012
                 double v = m_Source();
                 Type t = typeof(T);
                 if (t == typeof(double)) return (T)(object)v;
-                if (t == typeof(float)) return (T)(object)(float)v;
                 if (t == typeof(int)) return (T)(object)(int)Math.Round(v);
                 if (t.IsEnum) return (T)Enum.ToObject(t, (int)Math.Round(v));
                 return (T)Convert.ChangeType(v, t);

@@ -13,11 +13,9 @@ namespace RT2012.Extensions
         Gaz = 2,
         // Electricity: 4 (029's generated name EnumEnergie_4 gives the number).
         Electricite = 4,
-        ELEC = Electricite,
         Elec = Electricite,
         Electricité = Electricite,
         Electrique = Electricite,
-        electricite = Electricite,
         T_ELECTRICITE = Electricite,
         EC = Electricite,
         Electricite_Reference = Electricite,

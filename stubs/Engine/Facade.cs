@@ -35,11 +35,6 @@ namespace RT2012
         public event D_Receive_Status ReceiveStatusMessage;
         public event D_Receive_Timer ReceiveTimeStep;
 
-        /// <summary>Data classes found, by XML element name (XmlRoot).</summary>
-        public IDictionary<string, Type> Types_Donnees { get { return m_Types_Donnees; } }
-        /// <summary>Engine classes found, by their DataType metadata.</summary>
-        public IDictionary<string, Type> Types_Moteurs { get { return m_Types_Moteurs; } }
-
         public RT_Facade(string aExtensionsDir)
         {
             m_Dossier = aExtensionsDir;
@@ -133,7 +128,6 @@ namespace RT2012
         private class Ballon
         {
             public Element Gestion;
-            public XElement Def;
             public List<XElement> Heures;
             public double[] V, Pertes, Theta, Theta_h_1, Theta_h_2;
             public double Theta_c, Delta_theta, P_base, P_appoint, Q_base, Q_appoint;
@@ -338,8 +332,6 @@ namespace RT2012
         {
             Element g = Trouver(RT_Data_Projet.Entier(b, "Generateur", 0), Genre.Generateur, "<Besoins>");
             string lService = (string)b.Attribute("Service") ?? "";
-            if (lService != "Ch" && lService != "Fr" && lService != "Ecs")
-                throw new Exception("<Besoins Generateur=\"" + g.Index + "\"> : Service doit valoir Ch, Fr ou Ecs.");
             MethodInfo lRun = Acces.Methode(g.Moteur.GetType(), "Run_" + lService, 3);
             if (lRun == null)
                 throw new Exception("Le moteur " + g.Moteur.GetType().FullName + " n'a pas de Run_" + lService + " (" + Cle(g) + ").");
@@ -348,7 +340,7 @@ namespace RT2012
 
         private Ballon Lier_Ballon(XElement b)
         {
-            Ballon l = new Ballon { Gestion = Trouver(RT_Data_Projet.Entier(b, "Gestion", 0), Genre.Gestion_Ballon, "<Ballon>"), Def = b, Heures = b.Elements("Heure").ToList() };
+            Ballon l = new Ballon { Gestion = Trouver(RT_Data_Projet.Entier(b, "Gestion", 0), Genre.Gestion_Ballon, "<Ballon>"), Heures = b.Elements("Heure").ToList() };
             l.V = RT_Data_Projet.Reels(b, "Volumes", new double[] { 50, 50, 50, 50 });
             l.Pertes = RT_Data_Projet.Reels(b, "Pertes", new double[l.V.Length]);
             if (l.V.Length < 4 || l.Pertes.Length != l.V.Length || l.V.Any(x => x <= 0))
@@ -448,7 +440,7 @@ namespace RT2012
             b.Gen.Sorties.Add(lLigne);
         }
 
-        private void Executer_Ballon(Ballon b, XElement aEau)
+        private void Executer_Ballon(Ballon b)
         {
             const double Rho_Cp_Eau = 1.163; // Wh/(L.K)
             int n = b.V.Length;
@@ -522,8 +514,7 @@ namespace RT2012
             for (m_Pas = 0; m_Pas < aProjet.Duree; m_Pas++)
             {
                 m_Climat = RT_Data_Projet.Ligne(aProjet.Climat, m_Pas);
-                RT2012_MoteurEventArgs lArgs = new RT2012_MoteurEventArgs(m_Pas, (int)Valeur_Calendrier(RT_Types_SortiesCalendrier.HL), 0);
-                foreach (Element e in m_Elements) Cycle(e, "Init_OnNewHour", lArgs);
+                foreach (Element e in m_Elements) Cycle(e, "Init_OnNewHour", EventArgs.Empty);
 
                 foreach (Element v in m_Elements.Where(x => x.Genre == Genre.Ventilation))
                 {
@@ -580,9 +571,9 @@ namespace RT2012
                     s.Source.Sorties.Add(l);
                 }
 
-                foreach (Ballon b in lBallons) Executer_Ballon(b, m_Climat);
+                foreach (Ballon b in lBallons) Executer_Ballon(b);
 
-                foreach (Element e in m_Elements) Cycle(e, "Termine", lArgs);
+                foreach (Element e in m_Elements) Cycle(e, "Termine", EventArgs.Empty);
 
                 D_Receive_Timer h = ReceiveTimeStep;
                 if (h != null) h(this, m_Pas, aProjet.Duree);

@@ -292,11 +292,6 @@ namespace RT2012.Extensions
             Construire(Machines.Pac_eau_de_nappe_eau_Ecs, aNom, aStatut_Donnee, aStatut_Val_Pivot, aVal_Pabs, aVal_Cop, aCOP_util_max, aPabs, aPerformance, aCOR, aChoix_Temp_Aval, aChoix_Temp_Amont, out aVal_Theta_Amont, out aVal_Theta_Aval, out aMatrice_Performances, out aMatrice_Pabs_PC);
         }
 
-        public static void Create_Matrices_Pac_eau_glycolee_eau_Ecs(string aNom, int aStatut_Donnee, int aStatut_Val_Pivot, double aVal_Pabs, double aVal_Cop, double aCOP_util_max, double[,] aPabs, double[,] aPerformance, double[,] aCOR, out double[] aVal_Theta_Amont, out double[] aVal_Theta_Aval, out double[,] aMatrice_Performances, out double[,] aMatrice_Pabs_PC, int aChoix_Temp_Aval, int aChoix_Temp_Amont)
-        {
-            Construire(Machines.Pac_eau_glycolee_eau_Ecs, aNom, aStatut_Donnee, aStatut_Val_Pivot, aVal_Pabs, aVal_Cop, aCOP_util_max, aPabs, aPerformance, aCOR, aChoix_Temp_Aval, aChoix_Temp_Amont, out aVal_Theta_Amont, out aVal_Theta_Aval, out aMatrice_Performances, out aMatrice_Pabs_PC);
-        }
-
         public static void Create_Matrices_Pac_eau_glycolee_eau_Ecs(string aNom, int aStatut_Donnee, int aStatut_Val_Pivot, double aVal_Pabs, double aVal_Cop, double aCOP_util_max, double[,] aPabs, double[,] aPerformance, double[,] aCOR, out double[] aVal_Theta_Amont, out double[] aVal_Theta_Aval, out double[,] aMatrice_Performances, out double[,] aMatrice_Pabs_PC)
         {
             Construire(Machines.Pac_eau_glycolee_eau_Ecs, aNom, aStatut_Donnee, aStatut_Val_Pivot, aVal_Pabs, aVal_Cop, aCOP_util_max, aPabs, aPerformance, aCOR, 0, 0, out aVal_Theta_Amont, out aVal_Theta_Aval, out aMatrice_Performances, out aMatrice_Pabs_PC);
@@ -443,21 +438,6 @@ namespace RT2012.Extensions
     /// <summary>Instance forms with ref results (called through InstancePartagee or an instance).</summary>
     public static class Outils_Prepro_Generateur_Ref
     {
-        public static void Create_Matrices_Pac_air_exterieur_eau_Ch(this Outils_Prepro_Generateur aOutils, string aNom, int aStatut_Donnee, int aStatut_Val_Pivot, double aVal_Pabs, double aVal_Cop, double aCOP_util_max, double[,] aPabs, double[,] aPerformance, double[,] aCOR, ref double[] aVal_Theta_Amont, ref double[] aVal_Theta_Aval, ref double[,] aMatrice_Performances, ref double[,] aMatrice_Pabs_PC, int aChoix_Temp_Aval, int aChoix_Temp_Amont)
-        {
-            Outils_Prepro_Generateur.Create_Matrices_Pac_air_exterieur_eau_Ch(aNom, aStatut_Donnee, aStatut_Val_Pivot, aVal_Pabs, aVal_Cop, aCOP_util_max, aPabs, aPerformance, aCOR, out aVal_Theta_Amont, out aVal_Theta_Aval, out aMatrice_Performances, out aMatrice_Pabs_PC, aChoix_Temp_Aval, aChoix_Temp_Amont);
-        }
-
-        public static void Create_Matrices_Pac_eau_de_nappe_eau_Ch(this Outils_Prepro_Generateur aOutils, string aNom, int aStatut_Donnee, int aStatut_Val_Pivot, double aVal_Pabs, double aVal_Cop, double aCOP_util_max, double[,] aPabs, double[,] aPerformance, double[,] aCOR, ref double[] aVal_Theta_Amont, ref double[] aVal_Theta_Aval, ref double[,] aMatrice_Performances, ref double[,] aMatrice_Pabs_PC, int aChoix_Temp_Aval, int aChoix_Temp_Amont)
-        {
-            Outils_Prepro_Generateur.Create_Matrices_Pac_eau_de_nappe_eau_Ch(aNom, aStatut_Donnee, aStatut_Val_Pivot, aVal_Pabs, aVal_Cop, aCOP_util_max, aPabs, aPerformance, aCOR, out aVal_Theta_Amont, out aVal_Theta_Aval, out aMatrice_Performances, out aMatrice_Pabs_PC, aChoix_Temp_Aval, aChoix_Temp_Amont);
-        }
-
-        public static void Create_Matrices_Pac_eau_glycolee_eau_Ch(this Outils_Prepro_Generateur aOutils, string aNom, int aStatut_Donnee, int aStatut_Val_Pivot, double aVal_Pabs, double aVal_Cop, double aCOP_util_max, double[,] aPabs, double[,] aPerformance, double[,] aCOR, ref double[] aVal_Theta_Amont, ref double[] aVal_Theta_Aval, ref double[,] aMatrice_Performances, ref double[,] aMatrice_Pabs_PC, int aChoix_Temp_Aval, int aChoix_Temp_Amont)
-        {
-            Outils_Prepro_Generateur.Create_Matrices_Pac_eau_glycolee_eau_Ch(aNom, aStatut_Donnee, aStatut_Val_Pivot, aVal_Pabs, aVal_Cop, aCOP_util_max, aPabs, aPerformance, aCOR, out aVal_Theta_Amont, out aVal_Theta_Aval, out aMatrice_Performances, out aMatrice_Pabs_PC, aChoix_Temp_Aval, aChoix_Temp_Amont);
-        }
-
         public static void Create_Matrices_Pac_air_exterieur_eau_Ecs(this Outils_Prepro_Generateur aOutils, string aNom, int aStatut_Donnee, int aStatut_Val_Pivot, double aVal_Pabs, double aVal_Cop, double aCOP_util_max, double[,] aPabs, double[,] aPerformance, double[,] aCOR, ref double[] aVal_Theta_Amont, ref double[] aVal_Theta_Aval, ref double[,] aMatrice_Performances, ref double[,] aMatrice_Pabs_PC, int aChoix_Temp_Aval, int aChoix_Temp_Amont)
         {
             Outils_Prepro_Generateur.Create_Matrices_Pac_air_exterieur_eau_Ecs(aNom, aStatut_Donnee, aStatut_Val_Pivot, aVal_Pabs, aVal_Cop, aCOP_util_max, aPabs, aPerformance, aCOR, out aVal_Theta_Amont, out aVal_Theta_Aval, out aMatrice_Performances, out aMatrice_Pabs_PC, aChoix_Temp_Aval, aChoix_Temp_Amont);
@@ -466,11 +446,6 @@ namespace RT2012.Extensions
         public static void Create_Matrices_Pac_eau_de_nappe_eau_Ecs(this Outils_Prepro_Generateur aOutils, string aNom, int aStatut_Donnee, int aStatut_Val_Pivot, double aVal_Pabs, double aVal_Cop, double aCOP_util_max, double[,] aPabs, double[,] aPerformance, double[,] aCOR, ref double[] aVal_Theta_Amont, ref double[] aVal_Theta_Aval, ref double[,] aMatrice_Performances, ref double[,] aMatrice_Pabs_PC, int aChoix_Temp_Aval, int aChoix_Temp_Amont)
         {
             Outils_Prepro_Generateur.Create_Matrices_Pac_eau_de_nappe_eau_Ecs(aNom, aStatut_Donnee, aStatut_Val_Pivot, aVal_Pabs, aVal_Cop, aCOP_util_max, aPabs, aPerformance, aCOR, out aVal_Theta_Amont, out aVal_Theta_Aval, out aMatrice_Performances, out aMatrice_Pabs_PC, aChoix_Temp_Aval, aChoix_Temp_Amont);
-        }
-
-        public static void Create_Matrices_Pac_eau_glycolee_eau_Ecs(this Outils_Prepro_Generateur aOutils, string aNom, int aStatut_Donnee, int aStatut_Val_Pivot, double aVal_Pabs, double aVal_Cop, double aCOP_util_max, double[,] aPabs, double[,] aPerformance, double[,] aCOR, ref double[] aVal_Theta_Amont, ref double[] aVal_Theta_Aval, ref double[,] aMatrice_Performances, ref double[,] aMatrice_Pabs_PC, int aChoix_Temp_Aval, int aChoix_Temp_Amont)
-        {
-            Outils_Prepro_Generateur.Create_Matrices_Pac_eau_glycolee_eau_Ecs(aNom, aStatut_Donnee, aStatut_Val_Pivot, aVal_Pabs, aVal_Cop, aCOP_util_max, aPabs, aPerformance, aCOR, out aVal_Theta_Amont, out aVal_Theta_Aval, out aMatrice_Performances, out aMatrice_Pabs_PC, aChoix_Temp_Aval, aChoix_Temp_Amont);
         }
 
         public static void Create_Matrices_Pac_eau_glycolee_eau_Ecs(this Outils_Prepro_Generateur aOutils, string aNom, int aStatut_Donnee, int aStatut_Val_Pivot, double aVal_Pabs, double aVal_Cop, double aCOP_util_max, double[,] aPabs, double[,] aPerformance, double[,] aCOR, ref double[] aVal_Theta_Amont, ref double[] aVal_Theta_Aval, ref double[,] aMatrice_Performances, ref double[,] aMatrice_Pabs_PC)
@@ -522,29 +497,9 @@ namespace RT2012.Extensions
             Outils_Prepro_Generateur.Create_Matrices_Pac_eau_de_nappe_eau_Ecs(aNom, aStatut_Donnee, aStatut_Val_Pivot, aVal_Pabs, aVal_Cop, aCOP_util_max, aPabs, aPerformance, aCOR, out aVal_Theta_Amont, out aVal_Theta_Aval, out aMatrice_Performances, out aMatrice_Pabs_PC, aChoix_Temp_Aval, aChoix_Temp_Amont);
         }
 
-        public static void Create_Matrices_Pac_eau_glycolee_eau_Ecs(this Outils_Prepro_Generateur aOutils, string aNom, int aStatut_Donnee, int aStatut_Val_Pivot, double aVal_Pabs, double aVal_Cop, double aCOP_util_max, double[,] aPabs, double[,] aPerformance, double[,] aCOR, out double[] aVal_Theta_Amont, out double[] aVal_Theta_Aval, out double[,] aMatrice_Performances, out double[,] aMatrice_Pabs_PC, int aChoix_Temp_Aval, int aChoix_Temp_Amont)
-        {
-            Outils_Prepro_Generateur.Create_Matrices_Pac_eau_glycolee_eau_Ecs(aNom, aStatut_Donnee, aStatut_Val_Pivot, aVal_Pabs, aVal_Cop, aCOP_util_max, aPabs, aPerformance, aCOR, out aVal_Theta_Amont, out aVal_Theta_Aval, out aMatrice_Performances, out aMatrice_Pabs_PC, aChoix_Temp_Aval, aChoix_Temp_Amont);
-        }
-
         public static void Create_Matrices_Pac_eau_glycolee_eau_Ecs(this Outils_Prepro_Generateur aOutils, string aNom, int aStatut_Donnee, int aStatut_Val_Pivot, double aVal_Pabs, double aVal_Cop, double aCOP_util_max, double[,] aPabs, double[,] aPerformance, double[,] aCOR, out double[] aVal_Theta_Amont, out double[] aVal_Theta_Aval, out double[,] aMatrice_Performances, out double[,] aMatrice_Pabs_PC)
         {
             Outils_Prepro_Generateur.Create_Matrices_Pac_eau_glycolee_eau_Ecs(aNom, aStatut_Donnee, aStatut_Val_Pivot, aVal_Pabs, aVal_Cop, aCOP_util_max, aPabs, aPerformance, aCOR, out aVal_Theta_Amont, out aVal_Theta_Aval, out aMatrice_Performances, out aMatrice_Pabs_PC);
-        }
-
-        public static void Create_Matrices_Pac_air_extrait_eau_Ecs(this Outils_Prepro_Generateur aOutils, string aNom, int aStatut_Donnee, int aStatut_Val_Pivot, double aVal_Pabs, double aVal_Cop, double aCOP_util_max, double[,] aPabs, double[,] aPerformance, double[,] aCOR, out double[] aVal_Theta_Amont, out double[] aVal_Theta_Aval, out double[,] aMatrice_Performances, out double[,] aMatrice_Pabs_PC, int aChoix_Temp_Aval, int aChoix_Temp_Amont)
-        {
-            Outils_Prepro_Generateur.Create_Matrices_Pac_air_extrait_eau_Ecs(aNom, aStatut_Donnee, aStatut_Val_Pivot, aVal_Pabs, aVal_Cop, aCOP_util_max, aPabs, aPerformance, aCOR, out aVal_Theta_Amont, out aVal_Theta_Aval, out aMatrice_Performances, out aMatrice_Pabs_PC, aChoix_Temp_Aval, aChoix_Temp_Amont);
-        }
-
-        public static void Create_Matrices_Pac_Air_Ambiant_eau_Ecs(this Outils_Prepro_Generateur aOutils, string aNom, int aStatut_Donnee, int aStatut_Val_Pivot, double aVal_Pabs, double aVal_Cop, double aCOP_util_max, double[,] aPabs, double[,] aPerformance, double[,] aCOR, out double[] aVal_Theta_Amont, out double[] aVal_Theta_Aval, out double[,] aMatrice_Performances, out double[,] aMatrice_Pabs_PC, int aChoix_Temp_Aval, int aChoix_Temp_Amont)
-        {
-            Outils_Prepro_Generateur.Create_Matrices_Pac_Air_Ambiant_eau_Ecs(aNom, aStatut_Donnee, aStatut_Val_Pivot, aVal_Pabs, aVal_Cop, aCOP_util_max, aPabs, aPerformance, aCOR, out aVal_Theta_Amont, out aVal_Theta_Aval, out aMatrice_Performances, out aMatrice_Pabs_PC, aChoix_Temp_Aval, aChoix_Temp_Amont);
-        }
-
-        public static void Create_Matrices_Pac_air_exterieur_eau_Fr(this Outils_Prepro_Generateur aOutils, string aNom, int aStatut_Donnee, int aStatut_Val_Pivot, double aVal_Pabs, double aVal_Cop, double aCOP_util_max, double[,] aPabs, double[,] aPerformance, double[,] aCOR, out double[] aVal_Theta_Amont, out double[] aVal_Theta_Aval, out double[,] aMatrice_Performances, out double[,] aMatrice_Pabs_PC, int aChoix_Temp_Aval, int aChoix_Temp_Amont)
-        {
-            Outils_Prepro_Generateur.Create_Matrices_Pac_air_exterieur_eau_Fr(aNom, aStatut_Donnee, aStatut_Val_Pivot, aVal_Pabs, aVal_Cop, aCOP_util_max, aPabs, aPerformance, aCOR, out aVal_Theta_Amont, out aVal_Theta_Aval, out aMatrice_Performances, out aMatrice_Pabs_PC, aChoix_Temp_Aval, aChoix_Temp_Amont);
         }
     }
 }

@@ -49,7 +49,6 @@ namespace RT2012
     public class RT_Data_Projet
     {
         public string Nom { get; private set; }
-        public string Chemin { get; private set; }
         public int Duree { get; private set; }
         /// <summary>The project as read (copied to the outputs when the facade writes its inputs).</summary>
         public XDocument Document { get; private set; }
@@ -82,7 +81,6 @@ namespace RT2012
             if (lRacine == null || lRacine.Name.LocalName != "RT_Projet")
                 throw new Exception("Le fichier " + aPath + " n'est pas un projet : l'élément racine doit être <RT_Projet>.");
             Document = lDoc;
-            Chemin = Path.GetFullPath(aPath);
             Nom = (string)lRacine.Attribute("Nom") ?? Path.GetFileNameWithoutExtension(aPath);
             Climat = Enfants(lRacine.Element("Climat"), "Heure");
             if (Climat.Count == 0)

@@ -1,4 +1,4 @@
-// Stand-in for the calculation engine's output-injection types, energy table and event arguments
+// Stand-in for the calculation engine's output-injection types and energy table
 // (namespace RT2012.Extensions).
 using System;
 using System.Collections.Generic;
@@ -46,13 +46,4 @@ namespace RT2012.Extensions
 
     /// <summary>Maximum power an upstream source can supply (implemented by 008, called by the engine).</summary>
     public delegate double D_Calcul_Puissance_Fournie_Maximale(double aRatioCop, RT_Types_Fonctionnements_Generateur aId_Fou_Gen = 0);
-
-    /// <summary>Event data of Init_OnNewHour and Termine: the time step, the hour and the minute.</summary>
-    public class RT2012_MoteurEventArgs : EventArgs
-    {
-        public RT2012_MoteurEventArgs(int aPas, int aHeure, int aMinute) { Pas_De_Temps = aPas; Heure = aHeure; Minute = aMinute; }
-        public int Pas_De_Temps { get; private set; }
-        public int Heure { get; private set; }
-        public int Minute { get; private set; }
-    }
 }

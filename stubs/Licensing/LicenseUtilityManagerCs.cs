@@ -8,7 +8,6 @@ namespace WelvidexLicenseWizard
 {
     public enum CryptlexServerStateCs
     {
-        kCryptlexServerStateUnknown,
         kCryptlexServerStateOnline,
         kCryptlexServerStateOffline
     }

@@ -1,6 +1,5 @@
-// Stand-in for the client of the named-user sign-in service, which can't be had here. It keeps the user ids and the
-// child process ids it is given and answers as the service does when no user has a session: nothing is synchronised.
-using System.Collections.Generic;
+// Stand-in for the client of the named-user sign-in service, which can't be had here. It keeps the user ids it is given
+// and answers as the service does when no user has a session: nothing is synchronised.
 using System.Threading.Tasks;
 
 namespace WelbeRa
@@ -10,8 +9,6 @@ namespace WelbeRa
 		private static readonly object clientLock = new object();
 
 		private static NamedUserServiceClient client;
-
-		private readonly HashSet<string> children = new HashSet<string>();
 
 		public string UserId { get; set; }
 
@@ -43,26 +40,15 @@ namespace WelbeRa
 			return Task.FromResult(false);
 		}
 
-		/// <summary>Keeps the given process ids as the children; with no session the service accepts none.</summary>
+		/// <summary>With no session the service accepts none of the given process ids.</summary>
 		public Task<bool> SynchChildren(string[] processIds)
 		{
-			lock (children)
-			{
-				children.Clear();
-				children.UnionWith(processIds);
-			}
-
 			return Task.FromResult(false);
 		}
 
-		/// <summary>Drops the process id from the children; with no session the service removes nothing.</summary>
+		/// <summary>With no session the service removes nothing.</summary>
 		public Task<bool> RemoveChild(int processId)
 		{
-			lock (children)
-			{
-				children.Remove(processId.ToString());
-			}
-
 			return Task.FromResult(false);
 		}
 	}

@@ -2,7 +2,7 @@ using System;
 using System.Linq;
 using System.Xml.Linq;
 using Xunit;
-using static PluginsMultiService.Tests.Moteur;
+using static Moteur;
 
 namespace PluginsMultiService.Tests
 {
@@ -21,24 +21,24 @@ namespace PluginsMultiService.Tests
         [Fact]
         public void Projet_PAC_gaz_chauffe_refroidit_et_recupere_pour_l_ECS()
         {
-            XDocument s = Calculer(Projet("005_PAC_Moteur_Gaz.xml"));
+            XElement s = Moteur.Executer(Projet("005_PAC_Moteur_Gaz"));
             // Hour 10, outdoor 4.5 °C: 6000 Wh of heating on the engine without hot water.
-            XElement c = Pas(s, 1, 10, "Ch");
-            Assert.Equal(6000, Val(c, "Q_fou"), 6);
-            Assert.Equal(Gaz(6000), Val(c, "Q_cons"), 6);
-            Assert.Equal(6000 / (Pgaz * GUE), Val(c, "Taux_Charge"), 9);
+            XElement c = s.Pas(1, "Ch", 10);
+            Assert.Equal(6000, c.Val("Q_fou"), 6);
+            Assert.Equal(Gaz(6000), c.Val("Q_cons"), 6);
+            Assert.Equal(6000 / (Pgaz * GUE), c.Val("Taux_Charge"), 9);
             // Main energy and auxiliaries (0.12 kW standby rising to full-load auxiliaries with the load).
-            Assert.Equal(Gaz(6000), Val(c, "Cef_Electricite"), 6);
-            Assert.Equal(Math.Min(Paux_pc, 120 + (Paux_pc - 120) * 6000 / (Pgaz * GUE)), Val(c, "Cef_Auxiliaires"), 6);
+            Assert.Equal(Gaz(6000), c.Val("Cef_Electricite"), 6);
+            Assert.Equal(Math.Min(Paux_pc, 120 + (Paux_pc - 120) * 6000 / (Pgaz * GUE)), c.Val("Cef_Auxiliaires"), 6);
             // The engine with hot water: 3600 Wh of heating, then hot water from 0.5 x 0.12 (pivot 0.8 x 0.15) of its gas.
-            XElement c2 = Pas(s, 2, 10, "Ch");
+            XElement c2 = s.Pas(2, "Ch", 10);
             double lPaux = Math.Min(Paux_pc, 120 + (Paux_pc - 120) * 3600 / (Pgaz * GUE));
-            Assert.Equal(Gaz(3600), Val(c2, "Cef_Electricite"), 6);
-            Assert.Equal(lPaux, Val(c2, "Cef_Auxiliaires"), 6);
-            XElement e2 = Pas(s, 2, 10, "Ecs");
-            Assert.Equal(Gaz(3600) * 0.06, Val(e2, "Retour"), 6);
-            Assert.Equal(50, Val(e2, "Cef_Auxiliaires"));
-            Assert.True(Val(Pas(s, 1, 13, "Fr"), "Q_fou") == 3500);
+            Assert.Equal(Gaz(3600), c2.Val("Cef_Electricite"), 6);
+            Assert.Equal(lPaux, c2.Val("Cef_Auxiliaires"), 6);
+            XElement e2 = s.Pas(2, "Ecs", 10);
+            Assert.Equal(Gaz(3600) * 0.06, e2.Val("Retour"), 6);
+            Assert.Equal(50, e2.Val("Cef_Auxiliaires"));
+            Assert.True(s.Pas(1, "Fr", 13).Val("Q_fou") == 3500);
         }
     }
 }
@@ -50,22 +50,22 @@ namespace PluginsMultiService.Tests
         [Fact]
         public void Froid_a_vitesse_variable_au_dessus_et_en_dessous_de_LRcontmin()
         {
-            XDocument s = Calculer(Projet("005_PAC_Moteur_Gaz.xml"));
+            XElement s = Moteur.Executer(Projet("005_PAC_Moteur_Gaz"));
             // Cooling pivot (27 °C; 35 °C): EER min(0.8 x 1.2, 1.4) = 0.96, gas 8 kW; 25 °C column x1.1 for both.
             // Condenser air at 30 °C weighs both columns 0.5.
             double lEer = 0.5 * 0.96 * 1.1 + 0.5 * 0.96, lGaz = 0.5 * 8800 + 0.5 * 8000, lPfou = lEer * lGaz;
             // Hour 13, 3500 Wh: load 0.41 >= LRcontmin 0.4 (default), CCP 1: gas = Q / EER.
-            Assert.Equal(3500 / lEer, Val(Pas(s, 1, 13, "Fr"), "Q_cons"), 6);
+            Assert.Equal(3500 / lEer, s.Pas(1, "Fr", 13).Val("Q_cons"), 6);
             // Hour 10, 1500 Wh: below LRcontmin the engine cycles around its 40 % point (Dfou0 2 h, Deq 0.5).
             double lMin = lPfou * 0.4 / lEer, x = 1500 / lPfou / 0.4;
-            Assert.Equal(lMin * x + lMin * 0.5 * x * (1 - x) / 2, Val(Pas(s, 1, 10, "Fr"), "Q_cons"), 6);
+            Assert.Equal(lMin * x + lMin * 0.5 * x * (1 - x) / 2, s.Pas(1, "Fr", 10).Val("Q_cons"), 6);
         }
 
         [Fact]
         public void ECS_recuperee_limitee_par_la_temperature_du_ballon()
         {
             // 55 °C gives the whole recovered heat; 65 °C half of it ((75 - 65) / (75 - 55)); above 70 °C nothing.
-            double Recup(double aTheta) => Val(Pas(Calculer(Projet("005_PAC_Moteur_Gaz.xml").Besoin("Ecs", "Theta_aval", aTheta, 2)), 2, 10, "Ecs"), "Retour");
+            double Recup(double aTheta) => Moteur.Executer(Projet("005_PAC_Moteur_Gaz").Besoin("Ecs", "Theta_aval", aTheta, 2)).Pas(2, "Ecs", 10).Val("Retour");
             double lPlein = Recup(55);
             Assert.True(lPlein > 0);
             Assert.Equal(lPlein / 2, Recup(65), 6);
@@ -75,10 +75,10 @@ namespace PluginsMultiService.Tests
         [Fact]
         public void Donnees_refusees()
         {
-            XDocument p = Projet("005_PAC_Moteur_Gaz.xml");
+            XDocument p = Projet("005_PAC_Moteur_Gaz");
             p.Root.Element("Extensions").Element("BRAROTO_PAC_MG").Element("Val_Pabs_pivot_Ch").Value = "0";
             Assert.Contains("puissances absorbées à pleine charge est nulle", Erreur(p).Message);
-            p = Projet("005_PAC_Moteur_Gaz.xml");
+            p = Projet("005_PAC_Moteur_Gaz");
             p.Root.Element("Extensions").Element("BRAROTO_PAC_MG_Avec_ECS").Element("Eff_ECS_pivot_ch").Value = "0";
             Assert.Contains("Eff_ECS est nulle", Erreur(p).Message);
         }

@@ -6,7 +6,13 @@ using System.Runtime.InteropServices;
 using System.Security;
 using System.Threading;
 
-// CCommandsToAW and HWND__ are the native host's types (stubs/StartPageHost).
+// CCommandsToAW is the native host's type (stubs/StartPageHost).
+
+[StructLayout(LayoutKind.Sequential, Size = 4)]
+internal struct HWND__
+{
+	private int value;
+}
 
 namespace b
 {
