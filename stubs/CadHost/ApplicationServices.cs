@@ -26,7 +26,6 @@ namespace Autodesk.Revit.ApplicationServices
         public string VersionNumber => "2024";
         public LanguageType Language { get; internal set; } = LanguageType.English_USA;
         public string RecordingJournalFilename { get; internal set; } = string.Empty;
-        public string Username { get; internal set; } = Environment.UserName;
         public bool IsValidObject => true;
         public DocumentSet Documents { get { var s = new DocumentSet(); foreach (var d in _documents) s.Insert(d); return s; } }
 
@@ -102,7 +101,6 @@ namespace Autodesk.Revit.ApplicationServices
         }
 
         internal void RaiseDocumentChanged(DocumentChangedEventArgs e) => DocumentChanged?.Invoke(this, e);
-        internal void RaiseProgress(ProgressChangedEventArgs e) => ProgressChanged?.Invoke(this, e);
 
         public void Dispose() { }
     }
@@ -136,7 +134,6 @@ namespace Autodesk.Revit.DB
     {
         private readonly List<Document> _items = new List<Document>();
         public int Size => _items.Count;
-        public bool IsEmpty => _items.Count == 0;
         public bool Insert(Document item) { if (_items.Contains(item)) return false; _items.Add(item); return true; }
         public System.Collections.IEnumerator GetEnumerator() => _items.GetEnumerator();
     }

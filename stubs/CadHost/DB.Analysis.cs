@@ -108,7 +108,6 @@ namespace Autodesk.Revit.DB.Analysis
     {
         public ValueAtPoint(IList<double> values) { Values = values.ToList(); }
         internal List<double> Values { get; }
-        public IList<double> GetValues() => Values.ToList();
     }
 
     public class FieldValues
@@ -244,8 +243,6 @@ namespace Autodesk.Revit.DB.Analysis
         public string SpaceName { get; internal set; } = string.Empty;
         public double Area { get; internal set; }
         public double AnalyticalVolume { get; internal set; }
-        public IList<EnergyAnalysisSurface> GetAnalyticalSurfaces()
-            => Document.AllElements.OfType<EnergyAnalysisSurface>().Where(s => s.SpaceId == Id || s.AdjacentSpaceId == Id).ToList();
     }
 
     public class EnergyAnalysisSurface : Element
@@ -266,8 +263,6 @@ namespace Autodesk.Revit.DB.Analysis
         public EnergyAnalysisSpace GetAnalyticalSpace() => Document.GetElement(SpaceId) as EnergyAnalysisSpace;
         public EnergyAnalysisSpace GetAdjacentAnalyticalSpace() => Document.GetElement(AdjacentSpaceId) as EnergyAnalysisSpace;
         public IList<Polyloop> GetPolyloops() => Loop == null ? new List<Polyloop>() : new List<Polyloop> { Loop };
-        public IList<EnergyAnalysisOpening> GetAnalyticalOpenings()
-            => Document.AllElements.OfType<EnergyAnalysisOpening>().Where(o => o.SurfaceId == Id).ToList();
     }
 
     public class EnergyAnalysisOpening : Element
@@ -458,7 +453,5 @@ namespace Autodesk.Revit.DB.Analysis
         }
 
         public IList<EnergyAnalysisSpace> GetAnalyticalSpaces() => Document.AllElements.OfType<EnergyAnalysisSpace>().ToList();
-        public IList<EnergyAnalysisSurface> GetAnalyticalSurfaces() => Document.AllElements.OfType<EnergyAnalysisSurface>().ToList();
-        public IList<EnergyAnalysisOpening> GetAnalyticalOpenings() => Document.AllElements.OfType<EnergyAnalysisOpening>().ToList();
     }
 }

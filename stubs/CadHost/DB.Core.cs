@@ -274,14 +274,12 @@ namespace Autodesk.Revit.DB
             return false;
         }
 
-        internal void ClearValue() { HasValue = false; _string = null; _int = 0; _double = 0; _elementId = ElementId.InvalidElementId; }
     }
 
     public class ParameterSet : APIObject, IEnumerable
     {
         private readonly List<Parameter> _items = new List<Parameter>();
         public int Size => _items.Count;
-        public bool IsEmpty => _items.Count == 0;
         public bool Insert(Parameter item) { if (_items.Contains(item)) return false; _items.Add(item); return true; }
         public bool Contains(Parameter item) => _items.Contains(item);
         public IEnumerator GetEnumerator() => _items.GetEnumerator();
@@ -291,7 +289,6 @@ namespace Autodesk.Revit.DB
     {
         private readonly List<Element> _items = new List<Element>();
         public int Size => _items.Count;
-        public bool IsEmpty => _items.Count == 0;
         public bool Insert(Element element) { if (_items.Contains(element)) return false; _items.Add(element); return true; }
         public bool Contains(Element element) => _items.Contains(element);
         public void Clear() => _items.Clear();
@@ -412,7 +409,6 @@ namespace Autodesk.Revit.DB
     {
         internal readonly List<Phase> Items = new List<Phase>();
         public int Size => Items.Count;
-        public bool IsEmpty => Items.Count == 0;
         public Phase get_Item(int index) => Items[index];
         public IEnumerator GetEnumerator() => Items.GetEnumerator();
     }

@@ -155,7 +155,6 @@ namespace Autodesk.Revit.DB
         }
 
         public void Save() { if (string.IsNullOrEmpty(PathName)) throw new Autodesk.Revit.Exceptions.InvalidOperationException("The document has never been saved."); Application.SaveDocument(this, null); }
-        public void SaveAs(string filepath) => Application.SaveDocument(this, filepath);
 
         public bool Close() => Close(false);
 
@@ -233,7 +232,7 @@ namespace Autodesk.Revit.DB
             OpenTransaction = null;
             UndoLog.Clear(); Added.Clear(); Modified.Clear(); DeletedIds.Clear();
             if (added.Count + modified.Count + deleted.Count > 0) IsModified = true;
-            Application.RaiseDocumentChanged(new DocumentChangedEventArgs(this, added, modified, deleted, UndoOperation.TransactionCommitted, t?.GetName()));
+            Application.RaiseDocumentChanged(new DocumentChangedEventArgs(this, added, modified, UndoOperation.TransactionCommitted));
         }
     }
 
@@ -255,11 +254,6 @@ namespace Autodesk.Revit.DB
         }
 
         public string GetName() => _name;
-        public void SetName(string name)
-        {
-            if (string.IsNullOrEmpty(name)) throw new Autodesk.Revit.Exceptions.ArgumentException("The name argument is an empty string.", nameof(name));
-            _name = name;
-        }
         public TransactionStatus GetStatus() => _status;
         public bool HasStarted() => _status == TransactionStatus.Started;
         public bool HasEnded() => _status == TransactionStatus.Committed || _status == TransactionStatus.RolledBack;

@@ -105,7 +105,6 @@ namespace Autodesk.Revit.DB
     {
         internal readonly List<CurtainGrid> Items = new List<CurtainGrid>();
         public int Size => Items.Count;
-        public bool IsEmpty => Items.Count == 0;
         public IEnumerator GetEnumerator() => Items.GetEnumerator();
     }
 
@@ -159,7 +158,6 @@ namespace Autodesk.Revit.DB
             => Document.AllElements.OfType<FamilyInstance>().Where(f => f.SuperComponentId == Id).Select(f => f.Id).ToList();
         public Autodesk.Revit.DB.Architecture.Room FromRoom => Document?.GetElement(FromRoomId) as Autodesk.Revit.DB.Architecture.Room;
         public Autodesk.Revit.DB.Architecture.Room ToRoom => Document?.GetElement(ToRoomId) as Autodesk.Revit.DB.Architecture.Room;
-        public Autodesk.Revit.DB.Architecture.Room Room => FromRoom ?? ToRoom;
         public XYZ FacingOrientation { get; internal set; } = XYZ.BasisY;
         public Autodesk.Revit.DB.Structure.StructuralType StructuralType { get; internal set; }
 
@@ -221,7 +219,6 @@ namespace Autodesk.Revit.DB
         public double SpecificHeat { get; set; }
         public double Density { get; set; }
         public double Permeability { get; set; }
-        public bool TransmitsLight { get; set; }
         internal ThermalAsset Copy() => (ThermalAsset)MemberwiseClone();
     }
 
@@ -491,6 +488,5 @@ namespace Autodesk.Revit.DB
     {
         public AddInId(Guid val) { GUID = val; }
         public Guid GUID { get; }
-        public Guid GetGUID() => GUID;
     }
 }

@@ -42,8 +42,6 @@ namespace Autodesk.Revit.DB
         public FailureMessage SetFailingElement(ElementId id) => this;
         public FailureSeverity GetSeverity()
             => FailureDefinition.Registry.TryGetValue(FailureDefinitionId.Guid, out var d) ? d.Severity : FailureSeverity.Warning;
-        public string GetDescriptionText()
-            => FailureDefinition.Registry.TryGetValue(FailureDefinitionId.Guid, out var d) ? d.Description : string.Empty;
     }
 
     public class FailureMessageKey
@@ -57,7 +55,6 @@ namespace Autodesk.Revit.DB
         private readonly FailureMessage _message;
         internal FailureMessageAccessor(FailureMessage message) { _message = message; }
         public FailureSeverity GetSeverity() => _message.GetSeverity();
-        public string GetDescriptionText() => _message.GetDescriptionText();
         internal FailureMessage Message => _message;
     }
 
@@ -96,7 +93,6 @@ namespace Autodesk.Revit.DB
         public UpdaterId(AddInId addInId, Guid updaterGuid) { AddInId = addInId; Guid = updaterGuid; }
         public AddInId AddInId { get; }
         public Guid Guid { get; }
-        public Guid GetGUID() => Guid;
         public override bool Equals(object obj) => obj is UpdaterId o && o.Guid == Guid;
         public override int GetHashCode() => Guid.GetHashCode();
     }
@@ -113,15 +109,14 @@ namespace Autodesk.Revit.DB
     public class UpdaterData
     {
         private readonly Document _document;
-        private readonly List<ElementId> _added, _modified, _deleted;
-        internal UpdaterData(Document document, List<ElementId> added, List<ElementId> modified, List<ElementId> deleted)
+        private readonly List<ElementId> _added, _modified;
+        internal UpdaterData(Document document, List<ElementId> added, List<ElementId> modified)
         {
-            _document = document; _added = added; _modified = modified; _deleted = deleted;
+            _document = document; _added = added; _modified = modified;
         }
         public Document GetDocument() => _document;
         public ICollection<ElementId> GetAddedElementIds() => _added.ToList();
         public ICollection<ElementId> GetModifiedElementIds() => _modified.ToList();
-        public ICollection<ElementId> GetDeletedElementIds() => _deleted.ToList();
     }
 
     /// <summary>Keeps the registered updaters and their triggers; runs them when a transaction commits.</summary>
@@ -187,7 +182,7 @@ namespace Autodesk.Revit.DB
                         }
                 }
                 if (added.Count + modified.Count + deleted.Count > 0)
-                    entry.Updater.Execute(new UpdaterData(doc, added, modified, deleted));
+                    entry.Updater.Execute(new UpdaterData(doc, added, modified));
             }
         }
     }

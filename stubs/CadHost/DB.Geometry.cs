@@ -30,8 +30,6 @@ namespace Autodesk.Revit.DB
         public double GetLength() => Math.Sqrt(X * X + Y * Y + Z * Z);
         public double DistanceTo(XYZ source) => Subtract(source).GetLength();
         public bool IsZeroLength() => GetLength() < 1e-9;
-        public bool IsAlmostEqualTo(XYZ source) => DistanceTo(source) < 1e-9;
-        public bool IsAlmostEqualTo(XYZ source, double tolerance) => DistanceTo(source) < tolerance;
         public XYZ Normalize() { var l = GetLength(); return l < 1e-12 ? new XYZ(0, 0, 0) : Divide(l); }
         public double AngleTo(XYZ source)
         {
@@ -111,19 +109,6 @@ namespace Autodesk.Revit.DB
             BasisZ = OfVector(right.BasisZ)
         };
 
-        public Transform Inverse
-        {
-            get
-            {
-                // Orthonormal bases: the inverse is the transpose.
-                var bx = new XYZ(BasisX.X, BasisY.X, BasisZ.X);
-                var by = new XYZ(BasisX.Y, BasisY.Y, BasisZ.Y);
-                var bz = new XYZ(BasisX.Z, BasisY.Z, BasisZ.Z);
-                var t = new Transform { BasisX = bx, BasisY = by, BasisZ = bz };
-                t.Origin = t.OfVector(Origin).Negate();
-                return t;
-            }
-        }
 
         public static Transform operator *(Transform left, Transform right) => left.Multiply(right);
     }
@@ -369,7 +354,6 @@ namespace Autodesk.Revit.DB
     {
         internal readonly List<Face> Items = new List<Face>();
         public int Size => Items.Count;
-        public bool IsEmpty => Items.Count == 0;
         public Face get_Item(int index) => Items[index];
         public IEnumerator<Face> GetEnumerator() => Items.GetEnumerator();
         IEnumerator IEnumerable.GetEnumerator() => GetEnumerator();

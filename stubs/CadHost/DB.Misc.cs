@@ -14,7 +14,6 @@ namespace Autodesk.Revit.DB.Events
 
     public class RevitAPIPreEventArgs : RevitAPIEventArgs
     {
-        public void Cancel() { if (Cancellable) _cancelled = true; }
     }
 
     public class RevitAPIPostEventArgs : RevitAPIEventArgs { }
@@ -28,11 +27,10 @@ namespace Autodesk.Revit.DB.Events
     public class DocumentChangedEventArgs : RevitAPIEventArgs
     {
         private readonly Document _document;
-        private readonly List<ElementId> _added, _modified, _deleted;
-        private readonly string _transactionName;
-        internal DocumentChangedEventArgs(Document document, List<ElementId> added, List<ElementId> modified, List<ElementId> deleted, UndoOperation operation, string transactionName)
+        private readonly List<ElementId> _added, _modified;
+        internal DocumentChangedEventArgs(Document document, List<ElementId> added, List<ElementId> modified, UndoOperation operation)
         {
-            _document = document; _added = added; _modified = modified; _deleted = deleted; Operation = operation; _transactionName = transactionName;
+            _document = document; _added = added; _modified = modified; Operation = operation;
         }
         public UndoOperation Operation { get; }
         public Document GetDocument() => _document;
@@ -40,7 +38,6 @@ namespace Autodesk.Revit.DB.Events
         public ICollection<ElementId> GetAddedElementIds(ElementFilter filter) => _added.Where(i => filter.PassesFilter(_document.GetElement(i))).ToList();
         public ICollection<ElementId> GetModifiedElementIds() => _modified.ToList();
         public ICollection<ElementId> GetModifiedElementIds(ElementFilter filter) => _modified.Where(i => filter.PassesFilter(_document.GetElement(i))).ToList();
-        public ICollection<ElementId> GetDeletedElementIds() => _deleted.ToList();
     }
 
     public class DocumentOpeningEventArgs : RevitAPIPreEventArgs

@@ -68,7 +68,6 @@ namespace Autodesk.Revit.DB
                 if (bic != BuiltInCategory.INVALID && !_items.ContainsKey(bic)) _items[bic] = new Category(document, bic);
         }
         public int Size => _items.Count;
-        public bool IsEmpty => _items.Count == 0;
         public Category get_Item(BuiltInCategory categoryId) => _items.TryGetValue(categoryId, out var c) ? c : null;
         public Category get_Item(string name) => _items.Values.FirstOrDefault(c => c.Name == name);
         public bool Contains(string name) => get_Item(name) != null;
@@ -80,7 +79,6 @@ namespace Autodesk.Revit.DB
     {
         private readonly List<Category> _items = new List<Category>();
         public int Size => _items.Count;
-        public bool IsEmpty => _items.Count == 0;
         public bool Insert(Category category)
         {
             if (category == null || Contains(category)) return false;
@@ -119,7 +117,6 @@ namespace Autodesk.Revit.DB
         internal BindingMap(Document document) { _document = document; }
 
         public int Size => Entries.Count;
-        public bool IsEmpty => Entries.Count == 0;
 
         private Definition Key(Definition key)
         {
@@ -145,14 +142,6 @@ namespace Autodesk.Revit.DB
             return true;
         }
 
-        public bool ReInsert(Definition key, Binding item) => ReInsert(key, item, GroupTypeId.Data);
-        public bool ReInsert(Definition key, Binding item, ForgeTypeId groupTypeId)
-        {
-            var k = Key(key);
-            if (k == null) return false;
-            Entries[k] = item;
-            return true;
-        }
 
         public bool Remove(Definition key)
         {
@@ -243,7 +232,6 @@ namespace Autodesk.Revit.DB
         private readonly List<DefinitionGroup> _items = new List<DefinitionGroup>();
         internal DefinitionGroups(DefinitionFile file) { _file = file; }
         public int Size => _items.Count;
-        public bool IsEmpty => _items.Count == 0;
         public DefinitionGroup get_Item(string name) => _items.FirstOrDefault(g => g.Name == name);
         public bool Contains(DefinitionGroup group) => _items.Contains(group);
 
@@ -280,7 +268,6 @@ namespace Autodesk.Revit.DB
         private readonly List<Definition> _items = new List<Definition>();
         internal Definitions(DefinitionFile file, DefinitionGroup group) { _file = file; _group = group; }
         public int Size => _items.Count;
-        public bool IsEmpty => _items.Count == 0;
         public Definition get_Item(string name) => _items.FirstOrDefault(d => d.Name == name);
         public bool Contains(Definition definition) => _items.Contains(definition);
 
@@ -436,8 +423,6 @@ namespace Autodesk.Revit.DB
             return (value - u.offset) / u.factor;
         }
 
-        public static double Convert(double value, ForgeTypeId currentUnitTypeId, ForgeTypeId desiredUnitTypeId)
-            => ConvertFromInternalUnits(ConvertToInternalUnits(value, currentUnitTypeId), desiredUnitTypeId);
 
         internal static ForgeTypeId DisplayUnitFor(ForgeTypeId spec)
         {

@@ -212,7 +212,6 @@ namespace Autodesk.Revit.DB
         public bool IsItemized { get; set; } = true;
         public bool ShowGrandTotal { get; set; }
         public int GetFieldCount() => _fields.Count;
-        public ScheduleField GetField(int index) => _fields[index];
 
         /// <summary>The instance parameters the elements of the schedule's category carry (own and bound).</summary>
         public IList<SchedulableField> GetSchedulableFields()

@@ -12,12 +12,10 @@ namespace Autodesk.Revit.UI
 
     public abstract class RibbonItemData
     {
-        private object _toolTipImage;
         protected RibbonItemData(string name) { Name = name; }
         public string Name { get; set; }
         public string ToolTip { get; set; }
         public string LongDescription { get; set; }
-        public ImageSource ToolTipImage { get => (ImageSource)_toolTipImage; set => _toolTipImage = value; }
     }
 
     public abstract class ButtonData : RibbonItemData
@@ -65,7 +63,6 @@ namespace Autodesk.Revit.UI
 
     public class RibbonItem
     {
-        private object _toolTipImage;
         internal Autodesk.Windows.RibbonItem Win;
         internal RibbonItem(RibbonItemData data, Autodesk.Windows.RibbonItem win, RibbonItemType type)
         {
@@ -83,7 +80,6 @@ namespace Autodesk.Revit.UI
         public RibbonItemType ItemType { get; }
         public bool Enabled { get => Win?.IsEnabled ?? true; set { if (Win != null) Win.IsEnabled = value; } }
         public bool Visible { get => Win?.IsVisible ?? true; set { if (Win != null) Win.IsVisible = value; } }
-        public ImageSource ToolTipImage { get => (ImageSource)_toolTipImage; set => _toolTipImage = value; }
     }
 
     public class RibbonButton : RibbonItem

@@ -124,7 +124,6 @@ namespace Autodesk.Revit.UI
 
         public Autodesk.Revit.ApplicationServices.ControlledApplication ControlledApplication { get; }
         public AddInId ActiveAddInId => State.ActiveAddInId;
-        public IntPtr MainWindowHandle => IntPtr.Zero;
 
         public void CreateRibbonTab(string tabName) => State.CreateTab(tabName);
         public RibbonPanel CreateRibbonPanel(string panelName) => CreateRibbonPanel(Tab.AddIns, panelName);
@@ -161,7 +160,6 @@ namespace Autodesk.Revit.UI
         public Autodesk.Revit.ApplicationServices.Application Application { get; }
         public UIDocument ActiveUIDocument => State.ActiveUIDocument != null && State.ActiveUIDocument.Document.IsValidObject ? State.ActiveUIDocument : null;
         public AddInId ActiveAddInId => State.ActiveAddInId;
-        public IntPtr MainWindowHandle => IntPtr.Zero;
         public bool IsValidObject => true;
 
         public void CreateRibbonTab(string tabName) => State.CreateTab(tabName);
@@ -226,8 +224,6 @@ namespace Autodesk.Revit.UI
             }
         }
 
-        public void ShowElements(ElementId elementId) { }
-        public void ShowElements(ICollection<ElementId> elementIds) { }
         public void Dispose() { }
     }
 
@@ -235,7 +231,6 @@ namespace Autodesk.Revit.UI
     {
         internal ExternalCommandData(UIApplication application) { Application = application; }
         public UIApplication Application { get; }
-        public IDictionary<string, string> JournalData { get; set; } = new Dictionary<string, string>();
         public View View => Application.ActiveUIDocument?.ActiveView;
     }
 
@@ -282,7 +277,6 @@ namespace Autodesk.Revit.UI
         public bool IsShown() => _shown;
         public void Show() => _shown = true;
         public void Hide() => _shown = false;
-        public string GetTitle() => Title;
     }
 
     // ---- dialogs ----
@@ -399,7 +393,5 @@ namespace Autodesk.Revit.UI.Selection
             return picked;
         }
 
-        public Reference PickObject(ObjectType objectType) => PickObjects(objectType, null)[0];
-        public Reference PickObject(ObjectType objectType, ISelectionFilter selectionFilter) => PickObjects(objectType, selectionFilter)[0];
     }
 }

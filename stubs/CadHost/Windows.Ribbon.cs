@@ -50,7 +50,6 @@ namespace Autodesk.Windows
     public class RibbonButton : RibbonItem
     {
         public static readonly DependencyProperty LargeImageProperty = DependencyProperty.Register("LargeImage", typeof(object), typeof(RibbonButton));
-        public object CommandParameter { get; set; }
     }
 
     public class RibbonToggleButton : RibbonButton
