@@ -128,7 +128,7 @@ namespace teldavik
 
                 foreach (AWBarSpacer spacer in _spacers)
                 {
-                    spacer.setSpacer(width, flexible_count);
+                    spacer.UpdateSize(width, flexible_count);
                 }
             }
 
@@ -239,10 +239,10 @@ namespace teldavik
                 _title_label = AWControlFactory.createLabel(Properties.Resources.TimeBarTitle, AWControlFactory.getTitleStyle(), "", null, 8, 16, 10);
 
                 _indicator_1 = AddIndicator(new AWBarIndicator(StringLookup.Lookup("", 63288), null, null, "", null, Properties.Resources.TimeBarTooltip1)
-                    .setParameterName(StringLookup.Lookup("", 60744)).setFormat(1, true).setColor(AW_BAR_COLOR).addThreshold(0.799f, Colors.Transparent));
+                    .setParameterName(StringLookup.Lookup("", 60744)).SetDecimals(1, true).AddThresholdColor(AW_BAR_COLOR).AddThresholdColor(0.799f, Colors.Transparent));
                 _indicator_2 = AddIndicator(new AWBarIndicator(StringLookup.Lookup("", 61921), new RoutedEventHandler(_runIndicatorCommand), null, null, null, Properties.Resources.TimeBarTooltip2));
                 _indicator_3 = AddIndicator(new AWBarIndicator("", null, null, Properties.Resources.TimeBarUnit3, null, Properties.Resources.TimeBarTooltip3)
-                    .setParameterName(StringLookup.Lookup("", 63223)).setColor(AW_BAR_COLOR).addThreshold(1f, Colors.Transparent).setShowBar(false));
+                    .setParameterName(StringLookup.Lookup("", 63223)).AddThresholdColor(AW_BAR_COLOR).AddThresholdColor(1f, Colors.Transparent).setShowBar(false));
                 _indicator_4 = AddIndicator(new AWBarIndicator(StringLookup.Lookup("", 62879), null, Properties.Resources.TimeBarCaption4, "", StringLookup.Lookup("", 59372), Properties.Resources.TimeBarTooltip4)
                     .setParameterName(StringLookup.Lookup("", 57914)).setMaxValue(100.0));
                 _indicator_5 = AddIndicator(new AWBarIndicator(_indicator_4.addStackPair().Style, null, Properties.Resources.TimeBarCaption5, "", StringLookup.Lookup("", 59372), Properties.Resources.TimeBarTooltip5)
@@ -294,13 +294,13 @@ namespace teldavik
                 _title_label = AWControlFactory.createLabel(Properties.Resources.ZoneBarTitle, AWControlFactory.getTitleStyle(), "", null, 0, 16, 10);
 
                 _indicator_1 = AddIndicator(new AWBarIndicator("", new RoutedEventHandler(_runFirstCommand), StringLookup.Lookup("", 58548), "", StringLookup.Lookup("", 59454), Properties.Resources.ZoneBarTooltip1)
-                    .setParameterName(StringLookup.Lookup("", 59598)).setColor(AW_BAR_COLOR).addThreshold(0.28f, AW_BAR_RED_COLOR));
+                    .setParameterName(StringLookup.Lookup("", 59598)).AddThresholdColor(AW_BAR_COLOR).AddThresholdColor(0.28f, AW_BAR_RED_COLOR));
                 _indicator_2 = AddIndicator(new AWBarIndicator(StringLookup.Lookup("", 59144), new RoutedEventHandler(_runSecondCommand), null, "", StringLookup.Lookup("", 59347), Properties.Resources.ZoneBarTooltip2)
-                    .setParameterName(StringLookup.Lookup("", 58964)).setFormat(2, true).setColor(AW_BAR_COLOR).addThreshold(0.6f, AW_BAR_RED_COLOR));
+                    .setParameterName(StringLookup.Lookup("", 58964)).SetDecimals(2, true).AddThresholdColor(AW_BAR_COLOR).AddThresholdColor(0.6f, AW_BAR_RED_COLOR));
                 _indicator_3 = AddIndicator(new AWBarIndicator("", null, Properties.Resources.ZoneBarCaption3, StringLookup.Lookup("", 57773), StringLookup.Lookup("", 61685), Properties.Resources.ZoneBarTooltip3)
-                    .setParameterName(StringLookup.Lookup("", 61604)).setColor(AW_BAR_RED_COLOR).addThreshold(16.67f, AW_BAR_COLOR));
+                    .setParameterName(StringLookup.Lookup("", 61604)).AddThresholdColor(AW_BAR_RED_COLOR).AddThresholdColor(16.67f, AW_BAR_COLOR));
                 _indicator_4 = AddIndicator(new AWBarIndicator("", null, Properties.Resources.ZoneBarCaption4, StringLookup.Lookup("", 57773), StringLookup.Lookup("", 61685), Properties.Resources.ZoneBarTooltip4)
-                    .setParameterName(StringLookup.Lookup("", 58758)).setColor(AW_BAR_RED_COLOR).addThreshold(33.33f, AW_BAR_COLOR));
+                    .setParameterName(StringLookup.Lookup("", 58758)).AddThresholdColor(AW_BAR_RED_COLOR).AddThresholdColor(33.33f, AW_BAR_COLOR));
             }
 
             protected override void BuildItems()
@@ -354,20 +354,20 @@ namespace teldavik
                 _zone_selection = new AWBarZoneComboBox(true, new SelectionChangedEventHandler(_selectZone), 128, 24);
 
                 _indicator_1 = AddIndicator(new AWBarIndicator(StringLookup.Lookup("", 60812), new RoutedEventHandler(_runPlanCommand), null, "", null, Properties.Resources.PlanBarTooltip1)
-                    .setShowUnit(true).setCompact(true).setFormat(0, false).setParameterName(StringLookup.Lookup("", 57792)));
+                    .setShowUnit(true).setCompact(true).SetDecimals(0, false).setParameterName(StringLookup.Lookup("", 57792)));
                 _indicator_2 = AddIndicator(new AWBarIndicator(StringLookup.Lookup("", 63018), new RoutedEventHandler(_runPlanCommand), null, "", null, Properties.Resources.PlanBarTooltip2)
-                    .setShowUnit(true).setCompact(true).setFormat(0, false).setMaxValue(-1.0).setParameterName(StringLookup.Lookup("", 61372)));
+                    .setShowUnit(true).setCompact(true).SetDecimals(0, false).setMaxValue(-1.0).setParameterName(StringLookup.Lookup("", 61372)));
                 _indicator_3 = AddIndicator(new AWBarIndicator(StringLookup.Lookup("", 60760), new RoutedEventHandler(_runPlanCommand), null, "", null, Properties.Resources.PlanBarTooltip3)
-                    .setShowUnit(true).setCompact(true).setFormat(0, false).setParameterName(StringLookup.Lookup("", 63740)));
+                    .setShowUnit(true).setCompact(true).SetDecimals(0, false).setParameterName(StringLookup.Lookup("", 63740)));
                 _indicator_4 = AddIndicator(new AWBarIndicator(StringLookup.Lookup("", 57835), new RoutedEventHandler(_runPlanCommand), null, "", null, Properties.Resources.PlanBarTooltip4)
-                    .setShowUnit(true).setCompact(true).setFormat(0, false).setParameterName(StringLookup.Lookup("", 63552)));
+                    .setShowUnit(true).setCompact(true).SetDecimals(0, false).setParameterName(StringLookup.Lookup("", 63552)));
                 _indicator_5 = AddIndicator(new AWBarIndicator(StringLookup.Lookup("", 58440), new RoutedEventHandler(_runPlanCommand), null, "", null, Properties.Resources.PlanBarTooltip5)
-                    .setShowUnit(true).setCompact(true).setFormat(0, false).setParameterName(StringLookup.Lookup("", 60385)));
+                    .setShowUnit(true).setCompact(true).SetDecimals(0, false).setParameterName(StringLookup.Lookup("", 60385)));
             }
 
             protected override void BuildItems()
             {
-                _zone_selection.refresh();
+                _zone_selection.RefreshZones();
 
                 _addShortcutButtonToBar(GetPlayButton());
                 _addShortcutButtonToBar(GetPauseButton(), true, true, 10);
@@ -388,7 +388,7 @@ namespace teldavik
 
             public override bool TryUpdateIndicator(string parameter_name, string value, string unique_id)
             {
-                if (_zone_selection.getSelectedId() != unique_id)
+                if (_zone_selection.GetSelectedUUID() != unique_id)
                 {
                     return false;
                 }
@@ -427,8 +427,8 @@ namespace teldavik
                     return;
                 }
 
-                string scope = _zone_selection.getSelectedScope();
-                string zone_id = _zone_selection.getSelectedId();
+                string scope = _zone_selection.GetSelectedNode();
+                string zone_id = _zone_selection.GetSelectedUUID();
                 string reference = "";
                 string value = "";
 
@@ -458,15 +458,15 @@ namespace teldavik
 
                 _zone_selection = new AWBarZoneComboBox(false, new SelectionChangedEventHandler(_selectZone), 128, 24);
                 _indicator_share = AddIndicator(new AWBarIndicator("", new RoutedEventHandler(_runZoneCommand), Properties.Resources.ZonePlanBarCaption1, "", StringLookup.Lookup("", 61180), Properties.Resources.ZonePlanBarTooltip1)
-                    .setParameterName(StringLookup.Lookup("", 58316)).setFormat(0, false).setMaxValue(100.0).setColor(AW_BAR_COLOR)
-                    .addThreshold(0.2f, AW_BAR_LIME_COLOR).addThreshold(0.4f, AW_BAR_YELLOW_COLOR).addThreshold(0.6f, AW_BAR_ORANGE_COLOR).addThreshold(0.8f, AW_BAR_RED_COLOR));
+                    .setParameterName(StringLookup.Lookup("", 58316)).SetDecimals(0, false).setMaxValue(100.0).AddThresholdColor(AW_BAR_COLOR)
+                    .AddThresholdColor(0.2f, AW_BAR_LIME_COLOR).AddThresholdColor(0.4f, AW_BAR_YELLOW_COLOR).AddThresholdColor(0.6f, AW_BAR_ORANGE_COLOR).AddThresholdColor(0.8f, AW_BAR_RED_COLOR));
                 _indicator_value = AddIndicator(new AWBarIndicator("", new RoutedEventHandler(_runZoneCommand), Properties.Resources.ZonePlanBarCaption2 + StringLookup.Lookup("", 63502), "", StringLookup.Lookup("", 57702), Properties.Resources.ZonePlanBarTooltip2)
-                    .setParameterName(StringLookup.Lookup("", 58071)).setFormat(0, false));
+                    .setParameterName(StringLookup.Lookup("", 58071)).SetDecimals(0, false));
             }
 
             protected override void BuildItems()
             {
-                _zone_selection.refresh();
+                _zone_selection.RefreshZones();
 
                 _addShortcutButtonToBar(GetPlayButton());
                 _addShortcutButtonToBar(GetPauseButton(), true, true, 10);
@@ -483,7 +483,7 @@ namespace teldavik
 
             public override bool TryUpdateIndicator(string parameter_name, string value, string unique_id)
             {
-                if (_zone_selection.getSelectedId() != unique_id)
+                if (_zone_selection.GetSelectedUUID() != unique_id)
                 {
                     return false;
                 }
@@ -493,7 +493,7 @@ namespace teldavik
 
             private void _runZoneCommand(object sender, RoutedEventArgs e)
             {
-                string zone_id = _zone_selection.getSelectedId();
+                string zone_id = _zone_selection.GetSelectedUUID();
                 if (zone_id.Length > 0)
                 {
                     RunCommand(StringLookup.Lookup("", 62099) + zone_id);
@@ -507,8 +507,8 @@ namespace teldavik
                     return;
                 }
 
-                string scope = _zone_selection.getSelectedScope();
-                string zone_id = _zone_selection.getSelectedId();
+                string scope = _zone_selection.GetSelectedNode();
+                string zone_id = _zone_selection.GetSelectedUUID();
                 string value = "";
 
                 Aw_Application.AW_transfer_class.getParameterValue(scope, _indicator_share.getParameterName(), ref value, StringLookup.Lookup("", 62138), zone_id);
@@ -541,16 +541,16 @@ namespace teldavik
 
                 _zone_selection = new AWBarZoneComboBox(true, new SelectionChangedEventHandler(_selectZone), 128, 24);
                 _indicator_1 = AddIndicator(new AWBarIndicator("", null, Properties.Resources.ZoneLoadBarCaption1, "", StringLookup.Lookup("", 58526), Properties.Resources.ZoneLoadBarTooltip1)
-                    .setParameterName(StringLookup.Lookup("", 59749)).setFormat(0, false).setShowUnit(true));
+                    .setParameterName(StringLookup.Lookup("", 59749)).SetDecimals(0, false).setShowUnit(true));
                 _indicator_2 = AddIndicator(new AWBarIndicator("", new RoutedEventHandler(_runFirstCommand), Properties.Resources.ZoneLoadBarCaption2, "", StringLookup.Lookup("", 63125), Properties.Resources.ZoneLoadBarTooltip2)
-                    .setParameterName(StringLookup.Lookup("", 58472)).setFormat(0, false));
+                    .setParameterName(StringLookup.Lookup("", 58472)).SetDecimals(0, false));
                 _indicator_3 = AddIndicator(new AWBarIndicator("", new RoutedEventHandler(_runSecondCommand), Properties.Resources.ZoneLoadBarCaption3, "", StringLookup.Lookup("", 63125), Properties.Resources.ZoneLoadBarTooltip3)
-                    .setParameterName(StringLookup.Lookup("", 63119)).setFormat(0, false));
+                    .setParameterName(StringLookup.Lookup("", 63119)).SetDecimals(0, false));
             }
 
             protected override void BuildItems()
             {
-                _zone_selection.refresh();
+                _zone_selection.RefreshZones();
 
                 _addShortcutButtonToBar(GetPlayButton());
                 _addShortcutButtonToBar(GetPauseButton(), true, true, 10);
@@ -568,7 +568,7 @@ namespace teldavik
 
             public override bool TryUpdateIndicator(string parameter_name, string value, string unique_id)
             {
-                if (_zone_selection.getSelectedId() != unique_id)
+                if (_zone_selection.GetSelectedUUID() != unique_id)
                 {
                     return false;
                 }
@@ -593,8 +593,8 @@ namespace teldavik
                     return;
                 }
 
-                string scope = _zone_selection.getSelectedScope();
-                string zone_id = _zone_selection.getSelectedId();
+                string scope = _zone_selection.GetSelectedNode();
+                string zone_id = _zone_selection.GetSelectedUUID();
                 string value = "";
 
                 Aw_Application.AW_transfer_class.getParameterValue(scope, _indicator_1.getParameterName(), ref value, StringLookup.Lookup("", 61791), zone_id);
@@ -622,11 +622,11 @@ namespace teldavik
                 _title_label = AWControlFactory.createLabel(Properties.Resources.SpaceBarTitle, AWControlFactory.getTitleStyle(), "", null, 0, 16, 10);
 
                 _indicator_1 = AddIndicator(new AWBarIndicator("", null, Properties.Resources.SpaceBarCaption1, "", StringLookup.Lookup("", 60189), Properties.Resources.SpaceBarTooltip1)
-                    .setParameterName(StringLookup.Lookup("", 57988)).setFormat(0, false).setShowUnit(true));
+                    .setParameterName(StringLookup.Lookup("", 57988)).SetDecimals(0, false).setShowUnit(true));
                 _indicator_2 = AddIndicator(new AWBarIndicator("", null, Properties.Resources.SpaceBarCaption2, "", StringLookup.Lookup("", 60189), Properties.Resources.SpaceBarTooltip2)
-                    .setParameterName(StringLookup.Lookup("", 57524)).setFormat(0, false).setShowUnit(true));
+                    .setParameterName(StringLookup.Lookup("", 57524)).SetDecimals(0, false).setShowUnit(true));
                 _indicator_3 = AddIndicator(new AWBarIndicator("", null, Properties.Resources.SpaceBarCaption3, "", StringLookup.Lookup("", 62462), Properties.Resources.SpaceBarTooltip3)
-                    .setParameterName(StringLookup.Lookup("", 63160)).setFormat(0, false));
+                    .setParameterName(StringLookup.Lookup("", 63160)).SetDecimals(0, false));
             }
 
             protected override void BuildItems()
@@ -800,7 +800,7 @@ namespace teldavik
                 }
                 else
                 {
-                    _calc_selection.refresh();
+                    _calc_selection.RefreshZones();
 
                     _addShortcutButtonToBar(_run_button);
                     _addShortcutButtonToBar(_details_button, true, true, 10);
@@ -872,8 +872,8 @@ namespace teldavik
                     return;
                 }
 
-                string scope = _calc_selection.getSelectedScope();
-                string calc_id = _calc_selection.getSelectedId();
+                string scope = _calc_selection.GetSelectedNode();
+                string calc_id = _calc_selection.GetSelectedUUID();
                 string calculation = "";
                 Aw_Application.AW_transfer_class.lookupValue(scope, StringLookup.Lookup("", 58618), ref calculation, StringLookup.Lookup("", 57375), calc_id);
 
@@ -905,7 +905,7 @@ namespace teldavik
             {
                 if (parameter_name == StringLookup.Lookup("", 62664))
                 {
-                    _calc_selection.refresh();
+                    _calc_selection.RefreshZones();
                     return false;
                 }
 
@@ -956,7 +956,7 @@ namespace teldavik
                 }
                 else
                 {
-                    _calc_selection.refresh();
+                    _calc_selection.RefreshZones();
 
                     _addShortcutButtonToBar(_run_button);
                     _addShortcutButtonToBar(_details_button, true, true, 10);
@@ -998,8 +998,8 @@ namespace teldavik
                     return;
                 }
 
-                string scope = _calc_selection.getSelectedScope();
-                string calc_id = _calc_selection.getSelectedId();
+                string scope = _calc_selection.GetSelectedNode();
+                string calc_id = _calc_selection.GetSelectedUUID();
                 string calculation = "";
                 string related_id = "";
                 string entry = "";
@@ -1045,7 +1045,7 @@ namespace teldavik
             {
                 if (parameter_name == StringLookup.Lookup("", 61651))
                 {
-                    _calc_selection.refresh();
+                    _calc_selection.RefreshZones();
                     return true;
                 }
 
@@ -1089,7 +1089,7 @@ namespace teldavik
                 }
                 else
                 {
-                    _calc_selection.refresh();
+                    _calc_selection.RefreshZones();
 
                     _addShortcutButtonToBar(_run_button);
                     _addShortcutButtonToBar(_details_button, true, true, 10);
@@ -1132,7 +1132,7 @@ namespace teldavik
             {
                 if (parameter_name == StringLookup.Lookup("", 62361))
                 {
-                    _calc_selection.refresh();
+                    _calc_selection.RefreshZones();
                     return true;
                 }
 

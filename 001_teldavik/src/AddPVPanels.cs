@@ -52,9 +52,9 @@ namespace teldavik
             {
                 Aw_Application._global_progress_bar = new aw_global_progress_bar();
             }
-            Aw_Application._global_progress_bar.SetTitle("GES Panelleri").SetMaximum(2);
+            Aw_Application._global_progress_bar.set_title("GES Panelleri").SetMaximum(2);
             Aw_Application._global_progress_bar.Show();
-            Aw_Application._global_progress_bar.Restart("GES panel verileri hazırlanıyor...", 1);
+            Aw_Application._global_progress_bar.start_step("GES panel verileri hazırlanıyor...", 1);
             Aw_Application._global_progress_bar.Style = ProgressBarStyle.Marquee;
             Aw_Application._global_progress_bar.Style = ProgressBarStyle.Blocks;
             Aw_Application._global_progress_bar.Update();
@@ -151,7 +151,7 @@ namespace teldavik
                     if (!Aw_Application._global_progress_bar.IsDisposed)
                     {
                         Aw_Application._global_progress_bar.Show();
-                        Aw_Application._global_progress_bar.Restart("GES panelleri oluşturuluyor...", PVPanels.Count);
+                        Aw_Application._global_progress_bar.start_step("GES panelleri oluşturuluyor...", PVPanels.Count);
                     }
                 }
                 for (int g = 0; g < PVPanels.Count; g++)
@@ -168,7 +168,7 @@ namespace teldavik
                     {
                         if (!Aw_Application._global_progress_bar.IsDisposed)
                         {
-                            Aw_Application._global_progress_bar.PerformStep();
+                            Aw_Application._global_progress_bar.increment_step();
                         }
                     }
                 }
@@ -188,7 +188,7 @@ namespace teldavik
                     uids = uids.Remove(0, 1);
                 }
                 Aw_Application.AW_transfer_class.SetPanelUids(ids.ToString(), uids.ToString());
-                Aw_Application._global_progress_bar.Finish();
+                Aw_Application._global_progress_bar.finish_step();
                 Aw_Application._global_progress_bar.Close();
                 trans.Commit();
                 Aw_Application._global_progress_bar.Hide();

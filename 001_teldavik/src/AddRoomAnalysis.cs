@@ -36,7 +36,7 @@ namespace teldavik
 			}
 
 			RoomAnalysisConfigForm roomAnalysisConfigForm = new RoomAnalysisConfigForm();
-			roomAnalysisConfigForm.SetMappingEnabled(document.ActiveView.ViewType == ViewType.FloorPlan);
+			roomAnalysisConfigForm.SetSelectionStatus(document.ActiveView.ViewType == ViewType.FloorPlan);
 			if (roomAnalysisConfigForm.ShowDialog() == DialogResult.Cancel)
 			{
 				return Result.Succeeded;
@@ -119,7 +119,7 @@ namespace teldavik
 					}
 					catch (Autodesk.Revit.Exceptions.OperationCanceledException)
 					{
-						results.endTransaction();
+						results.FinishAnalysis();
 						transaction.Commit();
 						return Result.Succeeded;
 					}
@@ -212,8 +212,8 @@ namespace teldavik
 				{
 					Aw_Application._global_progress_bar = new aw_global_progress_bar();
 				}
-				Aw_Application._global_progress_bar.set_Title(roomAnalysisConfigForm.GetSelectedVolume());
-				Aw_Application._global_progress_bar.set_Scale(3);
+				Aw_Application._global_progress_bar.set_title(roomAnalysisConfigForm.GetSelectedVolume());
+				Aw_Application._global_progress_bar.set_steps(3);
 
 				string heatMap = "";
 				Aw_Application.AW_transfer_class.RetrieveHeatMap(spatialElementIds.ToString(), UnitUtils.ConvertFromInternalUnits(0.01, UnitTypeId.Meters), ref heatMap);
@@ -286,8 +286,8 @@ namespace teldavik
 				DisplayColorLegend(maxAndMinData, results, roomAnalysisConfigForm.GetSelectedVolume());
 				AnalysisDisplayColorSettings analysisDisplayColorSettings = new AnalysisDisplayColorSettings();
 				GeometryUtils.CreateAnalysisDisplayStyle(analysisDisplayColorSettings, roomAnalysisConfigForm.GetSelectedRoomAnalysisType(), rgbToArgbs, maxAndMinData);
-				results.SetAnalysisResults(roomAnalysisConfigForm.GetSelectedVolume(), analysisDisplayColorSettings, false, 1.0, false);
-				results.endTransaction();
+				results.StyleAnalysis(roomAnalysisConfigForm.GetSelectedVolume(), analysisDisplayColorSettings, false, 1.0, false);
+				results.FinishAnalysis();
 				Aw_Application._global_progress_bar.set_Progressbar_Value(Aw_Application._global_progress_bar.get_Progressbar_Value() + 1);
 				Aw_Application._global_progress_bar.Dispose();
 				transaction.Commit();
@@ -310,7 +310,7 @@ namespace teldavik
 		}
 		private void ComputeDirectShapes(Document document, List<SpatialElement> spatialElements, List<Face> spatialElementFaces, Dictionary<Reference, RoomAnalysisData> maxAndMinData, Guid SelectedRoomAnalysisAWGuid, RoomAnalysisType SelectedRoomAnalysisType)
 		{
-			Aw_Application._global_progress_bar.Initialize("", spatialElements.Count());
+			Aw_Application._global_progress_bar.start_step("", spatialElements.Count());
 			for (int j = spatialElements.Count() - 1; j >= 0; j--)
 			{
 				if (j >= spatialElementFaces.Count)
@@ -376,10 +376,10 @@ namespace teldavik
 							{
 								analysisResult = UnitUtils.ConvertFromInternalUnits(analysisResult, UnitTypeId.Watts);
 							}
-							roomAnalysisData.SetResultValue(analysisResult);
+							roomAnalysisData.AddValue(analysisResult);
 							break;
 						case StorageType.Integer:
-							roomAnalysisData.SetResultValue(analysisResultParam.AsInteger());
+							roomAnalysisData.AddValue(analysisResultParam.AsInteger());
 							break;
 					}
 					roomAnalysisData.Points.Add(currentUV);
@@ -392,11 +392,11 @@ namespace teldavik
 		private void DisplayColorLegend(Dictionary<Reference, RoomAnalysisData> maxAndMinData, AnalysisResultUtils results, string analysisName)
 		{
 			Aw_Application._global_progress_bar.Refresh();
-			Aw_Application._global_progress_bar.Initialize(Aw_Application.AnalysisString + analysisName, maxAndMinData.Count);
+			Aw_Application._global_progress_bar.start_step(Aw_Application.AnalysisString + analysisName, maxAndMinData.Count);
 			results.PrepareDisplay(false);
 			foreach (KeyValuePair<Reference, RoomAnalysisData> reference in maxAndMinData)
 			{
-				results.DisplayVectorData(reference.Key, reference.Value.Points, reference.Value.ResultValue);
+				results.ApplyAnalysis(reference.Key, reference.Value.Points, reference.Value.ResultValue);
 				Aw_Application._global_progress_bar.Refresh();
 				Aw_Application._global_progress_bar.set_Progressbar_Value(Aw_Application._global_progress_bar.get_Progressbar_Value() + 1);
 			}

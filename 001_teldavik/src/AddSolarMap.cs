@@ -132,7 +132,7 @@ namespace teldavik
                     }
                     catch (Autodesk.Revit.Exceptions.OperationCanceledException)
                     {
-                        analysisResult.Dispose();
+                        analysisResult.FinishAnalysis();
                         transaction.Commit();
                         return Result.Succeeded;
                     }
@@ -193,17 +193,17 @@ namespace teldavik
                 else
                 {
                     AWLink.Message.Show(AWLink.Message.NO_POINTS);
-                    analysisResult.Dispose();
+                    analysisResult.FinishAnalysis();
                     transaction.RollBack();
                     return Result.Failed;
                 }
                 string results = "";
-                Aw_Application._global_progress_bar.Use();
-                Aw_Application._global_progress_bar.Update(AWLink.Message.ANALYSING_SURFACES, j / 1000);
+                Aw_Application._global_progress_bar.increment_step();
+                Aw_Application._global_progress_bar.start_step(AWLink.Message.ANALYSING_SURFACES, j / 1000);
 
                 Aw_Application.AW_transfer_class.analyze_surfaces(pos.ToString(), nor.ToString(), ref results);
 
-                Aw_Application._global_progress_bar.Conclude();
+                Aw_Application._global_progress_bar.finish_step();
 
                 List<double> sr = new List<double>();
                 String[] resultList = results.Split(' ');
@@ -243,10 +243,10 @@ namespace teldavik
 
                 AnalysisDisplayColorSettings colorSettings = new AnalysisDisplayColorSettings();
                 AnalysisResultUtils.SetResultColors(power, unit, conversion, colorSettings);
-                analysisResult.SetTag(ID);
-                analysisResult.ApplyDisplayStyle(resultName, colorSettings, description.Length > 0, 1.0, true);
-                analysisResult.Dispose();
-                Aw_Application._global_progress_bar.Finish();
+                analysisResult.AddContent(ID);
+                analysisResult.StyleAnalysis(resultName, colorSettings, description.Length > 0, 1.0, true);
+                analysisResult.FinishAnalysis();
+                Aw_Application._global_progress_bar.finish_step();
                 Aw_Application._global_progress_bar.Hide();
                 transaction.Commit();
                 Aw_Application._global_progress_bar.Reset();
@@ -274,11 +274,11 @@ namespace teldavik
             Autodesk.Revit.DB.Options options = new Options();
             options.ComputeReferences = true;
 
-            Aw_Application._global_progress_bar.Update(AWLink.Message.READING_GEOMETRY, elements.Count);
+            Aw_Application._global_progress_bar.start_step(AWLink.Message.READING_GEOMETRY, elements.Count);
 
             foreach (Element element in elements)
             {
-                Aw_Application._global_progress_bar.Use();
+                Aw_Application._global_progress_bar.increment_step();
 
                 GeometryElement geomElem = element.get_Geometry(options);
 
@@ -297,7 +297,7 @@ namespace teldavik
 
                 Aw_Application._global_progress_bar.Update();
             }
-            Aw_Application._global_progress_bar.Conclude();
+            Aw_Application._global_progress_bar.finish_step();
         }
         private static void GetPerimCoords(GeometryElement geomE, Element e, Transform transform,
                                             Transform transform2,
@@ -489,8 +489,8 @@ namespace teldavik
         private void SetResultValues(bool fillGaps, List<Reference> references, List<UV> solarMapData,
                                       List<double> results, AnalysisResultUtils analysisResult, string name)
         {
-            Aw_Application._global_progress_bar.Use();
-            Aw_Application._global_progress_bar.Update(AWLink.Message.SETTING_RESULTS, references.Count);
+            Aw_Application._global_progress_bar.increment_step();
+            Aw_Application._global_progress_bar.start_step(AWLink.Message.SETTING_RESULTS, references.Count);
             Reference r = null;
             int refCount = -1;
             int resultCount = -1;
@@ -533,7 +533,7 @@ namespace teldavik
                 facePoints.Add(uv);
                 totalValues.Add(value);
             }
-            Aw_Application._global_progress_bar.Conclude();
+            Aw_Application._global_progress_bar.finish_step();
         }// SetResultValues
     }// Public Class AddSolarMap
 }// NameSpace teldavik

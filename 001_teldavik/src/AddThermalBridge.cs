@@ -62,11 +62,11 @@ public class AddThermalBridge : IExternalCommand
             Aw_Application._global_progress_bar.AddStage("Reading thermal bridge data").SetSteps(2);
 
             Aw_Application._global_progress_bar.Reset();
-            Aw_Application._global_progress_bar.Start("Reading thermal bridge data", 1);
+            Aw_Application._global_progress_bar.start_step("Reading thermal bridge data", 1);
             Aw_Application._global_progress_bar.SetStyle(ProgressBarStyle.Marquee);
             Aw_Application.AW_transfer_class.GetThermalBridgeGuids(ref guids);
             Aw_Application._global_progress_bar.SetStyle(ProgressBarStyle.Blocks);
-            Aw_Application._global_progress_bar.Finish();
+            Aw_Application._global_progress_bar.finish_step();
 
             if (guids.Length == 0)
             {
@@ -120,7 +120,7 @@ public class AddThermalBridge : IExternalCommand
 
             Aw_Application.AW_transfer_class.SetThermalBridgeUids(ids.ToString(), uids.ToString());
 
-            Aw_Application._global_progress_bar.Complete();
+            Aw_Application._global_progress_bar.finish_step();
             Aw_Application._global_progress_bar.Hide();
             tr.Commit();
             Aw_Application._global_progress_bar.ResetStages();
@@ -149,7 +149,7 @@ public class AddThermalBridge : IExternalCommand
         if (Aw_Application._global_progress_bar != null && !Aw_Application._global_progress_bar.IsDisposed)
         {
             Aw_Application._global_progress_bar.Reset();
-            Aw_Application._global_progress_bar.Start("Creating thermal bridges", thermalBridges.Count);
+            Aw_Application._global_progress_bar.start_step("Creating thermal bridges", thermalBridges.Count);
         }
 
         List<Level> levels = new List<Level>();
@@ -227,13 +227,13 @@ public class AddThermalBridge : IExternalCommand
 
             if (Aw_Application._global_progress_bar != null && !Aw_Application._global_progress_bar.IsDisposed)
             {
-                Aw_Application._global_progress_bar.Step();
+                Aw_Application._global_progress_bar.increment_step();
             }
         }
 
         if (Aw_Application._global_progress_bar != null && !Aw_Application._global_progress_bar.IsDisposed)
         {
-            Aw_Application._global_progress_bar.Finish();
+            Aw_Application._global_progress_bar.finish_step();
         }
     }
 }

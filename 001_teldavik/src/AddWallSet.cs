@@ -39,7 +39,7 @@ namespace teldavik
                 {
                     Aw_Application._global_progress_bar = new aw_global_progress_bar();
                 }
-                Aw_Application._global_progress_bar.SetTitle(Properties.Resources.ProgressTitle).SetStageCount(3);
+                Aw_Application._global_progress_bar.set_title(Properties.Resources.ProgressTitle).SetStageCount(3);
 
                 IList<Element> surfaces = new FilteredElementCollector(doc)
                     .WherePasses(new ElementClassFilter(typeof(EnergyAnalysisSurface)))
@@ -119,15 +119,15 @@ namespace teldavik
                 }
 
                 int index = -1;
-                Aw_Application._global_progress_bar.Start(Properties.Resources.ProgressStepText, loops.Count);
+                Aw_Application._global_progress_bar.start_step(Properties.Resources.ProgressStepText, loops.Count);
                 Aw_Application._global_progress_bar.Show();
                 foreach (List<XYZ> loop in loops)
                 {
                     index++;
                     AWGenericModel.Create(doc, AWGenericModelType.Wall, surfaceIds[index], loop, normals[index], 50, colors[index]);
-                    Aw_Application._global_progress_bar.Step();
+                    Aw_Application._global_progress_bar.increment_step();
                 }
-                Aw_Application._global_progress_bar.Finish();
+                Aw_Application._global_progress_bar.finish_step();
                 transaction.Commit();
                 return Result.Succeeded;
             }

@@ -629,7 +629,7 @@ namespace teldavik
                 {
                     Aw_Application._global_progress_bar = new aw_global_progress_bar();
                 }
-                Aw_Application._global_progress_bar.UpdateTitle(StringTable.LoadingResults).SetMaximumLength(files.Count);
+                Aw_Application._global_progress_bar.set_title(StringTable.LoadingResults).SetMaximumLength(files.Count);
 
                 foreach (string file in files)
                 {
@@ -637,7 +637,7 @@ namespace teldavik
 
                     AnalysisResultData resultData = FromXml(document, AnalysisResultXml.Load(file));
 
-                    Aw_Application._global_progress_bar.PerformStep();
+                    Aw_Application._global_progress_bar.increment_step();
 
                     if (resultData != null)
                         results.Add(resultData);
@@ -699,7 +699,7 @@ namespace teldavik
 
             if (Aw_Application._global_progress_bar != null)
                 if (!Aw_Application._global_progress_bar.IsDisposed)
-                    Aw_Application._global_progress_bar.UpdateTitle(m_analysisType, m_uvValues.Count);
+                    Aw_Application._global_progress_bar.start_step(m_analysisType, m_uvValues.Count);
 
             foreach (var uv in m_uvValues)
             {

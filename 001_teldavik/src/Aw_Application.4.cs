@@ -147,7 +147,7 @@ namespace teldavik
             if (_intercept_progress)
             {
                 _global_progress_bar.aw_global_get_event();
-                _global_progress_bar.RevitSetProgress(args.Position);
+                _global_progress_bar.set_Progressbar_Value(args.Position);
             }
         }
 

@@ -21,17 +21,17 @@ namespace teldavik
                 {
                     Aw_Application._global_progress_bar = new aw_global_progress_bar();
                 }
-                Aw_Application._global_progress_bar.SetTitle(Properties.Resources.ProgressTitle).SetStageCount(1);
+                Aw_Application._global_progress_bar.set_title(Properties.Resources.ProgressTitle).SetStageCount(1);
 
                 List<Element> genericModels = new FilteredElementCollector(doc)
                     .OfCategory(BuiltInCategory.OST_GenericModel)
                     .ToList();
-                Aw_Application._global_progress_bar.Start(Properties.Resources.ProgressStepText, genericModels.Count);
+                Aw_Application._global_progress_bar.start_step(Properties.Resources.ProgressStepText, genericModels.Count);
                 Aw_Application._global_progress_bar.Show();
 
                 foreach (Element element in genericModels)
                 {
-                    Aw_Application._global_progress_bar.Step();
+                    Aw_Application._global_progress_bar.increment_step();
                     if (element == null)
                     {
                         continue;
@@ -46,7 +46,7 @@ namespace teldavik
                         ElementCleaner.Clean(element);
                     }
                 }
-                Aw_Application._global_progress_bar.Finish();
+                Aw_Application._global_progress_bar.finish_step();
                 transaction.Commit();
                 return Result.Succeeded;
             }

@@ -114,13 +114,13 @@ namespace teldavik
             {
                 case 0:
                 case 1:
-                    resultUtils.Create(analysisType, out resultSchema, new List<string>() { "Substandard" }, new List<double>() { 100 }, "", setVisibility);
+                    resultUtils.StartAnalysis(analysisType, out resultSchema, new List<string>() { "Substandard" }, new List<double>() { 100 }, "", setVisibility);
                     break;
                 case 2:
-                    resultUtils.Create(analysisType, out resultSchema, new List<string>() { "Normal" }, new List<double>() { 1 }, "", setVisibility);
+                    resultUtils.StartAnalysis(analysisType, out resultSchema, new List<string>() { "Normal" }, new List<double>() { 1 }, "", setVisibility);
                     break;
                 default:
-                    resultUtils.Create(analysisType, out resultSchema, new List<string>() { "Discomfort" }, new List<double>() { 1 }, "", setVisibility);
+                    resultUtils.StartAnalysis(analysisType, out resultSchema, new List<string>() { "Discomfort" }, new List<double>() { 1 }, "", setVisibility);
                     break;
             }
             return resultSchema;

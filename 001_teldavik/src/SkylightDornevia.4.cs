@@ -17,9 +17,9 @@ public partial class SkylightDornevia : Skylight
 
     public override void ApplyManufacturerDetails(FamilySymbol symbol, aw_node node, aw_node clone)
     {
-        node.Set("Fail", "1");
-        node.Set("IsTraceOn", "0");
-        node.Add(clone.Get("MFG ID"));
+        node.set_parameter("Fail", "1");
+        node.set_parameter("IsTraceOn", "0");
+        node.add_parameter(clone.get_parameter("MFG ID"));
 
         Parameter? powerCoatParam = symbol.GetParameters("Powder Coat").FirstOrDefault();
 
@@ -30,15 +30,15 @@ public partial class SkylightDornevia : Skylight
             powerCoatValue = string.Empty;
         }
 
-        aw_parameter skyLightGlass = clone.Get("CGDFILE");
+        aw_parameter skyLightGlass = clone.get_parameter("CGDFILE");
         string glassText = skyLightGlass._value;
         byte[] bytes = Convert.FromBase64String(glassText);
         glassText = Encoding.UTF8.GetString(bytes);
         glassText = glassText.Replace("POWDER COAT", powerCoatValue);
         glassText = Convert.ToBase64String(Encoding.UTF8.GetBytes(glassText));
         skyLightGlass._value = glassText;
-        node.Add(skyLightGlass);
+        node.add_parameter(skyLightGlass);
 
-        node.Set("WIDTH", clone.Get("WIDTH")._value);
+        node.set_parameter("WIDTH", clone.get_parameter("WIDTH")._value);
     }
 }

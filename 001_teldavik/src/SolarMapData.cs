@@ -85,13 +85,13 @@ namespace teldavik
             switch (calculationType)
             {
                 case 2:
-                    resultUtils.SetNewAnalysis(analysisType, out schema, new List<string> { "" }, new List<double> { 100 }, description, setVisibility);
+                    resultUtils.StartAnalysis(analysisType, out schema, new List<string> { "" }, new List<double> { 100 }, description, setVisibility);
                     break;
                 case 1:
-                    resultUtils.SetNewAnalysis(analysisType, out schema, new List<string> { "" }, new List<double> { 1 }, description, setVisibility);
+                    resultUtils.StartAnalysis(analysisType, out schema, new List<string> { "" }, new List<double> { 1 }, description, setVisibility);
                     break;
                 default:
-                    resultUtils.SetNewAnalysis(analysisType, out schema, new List<string> { "", "" }, new List<double> { 1, duration / 1000.0 }, description, setVisibility);
+                    resultUtils.StartAnalysis(analysisType, out schema, new List<string> { "", "" }, new List<double> { 1, duration / 1000.0 }, description, setVisibility);
                     break;
             }
             return schema;

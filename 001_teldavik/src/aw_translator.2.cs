@@ -74,7 +74,7 @@ namespace teldavik
             if (save_context == true)
             {
                 doc = aw_node.aw_constructor("Document");
-                doc.aw_set_attibute("class", "Document");
+                doc.set_parameter("class", "Document");
             }
             else
             {
@@ -84,25 +84,25 @@ namespace teldavik
             aw_node_insert_child_if_not_null(doc, aw_node.aw_constructor("Data"));
 
             doc_info = aw_node.aw_constructor("Info");
-            doc_info.aw_set_attibute("Revit Version", "20" + TeldaVik_Application.get_version(app));
-            doc_info.aw_set_attibute("aw_render_version", TeldaVik_Application.get_primary_version(app) + "." + TeldaVik_Application.get_teldavik_version(app));
-            doc_info.aw_set_attibute("Project_Title", TeldaVik_ProjectInfo.get_title(this.RevitDocument));
-            doc_info.aw_set_attibute("enconding", "UTF-8");
+            doc_info.set_parameter("Revit Version", "20" + TeldaVik_Application.get_version(app));
+            doc_info.set_parameter("aw_render_version", TeldaVik_Application.get_primary_version(app) + "." + TeldaVik_Application.get_teldavik_version(app));
+            doc_info.set_parameter("Project_Title", TeldaVik_ProjectInfo.get_title(this.RevitDocument));
+            doc_info.set_parameter("enconding", "UTF-8");
             aw_node_insert_child_if_not_null(doc, doc_info);
 
             if (save_context == true)
             {
                 meta = aw_node.aw_constructor("Meta");
-                meta.aw_set_attibute("class", "Meta");
+                meta.set_parameter("class", "Meta");
 
                 if (String.IsNullOrEmpty(model_config_path))
                 {
-                    meta.aw_set_attibute("Mode", "View");
+                    meta.set_parameter("Mode", "View");
                 }
                 else
                 {
-                    meta.aw_set_attibute("Mode", "Model");
-                    meta.aw_set_attibute("Path", model_config_path);
+                    meta.set_parameter("Mode", "Model");
+                    meta.set_parameter("Path", model_config_path);
                 }
             }
             else
@@ -114,7 +114,7 @@ namespace teldavik
             if (save_context == true)
             {
                 meta_info = aw_node.aw_constructor("Data");
-                meta_info.aw_set_attibute("class", "Info");
+                meta_info.set_parameter("class", "Info");
             }
             else
             {
@@ -125,7 +125,7 @@ namespace teldavik
             if (save_context == true)
             {
                 fake_dir = aw_node.aw_constructor("Direct");
-                fake_dir.aw_set_attibute("class", "Data");
+                fake_dir.set_parameter("class", "Data");
             }
             else
             {
@@ -143,7 +143,7 @@ namespace teldavik
 
             if (ed_setting != null)
             {
-                building_type.aw_set_attibute("Value", TeldaVik_EnergyDataSettings.get_building(ed_setting).ToString());
+                building_type.set_parameter("Value", TeldaVik_EnergyDataSettings.get_building(ed_setting).ToString());
 
                 int building_type_code;
                 switch (TeldaVik_EnergyDataSettings.get_building(ed_setting))
@@ -189,12 +189,12 @@ namespace teldavik
                         building_type_code = 1;
                         break;
                 }
-                building_type.aw_set_attibute("aw_ms", building_type_code.ToString());
+                building_type.set_parameter("aw_ms", building_type_code.ToString());
             }
 
             location = aw_node.aw_constructor("Location");
-            location.aw_set_attibute("Value", "37.567303, 126.978585");
-            location.aw_set_attibute("use_proj", "35.0/129.0");
+            location.set_parameter("Value", "37.567303, 126.978585");
+            location.set_parameter("use_proj", "35.0/129.0");
 
             Parameter meteo_info_parameter = TeldaVik_ParameterElement.get_parameter(TeldaVik_ProjectInfo.get_project_info(this.RevitDocument), Aw_Application._guid_meteo_info_parameter);
             bool use_site_location = true;
@@ -209,16 +209,16 @@ namespace teldavik
                         string[] meteo_parse = meteo_str.Split('/');
                         if (meteo_parse.Count() == 2)
                         {
-                            location.aw_set_attibute("latitude", meteo_parse[0]);
-                            location.aw_set_attibute("longitude", meteo_parse[1]);
+                            location.set_parameter("latitude", meteo_parse[0]);
+                            location.set_parameter("longitude", meteo_parse[1]);
                         }
                     }
                 }
             }
             if (use_site_location)
             {
-                location.aw_set_attibute("latitude", (TeldaVik_ProjectLocation.get_latitude(sl_setting) / (2 * Math.PI) * 360).ToString());
-                location.aw_set_attibute("longitude", (TeldaVik_ProjectLocation.get_longitude(sl_setting) / (2 * Math.PI) * 360).ToString());
+                location.set_parameter("latitude", (TeldaVik_ProjectLocation.get_latitude(sl_setting) / (2 * Math.PI) * 360).ToString());
+                location.set_parameter("longitude", (TeldaVik_ProjectLocation.get_longitude(sl_setting) / (2 * Math.PI) * 360).ToString());
             }
             aw_node_insert_child_if_not_null(doc, location);
 
@@ -231,7 +231,7 @@ namespace teldavik
                     if (!String.IsNullOrEmpty(main_address))
                     {
                         gps = aw_node.aw_constructor("GPS");
-                        gps.aw_set_attibute("Value", main_address);
+                        gps.set_parameter("Value", main_address);
                         aw_node_insert_child_if_not_null(doc, gps);
                     }
                 }
@@ -240,8 +240,8 @@ namespace teldavik
             if (save_context == true)
             {
                 doc_info = aw_node.aw_constructor("Info");
-                doc_info.aw_set_attibute("Value", "BELRABEX");
-                doc_info.aw_set_attibute("version", "1.0");
+                doc_info.set_parameter("Value", "BELRABEX");
+                doc_info.set_parameter("version", "1.0");
             }
             else
             {
@@ -250,23 +250,23 @@ namespace teldavik
             aw_node_insert_child_if_not_null(fake_dir, doc_info);
 
             aw_node coordinate_node = aw_node.aw_constructor("Meta");
-            coordinate_node.aw_set_attibute("Value", "Face");
-            coordinate_node.aw_set_attibute("use", "arbitrary-facets");
+            coordinate_node.set_parameter("Value", "Face");
+            coordinate_node.set_parameter("use", "arbitrary-facets");
             aw_node_insert_child_if_not_null(doc_info, coordinate_node);
 
             aw_node coordinate_info = aw_node.aw_constructor("Location");
-            coordinate_info.aw_set_attibute("Value", "Remote");
-            coordinate_info.aw_set_attibute("Type", "Coordinate");
-            coordinate_info.aw_set_attibute("class", "LocalGeodetic");
+            coordinate_info.set_parameter("Value", "Remote");
+            coordinate_info.set_parameter("Type", "Coordinate");
+            coordinate_info.set_parameter("class", "LocalGeodetic");
             aw_node_insert_child_if_not_null(coordinate_node, coordinate_info);
-            coordinate_node.aw_set_attibute(StringTable.Lookup("", 60049), coordinate_info);
+            coordinate_node.set_parameter(StringTable.Lookup("", 60049), coordinate_info);
 
             aw_node project_node = aw_node.aw_constructor("Location");
-            project_node.aw_set_attibute("Value", "Face");
-            project_node.aw_set_attibute("Information", "View");
-            project_node.aw_set_attibute("previous", "ws");
-            project_node.aw_set_attibute("Type", "ws");
-            project_node.aw_set_attibute("class", "Project_Position");
+            project_node.set_parameter("Value", "Face");
+            project_node.set_parameter("Information", "View");
+            project_node.set_parameter("previous", "ws");
+            project_node.set_parameter("Type", "ws");
+            project_node.set_parameter("class", "Project_Position");
             aw_node_insert_child_if_not_null(fake_dir, project_node);
 
             Autodesk.Revit.DB.ProjectLocation project_location = TeldaVik_ProjectLocation.get_current_location(this.RevitDocument);
@@ -279,7 +279,7 @@ namespace teldavik
 
             this.storedDistance = project_position.Angle;
             this.ExportTransform = Transform.CreateRotation(XYZ.BasisZ, this.storedDistance);
-            site.aw_set_attibute(StringTable.Lookup("", 58992), project_position.Angle.ToString(CultureInfo.InvariantCulture));
+            site.set_parameter(StringTable.Lookup("", 58992), project_position.Angle.ToString(CultureInfo.InvariantCulture));
 
             List<Element> total_elements = new List<Element>();
             Dictionary<Document, Transform> view_transform_list = new Dictionary<Document, Transform>();
@@ -304,13 +304,13 @@ namespace teldavik
                 }
             }
 
-            this.ExportSettings.Initialize(this.RevitDocument, total_elements);
+            this.ExportSettings.Setup(this.RevitDocument, total_elements);
 
             Parameter ignored_parameter_list = TeldaVik_ParameterElement.get_parameter(TeldaVik_ProjectInfo.get_project_info(Aw_Application._current_document), Aw_Application._guid_ignored_categories_parameter);
             if (ignored_parameter_list == null || TeldaVik_Parameter.is_empty(ignored_parameter_list))
             {
                 stw.Stop();
-                if (this.ExportSettings.Confirm() == false)
+                if (this.ExportSettings.Config() == false)
                 {
                     CultureInfo.CurrentCulture = application_culture;
                     return null;
@@ -319,7 +319,7 @@ namespace teldavik
             }
             else
             {
-                this.ExportSettings.Confirm();
+                this.ExportSettings.Config();
             }
 
             this.GeometryOptions = app.Create.NewGeometryOptions();
@@ -436,7 +436,7 @@ namespace teldavik
                         case BuiltInCategory.OST_Floors:
                         case BuiltInCategory.OST_Roofs:
                         case BuiltInCategory.OST_Ceilings:
-                            this.ExportHostElement(t, e, fake_dir);
+                            this.ExportHostedElements(t, e, fake_dir);
                             continue;
 
                         case BuiltInCategory.OST_Windows:
@@ -458,11 +458,11 @@ namespace teldavik
                         case BuiltInCategory.OST_StructuralFoundation:
                         case BuiltInCategory.OST_Columns:
                         case BuiltInCategory.OST_Stairs:
-                            this.ExportStructuralElement(t, e, fake_dir);
+                            this.ExportGeometryCached(t, e, fake_dir);
                             continue;
 
                         case BuiltInCategory.OST_Site:
-                            this.ExportSite(t, e, fake_dir);
+                            this.ExportGeometryDefault(t, e, fake_dir);
                             continue;
 
                         case BuiltInCategory.OST_Mass:
@@ -500,11 +500,11 @@ namespace teldavik
                         case -2000997:
                         case -2000897:
                         case -2000181:
-                            this.ExportStructuralElement(t, e, fake_dir);
+                            this.ExportGeometryCached(t, e, fake_dir);
                             continue;
 
                         case -2000066:
-                            this.ExportCurveElement(t, e, fake_dir);
+                            this.ExportLineGeometry(t, e, fake_dir);
                             continue;
                     }
 
@@ -527,10 +527,10 @@ namespace teldavik
 
                 if (is_sync)
                 {
-                    ground.aw_set_attibute(StringTable.Lookup("", 58591), this.ExportSettings.IncludeLayers ? "1.0" : "37.567303, 126.978585");
+                    ground.set_parameter(StringTable.Lookup("", 58591), this.ExportSettings.IncludeLayers ? "1.0" : "37.567303, 126.978585");
                 }
 
-                this.dynamic_insert_all_space_data(building_type, ground, building, stw);
+                this.ExportEnergyModel(building_type, ground, building, stw);
             }
             else
             {
@@ -541,7 +541,7 @@ namespace teldavik
                     {
                         aw_node rooms = aw_node.aw_constructor("Rooms");
                         int stored_room = 0;
-                        ElementId dealing_id = this.get_dealing_id_from_active_document(this.RevitDocument);
+                        ElementId dealing_id = this.config_get_phase_ID(this.RevitDocument);
                         foreach (Element spatial_element in all_rooms_thread)
                         {
                             Room room = spatial_element as Room;
@@ -554,11 +554,11 @@ namespace teldavik
                                     {
                                         aw_node room_node = aw_node.aw_constructor("Room");
                                         aw_node_insert_child_if_not_null(rooms, room_node);
-                                        room_node.aw_set_attibute("Value", room.Name);
-                                        room_node.aw_set_attibute(StringTable.Lookup("", 58509), room.Number);
-                                        room_node.aw_set_attibute(StringTable.Lookup("", 62845), UnitUtils.ConvertFromInternalUnits(TeldaVik_SpatialElement.get_area(room), UnitTypeId.SquareMeters).ToString());
+                                        room_node.set_parameter("Value", room.Name);
+                                        room_node.set_parameter(StringTable.Lookup("", 58509), room.Number);
+                                        room_node.set_parameter(StringTable.Lookup("", 62845), UnitUtils.ConvertFromInternalUnits(TeldaVik_SpatialElement.get_area(room), UnitTypeId.SquareMeters).ToString());
                                         XYZ uvw = this.ExportTransform.OfPoint((room.Location as LocationPoint).Point);
-                                        room_node.aw_set_attibute(StringTable.Lookup("", 62673), this.format_location(new XYZ(uvw.Y, uvw.X, uvw.Z + 1.64), true));
+                                        room_node.set_parameter(StringTable.Lookup("", 62673), this.FormatPoint(new XYZ(uvw.Y, uvw.X, uvw.Z + 1.64), true));
                                         stored_room++;
                                     }
                                 }
@@ -601,7 +601,7 @@ namespace teldavik
                                 List<aw_node> rule_node_list = new List<aw_node>();
 
                                 aw_node wallsandwich_node = aw_node.aw_constructor("Layered");
-                                wallsandwich_node.aw_set_attibute("Value", e.Name);
+                                wallsandwich_node.set_parameter("Value", e.Name);
 
                                 string rule_text = "";
                                 bool is_wall = false;
@@ -668,7 +668,7 @@ namespace teldavik
                                             aw_node rule_node;
                                             if (!rule_map.TryGetValue(layermaterial_id, out rule_node))
                                             {
-                                                rule_node = this.insert_rule_element(layermaterial, l.Width);
+                                                rule_node = this.BuildMaterialNode(layermaterial, l.Width);
                                                 if (rule_node != null)
                                                 {
                                                     aw_node_insert_child_if_not_null(layered_conpound_structure_node, rule_node);
@@ -715,16 +715,16 @@ namespace teldavik
                                     aw_node profile_node;
                                     if (!profile_map.TryGetValue(type_id, out profile_node))
                                     {
-                                        wallsandwich_node.aw_set_attibute(StringTable.Lookup("", 58936), is_wall ? "1.0" : "37.567303, 126.978585");
-                                        wallsandwich_node.aw_set_attibute(StringTable.Lookup("", 59318), rule_node_list);
-                                        wallsandwich_node.aw_set_attibute(StringTable.Lookup("", 61706), rule_text);
+                                        wallsandwich_node.set_parameter(StringTable.Lookup("", 58936), is_wall ? "1.0" : "37.567303, 126.978585");
+                                        wallsandwich_node.set_parameter(StringTable.Lookup("", 59318), rule_node_list);
+                                        wallsandwich_node.set_parameter(StringTable.Lookup("", 61706), rule_text);
                                         if (type_unique_id.Length > 0)
                                         {
-                                            wallsandwich_node.aw_set_attibute(StringTable.Lookup("", 60373), type_unique_id);
+                                            wallsandwich_node.set_parameter(StringTable.Lookup("", 60373), type_unique_id);
                                         }
                                         else
                                         {
-                                            wallsandwich_node.aw_set_attibute(StringTable.Lookup("", 60373), e.UniqueId);
+                                            wallsandwich_node.set_parameter(StringTable.Lookup("", 60373), e.UniqueId);
                                         }
                                         aw_node_insert_child_if_not_null(layered_conpound_structure_node, wallsandwich_node);
                                         profile_map.Add(type_id, wallsandwich_node);

@@ -105,22 +105,22 @@ namespace teldavik
                         aw_parameter layer = new aw_parameter();
                         layer.SetName("LAYER");
                         layer._value = "TAG";
-                        line_node.AppendParameter(layer);
+                        line_node.add_parameter(layer);
                     }
                     {
                         aw_parameter p1 = new aw_parameter();
                         p1.SetName("Start");
                         p1._value = FormatPoint(start);
-                        line_node.AppendParameter(p1);
+                        line_node.add_parameter(p1);
                     }
                     {
                         aw_parameter p2 = new aw_parameter();
                         p2.SetName("End");
                         p2._value = FormatPoint(end);
-                        line_node.AppendParameter(p2);
+                        line_node.add_parameter(p2);
                     }
 
-                    node.AppendChild(line_node);
+                    node.add_child(line_node);
                 }
             }
         }
@@ -167,34 +167,34 @@ namespace teldavik
                     aw_parameter level_param = new aw_parameter();
                     level_param.SetName("LAYER");
                     level_param._value = "BIM";
-                    node_level.AppendParameter(level_param);
+                    node_level.add_parameter(level_param);
                 }
                 {
                     aw_parameter category_param = new aw_parameter();
                     category_param.SetName("CATEGORY");
                     category_param._value = Utilities.NameGet.GetCategoryName(element);
-                    node_level.AppendParameter(category_param);
+                    node_level.add_parameter(category_param);
                 }
                 {
                     aw_parameter family_param = new aw_parameter();
                     family_param.SetName("FAMILY_NAME");
                     family_param._value = family_name;
-                    node_level.AppendParameter(family_param);
+                    node_level.add_parameter(family_param);
                 }
                 {
                     aw_parameter level_name_param = new aw_parameter();
                     level_name_param.SetName("LEVEL");
                     level_name_param._value = ConvertRevitElementLevelToString(element);
-                    node_level.AppendParameter(level_name_param);
+                    node_level.add_parameter(level_name_param);
                 }
                 {
                     aw_parameter type_param = new aw_parameter();
                     type_param.SetName("TYPE");
                     type_param._value = type_name;
-                    node_level.AppendParameter(type_param);
+                    node_level.add_parameter(type_param);
                 }
 
-                my_node.AppendChild(node_level);
+                my_node.add_child(node_level);
 
                 string element_name = type_name;
 
@@ -217,7 +217,7 @@ namespace teldavik
                         if (geo_element != null)
                         {
                             element_name = type_name + "." + Utilities.ElementHelper.GetName(element);
-                            ExtractGeometryToNode(transform, element, my_node, node_level, geo_element, element_name, AW_MASK.Bim, null);
+                            ExportGeometry(transform, element, my_node, node_level, geo_element, element_name, AW_MASK.Bim, null);
                         }
                     }
                 }
@@ -231,7 +231,7 @@ namespace teldavik
                         if (geo_element != null)
                         {
                             element_name = type_name + "." + Utilities.ElementHelper.GetName(element);
-                            ExtractGeometryToNode(transform, element, my_node, node_level, geo_element, element_name, AW_MASK.Bim, null);
+                            ExportGeometry(transform, element, my_node, node_level, geo_element, element_name, AW_MASK.Bim, null);
                         }
                     }
                 }
@@ -268,34 +268,34 @@ namespace teldavik
                             aw_parameter level_param = new aw_parameter();
                             level_param.SetName("LAYER");
                             level_param._value = "BIM";
-                            node_level.AppendParameter(level_param);
+                            node_level.add_parameter(level_param);
                         }
                         {
                             aw_parameter category_param = new aw_parameter();
                             category_param.SetName("CATEGORY");
                             category_param._value = Utilities.NameGet.GetCategoryName(element);
-                            node_level.AppendParameter(category_param);
+                            node_level.add_parameter(category_param);
                         }
                         {
                             aw_parameter family_param = new aw_parameter();
                             family_param.SetName("FAMILY_NAME");
                             family_param._value = family_name;
-                            node_level.AppendParameter(family_param);
+                            node_level.add_parameter(family_param);
                         }
                         {
                             aw_parameter level_name_param = new aw_parameter();
                             level_name_param.SetName("LEVEL");
                             level_name_param._value = ConvertRevitElementLevelToString(element);
-                            node_level.AppendParameter(level_name_param);
+                            node_level.add_parameter(level_name_param);
                         }
                         {
                             aw_parameter type_param = new aw_parameter();
                             type_param.SetName("TYPE");
                             type_param._value = type_name;
-                            node_level.AppendParameter(type_param);
+                            node_level.add_parameter(type_param);
                         }
 
-                        my_node.AppendChild(node_level);
+                        my_node.add_child(node_level);
 
                         string element_name = type_name;
 
@@ -320,7 +320,7 @@ namespace teldavik
                                     if (geo_element != null)
                                     {
                                         element_name = type_name + "." + Utilities.ElementHelper.GetName(element);
-                                        ExtractGeometryToNode(transform, element, my_node, node_level, geo_element, element_name, AW_MASK.Bim, null);
+                                        ExportGeometry(transform, element, my_node, node_level, geo_element, element_name, AW_MASK.Bim, null);
                                     }
                                 }
                             }
@@ -334,7 +334,7 @@ namespace teldavik
                                     if (geo_element != null)
                                     {
                                         element_name = type_name + "." + Utilities.ElementHelper.GetName(element);
-                                        ExtractGeometryToNode(transform, element, my_node, node_level, geo_element, element_name, AW_MASK.Bim, null);
+                                        ExportGeometry(transform, element, my_node, node_level, geo_element, element_name, AW_MASK.Bim, null);
                                     }
                                 }
                             }
@@ -350,7 +350,7 @@ namespace teldavik
                 Autodesk.Revit.DB.GeometryElement geo_element = Utilities.GeometryHelper.getGeometryElementFromElement(element, GeometryOptions);
                 if (geo_element != null)
                 {
-                    ExtractGeometryToNode(transform, element, my_node, my_node, geo_element, Utilities.ElementHelper.GetName(element), AW_MASK.Bim, null);
+                    ExportGeometry(transform, element, my_node, my_node, geo_element, Utilities.ElementHelper.GetName(element), AW_MASK.Bim, null);
                 }
             }
         }
@@ -367,7 +367,7 @@ namespace teldavik
             Autodesk.Revit.DB.FamilyInstance family_instance = element as FamilyInstance;
             if (family_instance != null)
             {
-                if (ExportSettings.ExportAllHostedElements() != true)
+                if (ExportSettings.IsSharedWindowExported() != true)
                 {
                     // Nested windows are exported together with the family that holds them.
                     Autodesk.Revit.DB.FamilyInstance super_component = family_instance.SuperComponent as FamilyInstance;
@@ -395,51 +395,51 @@ namespace teldavik
                 aw_parameter id_param = new aw_parameter();
                 id_param.SetName("LAYER");
                 id_param._value = "BIM";
-                node_type.AppendParameter(id_param);
+                node_type.add_parameter(id_param);
             }
             {
                 aw_parameter id_param = new aw_parameter();
                 id_param.SetName("CATEGORY");
                 id_param._value = Utilities.NameGet.GetCategoryName(element);
-                node_type.AppendParameter(id_param);
+                node_type.add_parameter(id_param);
             }
             {
                 aw_parameter id_param = new aw_parameter();
                 id_param.SetName("FAMILY_NAME");
                 id_param._value = family_name;
-                node_type.AppendParameter(id_param);
+                node_type.add_parameter(id_param);
             }
             {
                 aw_parameter id_param = new aw_parameter();
                 id_param.SetName("LEVEL");
                 id_param._value = ConvertRevitElementLevelToString(element);
-                node_type.AppendParameter(id_param);
+                node_type.add_parameter(id_param);
             }
             {
                 aw_parameter id_param = new aw_parameter();
                 id_param.SetName("TYPE");
                 id_param._value = type_name;
-                node_type.AppendParameter(id_param);
+                node_type.add_parameter(id_param);
             }
 
             if (node_level == null)
             {
-                node.AppendChild(node_type);
+                node.add_child(node_type);
             }
             else
             {
-                node_level.AppendChild(node_type);
+                node_level.add_child(node_type);
             }
 
             {
                 Autodesk.Revit.DB.GeometryElement geo_element = Utilities.GeometryHelper.getGeometryElementFromElement(element, GeometryOptions);
                 if (geo_element != null)
                 {
-                    ExtractGeometryToNode(transform, element, node, node_type, geo_element, type_name, AW_MASK.Bim, add_tag);
+                    ExportGeometry(transform, element, node, node_type, geo_element, type_name, AW_MASK.Bim, add_tag);
                 }
             }
 
-            if (ExportSettings.ExportAllHostedElements() != true && family_instance != null)
+            if (ExportSettings.IsSharedWindowExported() != true && family_instance != null)
             {
                 ICollection<ElementId> sub_component_ids = family_instance.GetSubComponentIds();
                 if (sub_component_ids != null)
@@ -483,7 +483,7 @@ namespace teldavik
                                 {
                                     if (Utilities.MaterialGet.GetColor(thick_type) == 0)
                                     {
-                                        handle_generic_model(transform, element, node);
+                                        ExportGeometryDefault(transform, element, node);
                                         return;
                                     }
                                 }
@@ -517,41 +517,41 @@ namespace teldavik
                         aw_parameter level_param = new aw_parameter();
                         level_param.SetName("LAYER");
                         level_param._value = "BIM";
-                        node_level.AppendParameter(level_param);
+                        node_level.add_parameter(level_param);
                     }
                     {
                         aw_parameter category_param = new aw_parameter();
                         category_param.SetName("CATEGORY");
                         category_param._value = Utilities.NameGet.GetCategoryName(element);
-                        node_level.AppendParameter(category_param);
+                        node_level.add_parameter(category_param);
                     }
                     {
                         aw_parameter family_param = new aw_parameter();
                         family_param.SetName("FAMILY_NAME");
                         family_param._value = family_name;
-                        node_level.AppendParameter(family_param);
+                        node_level.add_parameter(family_param);
                     }
                     {
                         aw_parameter level_name_param = new aw_parameter();
                         level_name_param.SetName("LEVEL");
                         level_name_param._value = ConvertRevitElementLevelToString(element);
-                        node_level.AppendParameter(level_name_param);
+                        node_level.add_parameter(level_name_param);
                     }
                     {
                         aw_parameter type_param = new aw_parameter();
                         type_param.SetName("TYPE");
                         type_param._value = type_name_value;
-                        node_level.AppendParameter(type_param);
+                        node_level.add_parameter(type_param);
                     }
 
-                    node.AppendChild(node_level);
+                    node.add_child(node_level);
                 }
 
                 Autodesk.Revit.DB.GeometryElement geo_element = Utilities.GeometryHelper.getGeometryElementFromElement(element, GeometryOptions);
                 if (geo_element != null)
                 {
                     type_name_value = type_name_value + "." + Utilities.ElementHelper.GetName(element);
-                    ExtractGeometryToNode(transform, element, node, node_level, geo_element, type_name_value, AW_MASK.Bim, null);
+                    ExportGeometry(transform, element, node, node_level, geo_element, type_name_value, AW_MASK.Bim, null);
                 }
             }
         }
@@ -566,7 +566,7 @@ namespace teldavik
             Autodesk.Revit.DB.GeometryElement geo_element = Utilities.GeometryHelper.getGeometryElementFromElement(element, GeometryOptions);
             if (geo_element != null)
             {
-                ExtractGeometryToNode(transform, element, node, node, geo_element, Utilities.ElementHelper.GetName(element), AW_MASK.None, null);
+                ExportGeometry(transform, element, node, node, geo_element, Utilities.ElementHelper.GetName(element), AW_MASK.None, null);
             }
         }
 
@@ -580,7 +580,7 @@ namespace teldavik
             Autodesk.Revit.DB.GeometryElement geo_element = Utilities.GeometryHelper.getGeometryElementFromElement(element, GeometryOptions);
             if (geo_element != null)
             {
-                ExtractGeometryToNode(transform, element, node, node, geo_element, Utilities.ElementHelper.GetName(element), AW_MASK.Bim_Revit_Id, null);
+                ExportGeometry(transform, element, node, node, geo_element, Utilities.ElementHelper.GetName(element), AW_MASK.Bim_Revit_Id, null);
             }
         }
 
@@ -594,7 +594,7 @@ namespace teldavik
             Autodesk.Revit.DB.GeometryElement geo_element = Utilities.GeometryHelper.getGeometryElementFromElement(element, GeometryOptions);
             if (geo_element != null)
             {
-                ExtractGeometryToNode(transform, element, node, node, geo_element, Utilities.ElementHelper.GetName(element), AW_MASK.Save_Revit_Id, null);
+                ExportGeometry(transform, element, node, node, geo_element, Utilities.ElementHelper.GetName(element), AW_MASK.Save_Revit_Id, null);
             }
         }
     }

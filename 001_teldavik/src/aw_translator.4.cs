@@ -93,13 +93,13 @@ namespace teldavik {
                 else {
                     category = 9;
                 }
-                syreroMaterial.SetXAttributeValue("Category", category.ToString());
+                syreroMaterial.set_parameter("Category", category.ToString());
 
                 if (param != null && !material.Document.IsReadOnly) {
                     param.Set(category);
                 }
             } else {
-                syreroMaterial.SetXAttributeValue("Category", category.ToString());
+                syreroMaterial.set_parameter("Category", category.ToString());
             }
         }
 
@@ -110,9 +110,9 @@ namespace teldavik {
             double thermal_conductivity = 2.3, tvolumic_mass = 1000, thermal_capacity = 2530;
             aw_node syreroMaterial = new aw_node("Material");
             if (revitMaterial != null) {
-                syreroMaterial.SetXAttributeValue(StringLookup.Lookup("", 58842), revitMaterial.Name);
-                syreroMaterial.SetXAttributeValue(StringLookup.Lookup("", 61558), revitMaterial.UniqueId);
-                syreroMaterial.SetXAttributeValue(StringLookup.Lookup("", 58948), revitMaterial.Id.ToString());
+                syreroMaterial.set_parameter(StringLookup.Lookup("", 58842), revitMaterial.Name);
+                syreroMaterial.set_parameter(StringLookup.Lookup("", 61558), revitMaterial.UniqueId);
+                syreroMaterial.set_parameter(StringLookup.Lookup("", 58948), revitMaterial.Id.ToString());
                 WriteMaterialCategory(revitMaterial, ref category, ref syreroMaterial);
                 if (category == (int)AW_MATERIAL_CATEGORY.insulator) {
                     rt12_insulation = 1;
@@ -169,20 +169,20 @@ namespace teldavik {
                     isConfigured = true;
                 }
 
-                syreroMaterial.SetXAttributeValue("Homogeneous", homogeneous.ToString());
+                syreroMaterial.set_parameter("Homogeneous", homogeneous.ToString());
 
                 if (homogeneous == 1) {     // homogene
-                    syreroMaterial.SetXAttributeValue("ThermalConductivity", thermal_conductivity.ToString());
+                    syreroMaterial.set_parameter("ThermalConductivity", thermal_conductivity.ToString());
                 }
                 else {
-                    syreroMaterial.SetXAttributeValue("ThermalResistance", (thickness / thermal_conductivity).ToString());
+                    syreroMaterial.set_parameter("ThermalResistance", (thickness / thermal_conductivity).ToString());
                 }
 
-                syreroMaterial.SetXAttributeValue("Thickness", thickness.ToString());
-                syreroMaterial.SetXAttributeValue("ThermalCapacity", thermal_capacity.ToString());
-                syreroMaterial.SetXAttributeValue("TVolumicMass", tvolumic_mass.ToString());
-                syreroMaterial.SetXAttributeValue(StringLookup.Lookup("", 60921), material_category_name);
-                syreroMaterial.SetXAttributeValue(StringLookup.Lookup("", 59459), rt12_insulation.ToString());
+                syreroMaterial.set_parameter("Thickness", thickness.ToString());
+                syreroMaterial.set_parameter("ThermalCapacity", thermal_capacity.ToString());
+                syreroMaterial.set_parameter("TVolumicMass", tvolumic_mass.ToString());
+                syreroMaterial.set_parameter(StringLookup.Lookup("", 60921), material_category_name);
+                syreroMaterial.set_parameter(StringLookup.Lookup("", 59459), rt12_insulation.ToString());
             }
 
             return syreroMaterial;

@@ -23,7 +23,7 @@ namespace teldavik
 
             // Build the box corners per axis so A and B may be given in either order; each side is
             // widened by Tolerance to catch points lying on the boundary.
-            if (Compare(A.Z, B.Z)>0)
+            if (DoubleCmp(A.Z, B.Z)>0)
             {
                 zmin = B.Z - Tolerance;
                 zmax = A.Z + Tolerance;
@@ -34,7 +34,7 @@ namespace teldavik
                 zmax = B.Z + Tolerance;
             }
 
-            if(Compare(A.X, B.X) > 0)
+            if(DoubleCmp(A.X, B.X) > 0)
             {
                 xmin = B.X - Tolerance;
                 xmax = A.X + Tolerance;
@@ -45,7 +45,7 @@ namespace teldavik
                 xmax = B.X + Tolerance;
             }
 
-            if (Compare(A.Y, B.Y) > 0)
+            if (DoubleCmp(A.Y, B.Y) > 0)
             {
                 ymin = B.Y - Tolerance;
                 ymax = A.Y + Tolerance;
@@ -93,7 +93,7 @@ namespace teldavik
             if (result.Count() == 0) return result;
             // The result follows comp order; reverse it when its first point lies nearer B, so it
             // runs from A toward B.
-            if (Compare(result[0].DistanceTo(A), result[0].DistanceTo(B)) > 0)
+            if (DoubleCmp(result[0].DistanceTo(A), result[0].DistanceTo(B)) > 0)
                 result.Reverse();
             return result;
         }
@@ -130,7 +130,7 @@ namespace teldavik
                 {
                     // Use the element's own face only when its area matches the expected area d;
                     // otherwise rebuild it from the projection.
-                    if ( (Compare(d, face.Area) == 0))
+                    if ( (DoubleCmp(d, face.Area) == 0))
                         return face.Triangulate();
                 }
             }
@@ -170,7 +170,7 @@ namespace teldavik
                     {
                         // Area is compared with a looser tolerance of 0.1 because the cap is
                         // rebuilt from projected points.
-                        if (Compare(d, face1.Area, 0.1) == 0)
+                        if (DoubleCmp(d, face1.Area, 0.1) == 0)
                         {
                             PlanarFace pFace = face1 as PlanarFace;
                             if (pFace != null)

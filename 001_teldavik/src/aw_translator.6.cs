@@ -69,7 +69,7 @@ namespace teldavik
                     eds.BuildingEnvelopeDeterminationMethod = gbXMLExportBuildingEnvelope.IdentifyExteriorElements;
                     elem_id_phase = eds.ProjectPhase;
                     eds.AnalysisType = AnalysisMode.RoomsOrSpaces;
-                    eds.ProjectPhase = get_active_3d_view(RevitDocument);
+                    eds.ProjectPhase = config_get_phase_ID(RevitDocument);
                 }
 
                 // Get energy analytical model
@@ -192,13 +192,13 @@ namespace teldavik
                 {
                     foreach (XYZ t in (surface as EnergyAnalysisSurface).GetPolyloop().GetPoints())
                     {
-                        insert_unique_ordered_coordinate(ref points, ExportTransform.OfPoint(t), comparator);
+                        InsertUniquePoint(ref points, ExportTransform.OfPoint(t), comparator);
                     }
                 }
 
                 if (Aw_Application._global_progress_bar != null)
                     if (!Aw_Application._global_progress_bar.IsDisposed)
-                        Aw_Application._global_progress_bar.progressbar_init("Analyzing model", surfaces.Count());
+                        Aw_Application._global_progress_bar.start_step("Analyzing model", surfaces.Count());
 
                 foreach (EnergyAnalysisSpace sa in spaceAnalysisList)
                 {
@@ -229,21 +229,21 @@ namespace teldavik
                         if (nodeAdmin == null)
                         {
                             nodeAdmin = new aw_node(StringLookup.Lookup("", 63167));
-                            nodeAdmin.push_value(StringLookup.Lookup("", 59447), sElement.Level.Name);
+                            nodeAdmin.add_parameter(StringLookup.Lookup("", 59447), sElement.Level.Name);
                             air_root.add_child(nodeAdmin);
                         }
 
                         // Space node
                         aw_node nodeRoomObj = new aw_node(StringLookup.Lookup("", 58981));
                         nxt_idx_element++;
-                        nodeRoomObj.push_value(StringLookup.Lookup("", 58923), nxt_idx_element.ToString());
+                        nodeRoomObj.add_parameter(StringLookup.Lookup("", 58923), nxt_idx_element.ToString());
                         dict_idx_to_long[nxt_idx_element] = sElement.Id.Value;
-                        nodeRoomObj.push_value(StringLookup.Lookup("", 59447), sElement.Name);
-                        nodeRoomObj.push_value(StringLookup.Lookup("", 62456), spaceArea.ToString());
-                        nodeRoomObj.push_value(StringLookup.Lookup("", 62394), spaceVolume.ToString());
-                        nodeRoomObj.push_value(StringLookup.Lookup("", 59867), sElement.LevelId.ToString());
-                        nodeRoomObj.push_value(StringLookup.Lookup("", 63124), sElement.UniqueId);
-                        nodeRoomObj.push_value(StringLookup.Lookup("", 59297), sElement.Id.ToString());
+                        nodeRoomObj.add_parameter(StringLookup.Lookup("", 59447), sElement.Name);
+                        nodeRoomObj.add_parameter(StringLookup.Lookup("", 62456), spaceArea.ToString());
+                        nodeRoomObj.add_parameter(StringLookup.Lookup("", 62394), spaceVolume.ToString());
+                        nodeRoomObj.add_parameter(StringLookup.Lookup("", 59867), sElement.LevelId.ToString());
+                        nodeRoomObj.add_parameter(StringLookup.Lookup("", 63124), sElement.UniqueId);
+                        nodeRoomObj.add_parameter(StringLookup.Lookup("", 59297), sElement.Id.ToString());
                         nodeAdmin.add_child(nodeRoomObj);
 
                         SpatialElementBoundaryOptions spatialElementBoundaryOptions = new SpatialElementBoundaryOptions();
@@ -289,10 +289,10 @@ namespace teldavik
                                 XYZ local_origin = new XYZ(Math.Min(local_min.X, local_max.X), Math.Min(local_min.Y, local_max.Y), Math.Min(local_min.Z, local_max.Z));
                                 XYZ local_extent = new XYZ(Math.Abs(local_diagonal.X), Math.Abs(local_diagonal.Y), Math.Abs(local_diagonal.Z));
 
-                                nodeRoomObj.push_value(StringLookup.Lookup("", 61553), coordinate_2_string(p_min, true));
-                                nodeRoomObj.push_value(StringLookup.Lookup("", 58022), coordinate_2_string(p_size, true));
-                                nodeRoomObj.push_value(StringLookup.Lookup("", 57926), coordinate_2_string(local_origin, true));
-                                nodeRoomObj.push_value(StringLookup.Lookup("", 61473), coordinate_2_string(local_extent, true));
+                                nodeRoomObj.add_parameter(StringLookup.Lookup("", 61553), FormatPoint(p_min, true));
+                                nodeRoomObj.add_parameter(StringLookup.Lookup("", 58022), FormatPoint(p_size, true));
+                                nodeRoomObj.add_parameter(StringLookup.Lookup("", 57926), FormatPoint(local_origin, true));
+                                nodeRoomObj.add_parameter(StringLookup.Lookup("", 61473), FormatPoint(local_extent, true));
                             }
                         }
                         catch (Exception)
@@ -364,7 +364,7 @@ namespace teldavik
                             {
                                 if (Aw_Application._global_progress_bar != null)
                                     if (!Aw_Application._global_progress_bar.IsDisposed)
-                                        Aw_Application._global_progress_bar.progressbar_inc();
+                                        Aw_Application._global_progress_bar.increment_step();
                             }
 
                             Wall wall_rel = r as Wall;
@@ -401,9 +401,9 @@ namespace teldavik
 
                                     // Surface node:
                                     aw_node nodeTag = new aw_node(StringLookup.Lookup("", 61500));
-                                    nodeTag.push_value(StringLookup.Lookup("", 59447), r.Name);
+                                    nodeTag.add_parameter(StringLookup.Lookup("", 59447), r.Name);
                                     idx_element++;
-                                    nodeTag.push_value(StringLookup.Lookup("", 61069), idx_element.ToString());
+                                    nodeTag.add_parameter(StringLookup.Lookup("", 61069), idx_element.ToString());
                                     if (str_tags == "")
                                         str_tags = idx_element.ToString();
                                     else
@@ -411,15 +411,15 @@ namespace teldavik
 
                                     dict_idx_to_spc[idx_element] = ear.Id.Value;
                                     dict_idx_to_node.Add(idx_element, nodeTag);
-                                    nodeTag.push_value(StringLookup.Lookup("", 58705), r.Id.ToString());
-                                    nodeTag.push_value(StringLookup.Lookup("", 61994), r.UniqueId);
-                                    nodeTag.push_value(StringLookup.Lookup("", 59297), ear.Id.ToString());
-                                    nodeTag.push_value(StringLookup.Lookup("", 63124), ear.UniqueId);
+                                    nodeTag.add_parameter(StringLookup.Lookup("", 58705), r.Id.ToString());
+                                    nodeTag.add_parameter(StringLookup.Lookup("", 61994), r.UniqueId);
+                                    nodeTag.add_parameter(StringLookup.Lookup("", 59297), ear.Id.ToString());
+                                    nodeTag.add_parameter(StringLookup.Lookup("", 63124), ear.UniqueId);
 
                                     double wall_tickness = 0;
                                     List<aw_node> layerNodes = new List<aw_node>();
                                     aw_node constructionParent = new aw_node(StringLookup.Lookup("", 60910));
-                                    constructionParent.push_value(StringLookup.Lookup("", 59447), r.Name);
+                                    constructionParent.add_parameter(StringLookup.Lookup("", 59447), r.Name);
                                     string str_layers = "";
                                     bool is_wall = false;
                                     ElementId idConstruction = ElementId.InvalidElementId;
@@ -493,7 +493,7 @@ namespace teldavik
                                                         }
                                                     }
 
-                                                    constructionMaterial = get_construction_node(nextMaterial, layer.Width);
+                                                    constructionMaterial = BuildMaterialNode(nextMaterial, layer.Width);
                                                     if (constructionMaterial == null)
                                                         continue;
 
@@ -524,28 +524,28 @@ namespace teldavik
                                         aw_node existingConstruction = null;
                                         if (dict_interior_constructions.TryGetValue(idConstruction, out existingConstruction) == false)
                                         {
-                                            constructionParent.push_value(StringLookup.Lookup("", 61435), is_wall ? StringLookup.Lookup("", 63495) : StringLookup.Lookup("", 60214));
-                                            constructionParent.push_value(StringLookup.Lookup("", 57853), layerNodes);
-                                            constructionParent.push_value(StringLookup.Lookup("", 61404), str_layers);
+                                            constructionParent.add_parameter(StringLookup.Lookup("", 61435), is_wall ? StringLookup.Lookup("", 63495) : StringLookup.Lookup("", 60214));
+                                            constructionParent.add_parameter(StringLookup.Lookup("", 57853), layerNodes);
+                                            constructionParent.add_parameter(StringLookup.Lookup("", 61404), str_layers);
                                             if (construction_uid.Length > 0)
                                             {
-                                                constructionParent.push_value(StringLookup.Lookup("", 63124), construction_uid);
+                                                constructionParent.add_parameter(StringLookup.Lookup("", 63124), construction_uid);
                                             }
                                             else
                                             {
-                                                constructionParent.push_value(StringLookup.Lookup("", 63124), r.UniqueId);
+                                                constructionParent.add_parameter(StringLookup.Lookup("", 63124), r.UniqueId);
                                             }
                                             thermal_root.add_child(constructionParent);
-                                            nodeTag.push_value(StringLookup.Lookup("", 60910), constructionParent);
+                                            nodeTag.add_parameter(StringLookup.Lookup("", 60910), constructionParent);
                                             dict_interior_constructions.Add(idConstruction, constructionParent);
                                         }
                                         else
                                         {
-                                            nodeTag.push_value(StringLookup.Lookup("", 60910), existingConstruction);
+                                            nodeTag.add_parameter(StringLookup.Lookup("", 60910), existingConstruction);
                                         }
                                     }
 
-                                    nodeTag.push_value(StringLookup.Lookup("", 60476), UnitUtils.ConvertFromInternalUnits(wall_tickness, UnitTypeId.Meters).ToString());
+                                    nodeTag.add_parameter(StringLookup.Lookup("", 60476), UnitUtils.ConvertFromInternalUnits(wall_tickness, UnitTypeId.Meters).ToString());
 
                                     XYZ surface_normal = ExportTransform.OfVector(ear.Normal.Normalize());
                                     Options geometryOptions = new Options();
@@ -583,22 +583,22 @@ namespace teldavik
                                         XYZ edge_end = ExportTransform.OfPoint(ear_points[(id + 1) % ear_points.Count]);
                                         if (!(edge_start.DistanceTo(edge_end) < distanceTolerance))
                                         {
-                                            merge_to_connexion(ref connexions, ref points, edge_start, edge_end, idx_element, ref str_connexions, ref str_sides, ref connexion_count, ref idx_warning, comparator);
+                                            ProcessConnexions(ref connexions, ref points, edge_start, edge_end, idx_element, ref str_connexions, ref str_sides, ref connexion_count, ref idx_warning, comparator);
                                         }
                                     }
                                     str_connexions = str_connexions.TrimEnd(',');
                                     str_sides = str_sides.TrimEnd(',');
-                                    nodeTag.push_value(StringLookup.Lookup("", 61685), str_connexions);
-                                    nodeTag.push_value(StringLookup.Lookup("", 61902), str_sides);
-                                    nodeTag.push_value(StringLookup.Lookup("", 61247), connexion_count.ToString());
-                                    nodeTag.push_value(StringLookup.Lookup("", 60452), coordinate_2_string(surface_normal, false));
-                                    nodeTag.push_value(StringLookup.Lookup("", 59673), coordinate_2_string(ExportTransform.OfPoint(ear_points[0]), true));
+                                    nodeTag.add_parameter(StringLookup.Lookup("", 61685), str_connexions);
+                                    nodeTag.add_parameter(StringLookup.Lookup("", 61902), str_sides);
+                                    nodeTag.add_parameter(StringLookup.Lookup("", 61247), connexion_count.ToString());
+                                    nodeTag.add_parameter(StringLookup.Lookup("", 60452), FormatPoint(surface_normal, false));
+                                    nodeTag.add_parameter(StringLookup.Lookup("", 59673), FormatPoint(ExportTransform.OfPoint(ear_points[0]), true));
 
                                     double surface_area = 0;
                                     if (wall_rel != null && wall_rel.WallType.Kind == WallKind.Curtain && !isCurvedWall)
                                     {
-                                        nodeTag.push_value(StringLookup.Lookup("", 57515), coordinate_2_string(elem_max - elem_min, true));
-                                        nodeTag.push_value(StringLookup.Lookup("", 63279), coordinate_2_string((ExportTransform.OfPoint(elem_min) + ExportTransform.OfPoint(elem_max)) / 2d, true));
+                                        nodeTag.add_parameter(StringLookup.Lookup("", 57515), FormatPoint(elem_max - elem_min, true));
+                                        nodeTag.add_parameter(StringLookup.Lookup("", 63279), FormatPoint((ExportTransform.OfPoint(elem_min) + ExportTransform.OfPoint(elem_max)) / 2d, true));
                                         surface_area = curve_length * (elem_max.Z - elem_min.Z);
                                     }
                                     else
@@ -606,8 +606,8 @@ namespace teldavik
                                         BoundingBoxXYZ surfaceBox = ear.get_BoundingBox(null);
                                         if (surfaceBox == null)
                                         {
-                                            nodeTag.push_value(StringLookup.Lookup("", 57515), coordinate_2_string(new XYZ(ear.Width, ear.Height, 0.1), true));
-                                            nodeTag.push_value(StringLookup.Lookup("", 63279), coordinate_2_string(polyloop.GetCenter(), true));
+                                            nodeTag.add_parameter(StringLookup.Lookup("", 57515), FormatPoint(new XYZ(ear.Width, ear.Height, 0.1), true));
+                                            nodeTag.add_parameter(StringLookup.Lookup("", 63279), FormatPoint(polyloop.GetCenter(), true));
                                         }
                                         else
                                         {
@@ -615,8 +615,8 @@ namespace teldavik
                                             XYZ box_min = ExportTransform.OfPoint(surfaceTransform.OfPoint(surfaceBox.Min));
                                             XYZ box_max = ExportTransform.OfPoint(surfaceTransform.OfPoint(surfaceBox.Max));
                                             XYZ box_size = surfaceBox.Max - surfaceBox.Min;
-                                            nodeTag.push_value(StringLookup.Lookup("", 57515), coordinate_2_string(box_size, true));
-                                            nodeTag.push_value(StringLookup.Lookup("", 63279), coordinate_2_string((box_min + box_max) / 2d, true));
+                                            nodeTag.add_parameter(StringLookup.Lookup("", 57515), FormatPoint(box_size, true));
+                                            nodeTag.add_parameter(StringLookup.Lookup("", 63279), FormatPoint((box_min + box_max) / 2d, true));
                                         }
 
                                         Parameter areaParameter = ear.get_Parameter(surfaceAreaParameter);
@@ -625,14 +625,14 @@ namespace teldavik
                                             surface_area = areaParameter.AsDouble();
                                         }
                                     }
-                                    nodeTag.push_value(StringLookup.Lookup("", 62456), UnitUtils.ConvertFromInternalUnits(surface_area, UnitTypeId.SquareMeters).ToString());
+                                    nodeTag.add_parameter(StringLookup.Lookup("", 62456), UnitUtils.ConvertFromInternalUnits(surface_area, UnitTypeId.SquareMeters).ToString());
 
                                     double perimeter = 0;
                                     for (int id = 0; id < ear_points.Count; id++)
                                     {
                                         perimeter += ear_points[id].DistanceTo(ear_points[(id + 1) % ear_points.Count]);
                                     }
-                                    nodeTag.push_value(StringLookup.Lookup("", 60976), UnitUtils.ConvertFromInternalUnits(perimeter, UnitTypeId.Meters).ToString());
+                                    nodeTag.add_parameter(StringLookup.Lookup("", 60976), UnitUtils.ConvertFromInternalUnits(perimeter, UnitTypeId.Meters).ToString());
 
                                     // Neighbouring space:
                                     EnergyAnalysisSpace adjacentSpace = ear.GetAdjacentAnalyticalSpace();
@@ -641,19 +641,19 @@ namespace teldavik
                                     {
                                         if (adjacentSpace.Id == sa.Id)
                                         {
-                                            nodeTag.push_value(StringLookup.Lookup("", 57350), StringLookup.Lookup("", 63495));
+                                            nodeTag.add_parameter(StringLookup.Lookup("", 57350), StringLookup.Lookup("", 63495));
                                         }
                                         else
                                         {
                                             int adjSpaceId = 0;
                                             if (dict_spc_to_idx.TryGetValue(adjacentSpace.Id.Value, out adjSpaceId) && adjSpaceId > 1)
                                             {
-                                                nodeTag.push_value(StringLookup.Lookup("", 57350), adjSpaceId.ToString());
+                                                nodeTag.add_parameter(StringLookup.Lookup("", 57350), adjSpaceId.ToString());
                                                 has_adjacent_space = true;
                                             }
                                         }
                                     }
-                                    nodeTag.push_value(StringLookup.Lookup("", 59091), nxt_idx_element.ToString());
+                                    nodeTag.add_parameter(StringLookup.Lookup("", 59091), nxt_idx_element.ToString());
 
                                     // Interior wall without a neighbouring space:
                                     if (ear.SurfaceType == gbXMLSurfaceType.InteriorWall && !has_adjacent_space)
@@ -675,7 +675,7 @@ namespace teldavik
                                             trigons.Add(0);
                                             trigons.Add(1);
                                             trigons.Add(2);
-                                            add_triangles_to_node(ear_points, trigons, nodeTag, true);
+                                            AddMeshGeometry(ear_points, trigons, nodeTag, true);
                                         }
                                         else if (ear_points.Count == 4)
                                         {
@@ -686,13 +686,13 @@ namespace teldavik
                                             trigons.Add(2);
                                             trigons.Add(3);
                                             trigons.Add(0);
-                                            add_triangles_to_node(ear_points, trigons, nodeTag, true);
+                                            AddMeshGeometry(ear_points, trigons, nodeTag, true);
                                         }
                                     }
                                     else
                                     {
-                                        Mesh surfaceMesh = get_surface_mesh(ear, polyloop, ear_points, geometryOptions, surface_area, comparator);
-                                        add_mesh_to_node(ExportTransform, surfaceMesh, nodeTag, true);
+                                        Mesh surfaceMesh = BuildSurfaceMesh(ear, polyloop, ear_points, geometryOptions, surface_area, comparator);
+                                        AppendMeshGeometry(ExportTransform, surfaceMesh, nodeTag, true);
                                     }
                                     thermal_root.add_child(nodeTag);
                                 }
@@ -708,7 +708,7 @@ namespace teldavik
                                     IList<XYZ> air_points = air_polyloop.GetPoints();
                                     aw_node airNode = new aw_node(StringLookup.Lookup("", 61500));
                                     idx_element++;
-                                    airNode.push_value(StringLookup.Lookup("", 61069), idx_element.ToString());
+                                    airNode.add_parameter(StringLookup.Lookup("", 61069), idx_element.ToString());
                                     if (str_tags == "")
                                         str_tags = idx_element.ToString();
                                     else
@@ -716,23 +716,23 @@ namespace teldavik
 
                                     dict_idx_to_spc[idx_element] = ear.Id.Value;
                                     dict_idx_to_node.Add(idx_element, airNode);
-                                    airNode.push_value(StringLookup.Lookup("", 59297), ear.Id.ToString());
-                                    airNode.push_value(StringLookup.Lookup("", 63124), ear.UniqueId);
+                                    airNode.add_parameter(StringLookup.Lookup("", 59297), ear.Id.ToString());
+                                    airNode.add_parameter(StringLookup.Lookup("", 63124), ear.UniqueId);
 
                                     BoundingBoxXYZ airBox = ear.get_BoundingBox(null);
                                     if (airBox == null)
                                     {
-                                        airNode.push_value(StringLookup.Lookup("", 63279), coordinate_2_string(air_polyloop.GetCenter(), true));
+                                        airNode.add_parameter(StringLookup.Lookup("", 63279), FormatPoint(air_polyloop.GetCenter(), true));
                                     }
                                     else
                                     {
                                         XYZ air_min = ExportTransform.OfPoint(airBox.Min);
                                         XYZ air_max = ExportTransform.OfPoint(airBox.Max);
-                                        airNode.push_value(StringLookup.Lookup("", 63279), coordinate_2_string((air_min + air_max) / 2d, true));
+                                        airNode.add_parameter(StringLookup.Lookup("", 63279), FormatPoint((air_min + air_max) / 2d, true));
                                     }
 
                                     double air_thickness = 0;
-                                    airNode.push_value(StringLookup.Lookup("", 60476), UnitUtils.ConvertFromInternalUnits(air_thickness, UnitTypeId.Meters).ToString());
+                                    airNode.add_parameter(StringLookup.Lookup("", 60476), UnitUtils.ConvertFromInternalUnits(air_thickness, UnitTypeId.Meters).ToString());
 
                                     XYZ air_normal = ExportTransform.OfVector(ear.Normal.Normalize());
                                     Options airOptions = new Options();
@@ -747,16 +747,16 @@ namespace teldavik
                                         XYZ edge_end = ExportTransform.OfPoint(air_points[(id + 1) % air_points.Count]);
                                         if (!(edge_start.DistanceTo(edge_end) < distanceTolerance))
                                         {
-                                            merge_to_connexion(ref connexions, ref points, edge_start, edge_end, idx_element, ref air_connexions, ref air_sides, ref air_connexion_count, ref idx_warning, comparator);
+                                            ProcessConnexions(ref connexions, ref points, edge_start, edge_end, idx_element, ref air_connexions, ref air_sides, ref air_connexion_count, ref idx_warning, comparator);
                                         }
                                     }
                                     air_connexions = air_connexions.TrimEnd(',');
                                     air_sides = air_sides.TrimEnd(',');
-                                    airNode.push_value(StringLookup.Lookup("", 61685), air_connexions);
-                                    airNode.push_value(StringLookup.Lookup("", 61902), air_sides);
-                                    airNode.push_value(StringLookup.Lookup("", 61247), air_connexion_count.ToString());
-                                    airNode.push_value(StringLookup.Lookup("", 60452), coordinate_2_string(air_normal, false));
-                                    airNode.push_value(StringLookup.Lookup("", 63087), coordinate_2_string(ExportTransform.OfPoint(air_points[0]), true));
+                                    airNode.add_parameter(StringLookup.Lookup("", 61685), air_connexions);
+                                    airNode.add_parameter(StringLookup.Lookup("", 61902), air_sides);
+                                    airNode.add_parameter(StringLookup.Lookup("", 61247), air_connexion_count.ToString());
+                                    airNode.add_parameter(StringLookup.Lookup("", 60452), FormatPoint(air_normal, false));
+                                    airNode.add_parameter(StringLookup.Lookup("", 63087), FormatPoint(ExportTransform.OfPoint(air_points[0]), true));
 
                                     double air_area = 0;
                                     Parameter airAreaParameter = ear.get_Parameter(surfaceAreaParameter);
@@ -764,32 +764,32 @@ namespace teldavik
                                     {
                                         air_area = airAreaParameter.AsDouble();
                                     }
-                                    airNode.push_value(StringLookup.Lookup("", 62456), UnitUtils.ConvertFromInternalUnits(air_area, UnitTypeId.SquareMeters).ToString());
+                                    airNode.add_parameter(StringLookup.Lookup("", 62456), UnitUtils.ConvertFromInternalUnits(air_area, UnitTypeId.SquareMeters).ToString());
 
                                     double air_perimeter = 0;
                                     for (int id = 0; id < air_points.Count; id++)
                                     {
                                         air_perimeter += air_points[id].DistanceTo(air_points[(id + 1) % air_points.Count]);
                                     }
-                                    airNode.push_value(StringLookup.Lookup("", 60976), UnitUtils.ConvertFromInternalUnits(air_perimeter, UnitTypeId.Meters).ToString());
+                                    airNode.add_parameter(StringLookup.Lookup("", 60976), UnitUtils.ConvertFromInternalUnits(air_perimeter, UnitTypeId.Meters).ToString());
 
                                     EnergyAnalysisSpace airAdjacentSpace = ear.GetAdjacentAnalyticalSpace();
                                     if (airAdjacentSpace != null)
                                     {
                                         if (airAdjacentSpace.Id == sa.Id)
                                         {
-                                            airNode.push_value(StringLookup.Lookup("", 57350), StringLookup.Lookup("", 63495));
+                                            airNode.add_parameter(StringLookup.Lookup("", 57350), StringLookup.Lookup("", 63495));
                                         }
                                         else
                                         {
                                             int airAdjSpaceId = 0;
                                             if (dict_spc_to_idx.TryGetValue(airAdjacentSpace.Id.Value, out airAdjSpaceId) && airAdjSpaceId > 1)
                                             {
-                                                airNode.push_value(StringLookup.Lookup("", 57350), airAdjSpaceId.ToString());
+                                                airNode.add_parameter(StringLookup.Lookup("", 57350), airAdjSpaceId.ToString());
                                             }
                                         }
                                     }
-                                    airNode.push_value(StringLookup.Lookup("", 59091), nxt_idx_element.ToString());
+                                    airNode.add_parameter(StringLookup.Lookup("", 59091), nxt_idx_element.ToString());
 
                                     if (air_points.Count == 3)
                                     {
@@ -797,19 +797,19 @@ namespace teldavik
                                         trigons.Add(0);
                                         trigons.Add(1);
                                         trigons.Add(2);
-                                        add_triangles_to_node(air_points, trigons, airNode, true);
+                                        AddMeshGeometry(air_points, trigons, airNode, true);
                                     }
                                     else
                                     {
-                                        Mesh airMesh = get_surface_mesh(ear, air_polyloop, air_points, airOptions, air_area, comparator);
-                                        add_mesh_to_node(ExportTransform, airMesh, airNode, true);
+                                        Mesh airMesh = BuildSurfaceMesh(ear, air_polyloop, air_points, airOptions, air_area, comparator);
+                                        AppendMeshGeometry(ExportTransform, airMesh, airNode, true);
                                     }
                                     thermal_root.add_child(airNode);
                                 }
                             }
                         }
 
-                        nodeRoomObj.push_value(StringLookup.Lookup("", 61035), str_tags);
+                        nodeRoomObj.add_parameter(StringLookup.Lookup("", 61035), str_tags);
                     }
                 }
 
@@ -817,10 +817,10 @@ namespace teldavik
                 foreach (aw_connexion cnx in connexions)
                 {
                     aw_node _connection = new aw_node(StringLookup.Lookup("", 57503));
-                    _connection.push_value(StringLookup.Lookup("", 63621), cnx._ID.ToString());
-                    _connection.push_value(StringLookup.Lookup("", 58241), UnitUtils.ConvertFromInternalUnits(cnx._pntStart.DistanceTo(cnx._pntEnd), UnitTypeId.Meters).ToString());
-                    _connection.push_value(StringLookup.Lookup("", 63010), coordinate_2_string(cnx._pntStart, true));
-                    _connection.push_value(StringLookup.Lookup("", 58707), coordinate_2_string(cnx._pntEnd, true));
+                    _connection.add_parameter(StringLookup.Lookup("", 63621), cnx._ID.ToString());
+                    _connection.add_parameter(StringLookup.Lookup("", 58241), UnitUtils.ConvertFromInternalUnits(cnx._pntStart.DistanceTo(cnx._pntEnd), UnitTypeId.Meters).ToString());
+                    _connection.add_parameter(StringLookup.Lookup("", 63010), FormatPoint(cnx._pntStart, true));
+                    _connection.add_parameter(StringLookup.Lookup("", 58707), FormatPoint(cnx._pntEnd, true));
 
                     string str_walls = "";
                     foreach (int wll_int in cnx._walls)
@@ -834,7 +834,7 @@ namespace teldavik
                             str_walls += "" + wll_int;
                         }
                     }
-                    if (str_walls != "") { _connection.push_value(StringLookup.Lookup("", 63248), str_walls); }
+                    if (str_walls != "") { _connection.add_parameter(StringLookup.Lookup("", 63248), str_walls); }
                     rooms_tag.add_child(_connection);
                 }
 
@@ -847,7 +847,7 @@ namespace teldavik
                     {
                         if (Aw_Application._global_progress_bar != null)
                             if (!Aw_Application._global_progress_bar.IsDisposed)
-                                Aw_Application._global_progress_bar.progressbar_inc();
+                                Aw_Application._global_progress_bar.increment_step();
 
                         EnergyAnalysisSpace par_sp = eas.GetAnalyticalSpace();
                         EnergyAnalysisSpace adj_sp = eas.GetAdjacentAnalyticalSpace();
@@ -857,7 +857,7 @@ namespace teldavik
                             Polyloop shading_polyloop = eas.GetPolyloop();
                             IList<XYZ> vertices = shading_polyloop.GetPoints();
                             aw_node surfaceNode = new aw_node(StringLookup.Lookup("", 61633));
-                            surfaceNode.push_value(StringLookup.Lookup("", 59447), StringLookup.Lookup("", 62395) + surfaceId.ToString());
+                            surfaceNode.add_parameter(StringLookup.Lookup("", 59447), StringLookup.Lookup("", 62395) + surfaceId.ToString());
 
                             LocationCurve shading_curve = eas.Location as LocationCurve;
                             bool is_curved = false;
@@ -877,7 +877,7 @@ namespace teldavik
                                     trigons.Add(0);
                                     trigons.Add(1);
                                     trigons.Add(2);
-                                    add_triangles_to_node(vertices, trigons, surfaceNode, true);
+                                    AddMeshGeometry(vertices, trigons, surfaceNode, true);
                                 }
                                 else if (vertices.Count == 4)
                                 {
@@ -888,7 +888,7 @@ namespace teldavik
                                     trigons.Add(2);
                                     trigons.Add(3);
                                     trigons.Add(0);
-                                    add_triangles_to_node(vertices, trigons, surfaceNode, true);
+                                    AddMeshGeometry(vertices, trigons, surfaceNode, true);
                                 }
                             }
                             else
@@ -901,11 +901,11 @@ namespace teldavik
                                 {
                                     shading_area = shadingAreaParameter.AsDouble();
                                 }
-                                Mesh shadingMesh = get_surface_mesh(eas, shading_polyloop, vertices, shadingOptions, shading_area, comparator);
-                                add_mesh_to_node(ExportTransform, shadingMesh, surfaceNode, true);
+                                Mesh shadingMesh = BuildSurfaceMesh(eas, shading_polyloop, vertices, shadingOptions, shading_area, comparator);
+                                AppendMeshGeometry(ExportTransform, shadingMesh, surfaceNode, true);
                             }
 
-                            surfaceNode.push_value(StringLookup.Lookup("", 60458), surfaceId.ToString());
+                            surfaceNode.add_parameter(StringLookup.Lookup("", 60458), surfaceId.ToString());
                             thermal_root.add_child(surfaceNode);
                         }
                     }
@@ -923,8 +923,8 @@ namespace teldavik
 
                 if (bln_find_material_parameter || isConfigured)
                 {
-                    materialConfig.set_materials(dict_idx_to_construction);
-                    materialConfig.apply_to_document(RevitDocument);
+                    materialConfig.Setup(dict_idx_to_construction);
+                    materialConfig.Config(RevitDocument);
                 }
 
                 analyticalModel.Commit();

@@ -100,7 +100,7 @@ namespace teldavik
             Bounds[4] = -1e+8;
             Bounds[5] = -1e+8;
 
-            ExportGeometry(t, e, aw_elem, aw_bbox, ge, GetElementTag(e), AW_MASK.Update_BBox, null);
+            ExportGeometry(t, e, aw_elem, aw_bbox, ge, BuildHierarchicalName(e), AW_MASK.Update_BBox, null);
 
             // Bottom center of the bounding box
             a = 0.5 * (Bounds[0] + Bounds[3]);
@@ -135,7 +135,7 @@ namespace teldavik
                 GraphicsStyle style = style_elem as GraphicsStyle;
                 if (style != null)
                 {
-                    if (IsStyleHidden(style)) continue;
+                    if (IsHiddenLineStyle(style)) continue;
                     final_tag = string.Concat(final_tag, ";", style.Name.Replace(";", ","));
                     e = style_elem;
                 }
@@ -263,7 +263,7 @@ namespace teldavik
                 }
             }
             // Fill with geometry
-            fillAWNode_FaceMesh(t, mesh, aw_mask,
+            AppendMeshGeometry(t, mesh, aw_mask,
                 (Mask & AW_MASK.Update_BBox) != 0);
         }
 

@@ -73,7 +73,7 @@ namespace teldavik
                 if (revitLinkInstance != null)
                 {
                     // 如果不忽略隐藏的链接或者链接在三维视图中未被隐藏
-                    if (!ExportSettings.check_ignore_external || !revitLinkInstance.IsHidden(ExportSettings.Get3DView()))
+                    if (!ExportSettings.check_ignore_external || !revitLinkInstance.IsHidden(ExportSettings.getExportView()))
                     {
                         Document linkDocument = revitLinkInstance.GetLinkDocument();
                         if (linkDocument != null)
@@ -84,7 +84,7 @@ namespace teldavik
                     }
                 }
             }
-            this.ExportSettings.SetElements(document, links);
+            this.ExportSettings.Setup(document, links);
             this.ExportSettings.ShowDialog();
         }
 
@@ -103,10 +103,10 @@ namespace teldavik
             if (ExportSettings.check_ignore_external)
             {
                 // 获取3D视图
-                view3D = ExportSettings.Get3DView();
+                view3D = ExportSettings.getExportView();
             }
             // 获取能源配置的阶段ID
-            return ExportSettings.config_get_phase_ID(document, view3D);
+            return ExportSettings.GetPhaseId(document, view3D);
         }
 
 
@@ -125,7 +125,7 @@ namespace teldavik
                 // 处理当前文档中元素的材料
                 foreach (Autodesk.Revit.DB.Element item in new FilteredElementCollector(document).WhereElementIsNotElementType().ToElements())
                 {
-                    GetElementMaterials(document, item, ref dicMat);
+                    get_element_materials(document, item, ref dicMat);
                 }
 
                 // 遍历当前文档中的每个链接文档
@@ -134,14 +134,14 @@ namespace teldavik
                     // 在链接文档中处理材料
                     foreach (Element item in new FilteredElementCollector(link_doc).WhereElementIsNotElementType().ToElements())
                     {
-                        GetElementMaterials(link_doc, item, ref dicMat);
+                        get_element_materials(link_doc, item, ref dicMat);
                     }
                 }
 
                 // 将处理后的材料配置到 materialConfig 中
-                this.materialConfig.SetMaterials(dicMat);
+                this.materialConfig.Setup(dicMat);
 
-                this.materialConfig.ShowConfig(document);
+                this.materialConfig.ConfigDialog(document);
                 transaction.Commit();
             }
             catch(Exception ex) 

@@ -13,7 +13,7 @@ namespace teldavik
     {
         bool IsExportable(Document document, Element element)
         {
-            var view = ExportSettings.isUsing3dView() ? ExportSettings.get3dView() : null;
+            var view = ExportSettings.Is3DViewExport() ? ExportSettings.getExportView() : null;
             if (view != null)
             {
                 if (element.Document.Equals(document))
@@ -338,11 +338,11 @@ namespace teldavik
         {
             long category = style.GraphicsStyleCategory.Id.Value;
             bool flag = false;
-            if (ExportSettings.isUsing3dView())
+            if (ExportSettings.Is3DViewExport())
             {
                 if (style.GraphicsStyleCategory != null)
                 {
-                    flag = !style.GraphicsStyleCategory.get_Visible(ExportSettings.get3dView());
+                    flag = !style.GraphicsStyleCategory.get_Visible(ExportSettings.getExportView());
                 }
             }
             return category == -2001121L || flag;

@@ -47,9 +47,6 @@ namespace teldavik
 
         public AWBarIndicator setParameterName(string name) { _parameterName = name ?? ""; return this; }
         public string getParameterName() => _parameterName;
-        public AWBarIndicator setFormat(int decimals, bool forced) => SetDecimals(decimals, forced);
-        public AWBarIndicator setColor(Color color) => AddThresholdColor(color);
-        public AWBarIndicator addThreshold(float threshold, Color color) => AddThresholdColor(threshold, color);
         public AWBarIndicator setMaxValue(double max) { _maxValue = max; return this; }
         public AWBarIndicator setShowBar(bool show) { _showBar = show; return this; }
         public AWBarIndicator setShowUnit(bool show) { _showUnit = show; return this; }
@@ -127,9 +124,6 @@ namespace teldavik
             ComboBox.DropDownOpened += OpenComboBox;
         }
 
-        public void refresh() => RefreshZones();
-        public string getSelectedId() => GetSelectedUUID();
-        public string getSelectedScope() => GetSelectedNode();
     }
 
     public partial class AWBarRT12CalcComboBox
@@ -176,7 +170,6 @@ namespace teldavik
         }
 
         public bool getUseLine() => _useLine;
-        public void setSpacer(double width, int count) => UpdateSize(width, count);
         public System.Windows.Shapes.Rectangle getRectangle() => Rect;
     }
 

@@ -38,32 +38,14 @@ namespace teldavik
         /// <summary>Window frames are coloured when the last solar-map dialog asked for them.</summary>
         public static bool toShowWindowFrames() => SolarMapConfForm.LastWindowFrames;
 
-        public void Create(string name, out AnalysisResultSchema schema, List<string> unitNames, List<double> multipliers, string description, bool setVisibility)
-            => StartAnalysis(name, out schema, unitNames, multipliers, description, setVisibility);
-
-        public void SetNewAnalysis(string name, out AnalysisResultSchema schema, List<string> unitNames, List<double> multipliers, string description, bool setVisibility)
-            => StartAnalysis(name, out schema, unitNames, multipliers, description, setVisibility);
-
         public void NewSchema(string name, ref AnalysisResultSchema schema, List<string> unitNames, List<double> multipliers, string description, bool setVisibility)
             => StartAnalysis(name, out schema, unitNames, multipliers, description, setVisibility);
 
         public int AddPointResult(Reference reference, List<UV> uvs, List<double> values) => ApplyAnalysis(reference, new List<UV>(uvs), new List<double>(values));
-        public int DisplayVectorData(Reference reference, List<UV> uvs, List<double> values) => ApplyAnalysis(reference, uvs, values);
-
-        public void SetAnalysisResults(string name, AnalysisDisplayColorSettings settings, bool description, double rounding, bool overwrite)
-            => StyleAnalysis(name, settings, description, rounding, overwrite);
-
-        public void ApplyDisplayStyle(string name, AnalysisDisplayColorSettings settings, bool description, double rounding, bool overwrite)
-            => StyleAnalysis(name, settings, description, rounding, overwrite);
-
-        public void SetTag(int id) => AddContent(id);
 
         /// <summary>Clears the stored results of this type (and view) before new ones are written.</summary>
         public void Reset(bool deleteResultType) => AnalysisResultData.ResetResult(this, deleteResultType);
         public void PrepareDisplay(bool deleteResultType) => AnalysisResultData.ResetResult(this, deleteResultType);
-
-        public void endTransaction() => FinishAnalysis();
-        public void Dispose() => FinishAnalysis();
 
         /// <summary>True when the document holds results of this type.</summary>
         public bool IsValidCache(AnalysisResultType type) => AnalysisResultData.CountResults(this.doc, type) > 0;
@@ -157,7 +139,7 @@ namespace teldavik
 
         public static AnalysisResultType ConvertTypeToNewVersion(AnalysisResultType type, int value) => type.FromInt(value);
 
-        public static void CleanUpAnalysisResultUtil(AnalysisResultUtils utils) => utils?.Dispose();
+        public static void CleanUpAnalysisResultUtil(AnalysisResultUtils utils) => utils?.FinishAnalysis();
     }
 
     /// <summary>Helpers of AnalysisResultData over AnalysisResultUtils.</summary>
@@ -221,7 +203,6 @@ namespace teldavik
         public void SetName(string name) => _name = name;
         public List<UV> Points => _uvs;
         public List<double> ResultValue => _values;
-        public void SetResultValue(double value) => AddValue(value);
     }
 
     public partial class RoomAnalysisConfigForm
@@ -230,7 +211,6 @@ namespace teldavik
         public RoomAnalysisType GetSelectedRoomAnalysisType() => AnalysisType;
         public string GetSelectedVolume() => AnalysisTypeValue;
         public string GetSelectedRoomGroupName() => AnalysisTypeValue;
-        public void SetMappingEnabled(bool enabled) => SetSelectionStatus(enabled);
         public bool get3DMapping() => ComputeSelection;
     }
 

@@ -18,13 +18,6 @@ namespace teldavik
             return instance;
         }
 
-        public void SetElements(Document doc, IList<Element> elements) => Setup(doc, elements);
-        public void Initialize(Document doc, IList<Element> elements) => Setup(doc, elements);
-        public bool Confirm() => Config();
-        public View3D Get3DView() => getExportView();
-        public View3D get3dView() => getExportView();
-        public bool isUsing3dView() => Is3DViewExport();
-        public ElementId config_get_phase_ID(Document doc, View3D view3D) => GetPhaseId(doc, view3D);
 
         /// <summary>Links hidden in the export view are left out.</summary>
         public bool check_ignore_external => Is3DViewExport();
@@ -34,7 +27,6 @@ namespace teldavik
         public bool IsFullExport => IsEnergyAnalysisDetailModelExported();
         public bool IncludeLayers => IsExportWallType();
         public bool ExportRooms => IsExportRoomNames();
-        public bool ExportAllHostedElements() => IsSharedWindowExported();
 
         /// <summary>True when the dialog lists the category; is_hidden tells whether it is unchecked.</summary>
         public bool TryGetCategory(BuiltInCategory category, ref bool is_hidden)
@@ -56,9 +48,5 @@ namespace teldavik
             return instance;
         }
 
-        public void SetMaterials(Dictionary<ElementId, Material> materials) => Setup(materials);
-        public bool ShowConfig(Document doc) => ConfigDialog(doc);
-        public void set_materials(Dictionary<ElementId, aw_node> materials) => Setup(materials);
-        public bool apply_to_document(Document doc) => Config(doc);
     }
 }

@@ -1,21 +1,16 @@
-// Added: the progress-bar calls of the commands and of Aw_Application, made under other names by the add-in's files
-// (five class names, six calling styles), joined to the one progress bar of the add-in: each maps onto its steps
-// (set_title / set_steps / start_step / increment_step / finish_step / update_message) or its step bar.
+// Added: the progress-bar calls of the commands and of Aw_Application that the bar lacks, each mapped onto its steps
+// (set_steps / update_message) or its step bar.
 using System.Windows.Forms;
 
 namespace teldavik
 {
     public partial class aw_global_progress_bar
     {
-        public aw_global_progress_bar SetTitle(string title) => set_title(title);
-        public aw_global_progress_bar set_Title(string title) => set_title(title);
-        public aw_global_progress_bar UpdateTitle(string title) => set_title(title);
 
         public aw_global_progress_bar SetMaximum(int steps) { set_steps(steps); return this; }
         public aw_global_progress_bar SetStageCount(int steps) { set_steps(steps); return this; }
         public aw_global_progress_bar SetSteps(int steps) { set_steps(steps); return this; }
         public aw_global_progress_bar Link(int steps) { set_steps(steps); return this; }
-        public void set_Scale(int steps) => set_steps(steps);
 
         public aw_global_progress_bar AddStage(string name) { update_message(name); return this; }
 
@@ -25,12 +20,6 @@ namespace teldavik
             return this;
         }
 
-        public void Start(string name, int count) => start_step(name, count);
-        public void Restart(string name, int count) => start_step(name, count);
-        public void Initialize(string name, int count) => start_step(name, count);
-        public void progressbar_init(string name, int count) => start_step(name, count);
-        public void Update(string name, int count) => start_step(name, count);
-        public void UpdateTitle(string name, int count) => start_step(name, count);
 
         public aw_global_progress_bar Start(Form owner)
         {
@@ -41,14 +30,7 @@ namespace teldavik
             return this;
         }
 
-        public void Step() => increment_step();
-        public void PerformStep() => increment_step();
-        public void progressbar_inc() => increment_step();
-        public void Use() => increment_step();
 
-        public void Finish() => finish_step();
-        public void Complete() => finish_step();
-        public void Conclude() => finish_step();
 
         public void Reset() => _progress_bar.Value = _progress_bar.Minimum;
         public void ResetProgress() => _progress_bar.Value = _progress_bar.Minimum;
@@ -83,7 +65,6 @@ namespace teldavik
         }
 
         /// <summary>The host reports its own progress (0..100).</summary>
-        public void RevitSetProgress(int position) => set_Progressbar_Value(position);
 
         /// <summary>Lets the window process its pending events.</summary>
         public void aw_global_get_event() => Application.DoEvents();
