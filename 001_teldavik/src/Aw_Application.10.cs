@@ -176,7 +176,13 @@ namespace teldavik
                 _icon = Icon.FromHandle(icon.GetHicon());
             }
 
-            try { this.InstallKeyboardHook(); } catch (DllNotFoundException) { } catch (EntryPointNotFoundException) { } // a system without the Win32 hook API: no hook
+            // A system without the Win32 hook API sets no hook.
+            try
+            {
+                this.InstallKeyboardHook();
+            }
+            catch (DllNotFoundException) { }
+            catch (EntryPointNotFoundException) { }
 
             this.InitializePlugin(application, ref result);
 
@@ -193,7 +199,13 @@ namespace teldavik
         public Result OnShutdown(UIControlledApplication application)
         {
             Result result = Result.Succeeded;
-            try { this.StopMouseHook(); } catch (DllNotFoundException) { } catch (EntryPointNotFoundException) { } // a system without the Win32 hook API: no hook was set
+            // A system without the Win32 hook API has no hook to remove.
+            try
+            {
+                this.StopMouseHook();
+            }
+            catch (DllNotFoundException) { }
+            catch (EntryPointNotFoundException) { }
             return result;
         }
 

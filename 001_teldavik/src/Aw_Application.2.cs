@@ -996,7 +996,7 @@ namespace teldavik
                 //Open for writing:
                 DefinitionFile parafile = app.OpenSharedParameterFile();
 
-                Category AnalyticalSurfaceCategory = doc.Settings.Categories.get_Item(BuiltInCategory.OST_AnalyticSurfaces);
+                Category AnalyticalSurfaceCategory = doc.Settings.Categories.get_Item(BuiltInCategory.OST_AnalyticalSurfaces);
                 CategorySet analyticalsurfaceCategorySet = app.Create.NewCategorySet();
                 analyticalsurfaceCategorySet.Insert(AnalyticalSurfaceCategory);
                 InstanceBinding analyticalsurfaceInstanceBinding = app.Create.NewInstanceBinding(analyticalsurfaceCategorySet);

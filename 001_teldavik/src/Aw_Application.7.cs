@@ -30,13 +30,13 @@ public partial class Aw_Application : IExternalApplication {
 		Category curentCategory2 = Category.GetCategory(document, BuiltInCategory.OST_MEPSpaces);
 
 		// NOTE;PERFORM: set the boundary category when none is set
-		if (energyDataSetting.ExportCategory == ElementId.InvalidElementId) {
+		if (energyDataSetting.GetSpatialElementBoundaryLevelCategory() == ElementId.InvalidElementId) {
 			// NOTE: modify EnergySetting
 			using (Transaction transaction = new Transaction(document)) {
 				if (transaction.Start("") == TransactionStatus.Started) {
 					try {
 						// NOTE: update settings
-						energyDataSetting.ExportCategory = curentCategory.Id;
+						energyDataSetting.SetSpatialElementBoundaryLevelCategory(curentCategory.Id);
 						transaction.Commit();
 					}
 					catch (Exception e) {
@@ -47,7 +47,7 @@ public partial class Aw_Application : IExternalApplication {
 			}
 		}
 
-		ElementId boundaryCategoryId = energyDataSetting.ExportCategory;
+		ElementId boundaryCategoryId = energyDataSetting.GetSpatialElementBoundaryLevelCategory();
 
 		if (boundaryCategoryId == curentCategory.Id) {
 			var rooms = new FilteredElementCollector(document)

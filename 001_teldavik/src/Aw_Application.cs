@@ -44,7 +44,7 @@ public partial class Aw_Application : IExternalApplication
                     continue;
                 }
 
-                param = ele.get_Parameter(aw_data_list.PaneGuid);
+                param = ele.LookupParameter(aw_data_list.PaneGuid);
 
                 if (param == null)
                 {

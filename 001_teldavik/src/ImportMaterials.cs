@@ -90,16 +90,16 @@ namespace teldavik
                         Material mat = doc.GetElement(
                             Revit_utilities.Get_material_id(doc, matName)) as Material;
 
-                        Parameter? param = mat.get_Parameter(Aw_Application._guid_is_rt12_insulation_material_parameter);
+                        Parameter? param = mat.LookupParameter(Aw_Application._guid_is_rt12_insulation_material_parameter);
                         if (param != null) param.Set(strRT12_type != "I" ? 1 : 0);
 
-                        param = mat.get_Parameter(Aw_Application._guid_homogeneous_material_parameter);
+                        param = mat.LookupParameter(Aw_Application._guid_homogeneous_material_parameter);
                         if (param != null) param.Set(strHomogeneous != "I" ? 1 : 0);
 
-                        param = mat.get_Parameter(Aw_Application._guid_texture_material_parameter);
+                        param = mat.LookupParameter(Aw_Application._guid_texture_material_parameter);
                         if (param != null) param.Set(strTexture);
 
-                        param = mat.get_Parameter(Aw_Application._guid_thickness_material_parameter);
+                        param = mat.LookupParameter(Aw_Application._guid_thickness_material_parameter);
                         double value = 0;
                         if (param != null)
                             if (double.TryParse(strThickness, System.Globalization.NumberStyles.Any, System.Globalization.CultureInfo.InvariantCulture,
@@ -121,7 +121,7 @@ namespace teldavik
                             ta.SpecificHeat = Revit_utilities.Revit_to_Internal_unit(value, UnitTypeId.JoulesPerKilogramDegreeCelsius);
 
                         // on recupere la class et l assigne ensuite 
-                        param = mat.get_Parameter(Aw_Application._guid_material_category_parameter);
+                        param = mat.LookupParameter(Aw_Application._guid_material_category_parameter);
                         if (param != null)
                         {
                             int iClass = Method_Get_sMatClass(sClass);

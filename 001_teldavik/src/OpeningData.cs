@@ -179,7 +179,7 @@ namespace teldavik
             var parameters = instance.Parameters;
             Parameter parameter;
             if (uid.Length > 0) {
-               parameter = instance.get_Parameter(Aw_Application._guid_generic_model_reference_uid_parameter);
+               parameter = instance.LookupParameter(Aw_Application._guid_generic_model_reference_uid_parameter);
                if (parameter != null) {
                   parameter.Set(uid);
                }

@@ -237,7 +237,7 @@ namespace teldavik
                         // compute the energy model of the current document
                         gbXMLExportComplexity step1 = 0;
                         gbXMLExportBuildingEnvelope step2 = 0;
-                        bool step3 = false;
+                        ElementId step3 = ElementId.InvalidElementId;
                         EnergyDataSettings settings = EnergyDataSettings.GetFromDocument(doc);
                         try
                         {
@@ -245,11 +245,11 @@ namespace teldavik
                             {
                                 step1 = settings.ExportComplexity;
                                 settings.ExportComplexity = EnergyExportComplexity;
-                                step2 = settings.BuildingEnvelopeDeterminationMethod;
-                                settings.BuildingEnvelopeDeterminationMethod = EnergyBuildingEnvelope;
-                                step3 = settings.UseCurrentViewOnly;
+                                step2 = settings.BuildingEnvelopeSelectType;
+                                settings.BuildingEnvelopeSelectType = EnergyBuildingEnvelope;
+                                step3 = settings.ViewId;
                                 settings.AnalysisType = EnergyAnalysisMode;
-                                settings.UseCurrentViewOnly = Aw_Application._translator.Translate(doc) == doc.ActiveView.Id;
+                                settings.ViewId = Aw_Application._translator.Translate(doc);
                             }
 
                             EnergyAnalysisDetailModelOptions opt = new EnergyAnalysisDetailModelOptions(); //just use default for other parameters
@@ -261,8 +261,8 @@ namespace teldavik
                             if (settings != null)
                             {
                                 settings.ExportComplexity = step1;
-                                settings.BuildingEnvelopeDeterminationMethod = step2;
-                                settings.UseCurrentViewOnly = step3;
+                                settings.BuildingEnvelopeSelectType = step2;
+                                settings.ViewId = step3;
                             }
 
                             if (t.Commit() != TransactionStatus.Committed || model is null)
@@ -653,23 +653,8 @@ namespace teldavik
                     uidoc.ActiveView = v3D;
                 }
 
-                return ArrangeDocumentWindows(scheudle_name, scheudle_name2);
-            }
-            catch (Exception e)
-            {
-                message = e.ToString();
-                Debug.Print("Failed. " + e.Message);
-                return Result.Failed;
-            }
-        }
-
-        // The host's docking windows (WPF) are reached in a method of their own, so that the model work above
-        // does not depend on them.
-        private Result ArrangeDocumentWindows(string scheudle_name, string scheudle_name2)
-        {
-            {
                 /***********get the open document windows and arrange them************/
-                MFCMDIChildFrameControl[] acts = WindowsHandleMethods.GetMDIChildFrameControls(WindowsHandleMethods.GetRevitMainWindow());
+                MFCMDIChildFrameControl[] acts = Autodesk.Windows.ComponentManager.DockablePaneProviderManager.GetActivities();
                 List<LayoutDocument> active_v = new List<LayoutDocument>();
                 LayoutDocument target = new LayoutDocument();
                 foreach (MFCMDIChildFrameControl act in acts)
@@ -702,7 +687,7 @@ namespace teldavik
                     return Result.Succeeded;
                 }
 
-                DockingManager dm = Function.getParentx(acts.FirstOrDefault(c => object.Equals(c.DataContext, target))) as DockingManager;
+                DockingManager dm = Autodesk.Windows.ComponentManager.DockablePaneProviderManager.GetDockingManager(acts.FirstOrDefault(c => object.Equals(c.DataContext, target))) as DockingManager;
                 LayoutDocumentPaneGroup ldoc_pg = GetLayoutDocumentPaneGroup(dm.Layout);
                 ldoc_pg.Children.Clear();
                 LayoutDocumentPane ldoc_p = new LayoutDocumentPane(target);
@@ -743,6 +728,12 @@ namespace teldavik
                 ldoc_pg.Children.Add(ldoc_pg_h);
 
                 return Result.Succeeded;
+            }
+            catch (Exception e)
+            {
+                message = e.ToString();
+                Debug.Print("Failed. " + e.Message);
+                return Result.Failed;
             }
         }
     }

@@ -35,7 +35,7 @@ namespace teldavik
                     object thermalBridgeToolsFolderDirectory = TeldaVik_2025_Application.GetThermalBridgeFolderDirectory();
 
                     if (thermalBridgeToolsFolderDirectory != null)
-                        _thermalBridgeFolder = Path.Combine(thermalBridgeToolsFolderDirectory.ToString(), Aw_Application._current_document.Title);
+                        _thermalBridgeFolder = Path.Combine(thermalBridgeToolsFolderDirectory.ToString(), Aw_Application._current_document.DisplayName);
                 }
 
                 return _thermalBridgeFolder;

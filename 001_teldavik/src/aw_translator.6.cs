@@ -65,8 +65,8 @@ namespace teldavik
                     // Set EnergyDataSettings:
                     gbxml_complexity = eds.ExportComplexity;
                     eds.ExportComplexity = gbXMLExportComplexity.Complex;
-                    gbxml_envelop = eds.BuildingEnvelopeDeterminationMethod;
-                    eds.BuildingEnvelopeDeterminationMethod = gbXMLExportBuildingEnvelope.IdentifyExteriorElements;
+                    gbxml_envelop = eds.gbXMLBuildingEnvelope;
+                    eds.gbXMLBuildingEnvelope = gbXMLExportBuildingEnvelope.IdentifyInteriorElements;
                     elem_id_phase = eds.ProjectPhase;
                     eds.AnalysisType = AnalysisMode.RoomsOrSpaces;
                     eds.ProjectPhase = config_get_phase_ID(RevitDocument);
@@ -97,7 +97,7 @@ namespace teldavik
                 {
                     // Restore EnergyDataSettings
                     eds.ExportComplexity = gbxml_complexity;
-                    eds.BuildingEnvelopeDeterminationMethod = gbxml_envelop;
+                    eds.gbXMLBuildingEnvelope = gbxml_envelop;
                     eds.ProjectPhase = elem_id_phase;
                 }
 
@@ -656,7 +656,7 @@ namespace teldavik
                                     nodeTag.add_parameter(StringLookup.Lookup("", 59091), nxt_idx_element.ToString());
 
                                     // Interior wall without a neighbouring space:
-                                    if (ear.SurfaceType == gbXMLSurfaceType.InteriorWall && !has_adjacent_space)
+                                    if (ear.SurfaceType == EnergyAnalysisSurfaceType.InteriorWall && !has_adjacent_space)
                                     {
                                         Parameter showWarnings = RevitDocument.ProjectInformation.get_Parameter(Aw_Application._guid_show_warnings_parameter);
                                         if (showWarnings == null || !showWarnings.HasValue || showWarnings.AsInteger() != 0)

@@ -1,8 +1,6 @@
 using System;
 using System.Configuration;
 using System.IO;
-using System.Linq;
-using System.Threading.Tasks;
 using Microsoft.Identity.Client;
 
 namespace DalvoVex.NamedUser
@@ -59,14 +57,6 @@ namespace DalvoVex.NamedUser
 		protected void RegisterResetPasswordPolicy(IPublicClientApplication app, string policy)
 		{
 			resetPasswordAuthority = string.IsNullOrEmpty(policy) ? null : GetAuthority(policy);
-		}
-
-		/// <summary>
-		/// The signed-in account held in the token cache, or null when no user is signed in.
-		/// </summary>
-		public async Task<IAccount> GetSignedInAccountAsync()
-		{
-			return (await clientApp.GetAccountsAsync().ConfigureAwait(false)).FirstOrDefault();
 		}
 	}
 }

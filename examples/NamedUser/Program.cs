@@ -6,8 +6,8 @@ using Newtonsoft.Json;
 
 namespace NamedUserExample
 {
-	// NamedUserExample.exe [reply.json] : shows who is signed in (from the token cache; it never signs in)
-	// and reads a session-timing reply of the named-user service.
+	// NamedUserExample.exe [reply.json] : builds the named-user authenticator from the settings (binding its token
+	// cache file) and reads a session-timing reply of the named-user service.
 	internal static class Program
 	{
 		private static void Main(string[] args)
@@ -15,8 +15,7 @@ namespace NamedUserExample
 			var settings = ConfigurationManager.AppSettings;
 			var authenticator = new NamedUserB2CAuthenticator(settings["NamedUserClientId"], settings["NamedUserPolicy"],
 				settings["NamedUserResetPasswordPolicy"], settings["NamedUserScope"]);
-			var account = authenticator.GetSignedInAccountAsync().Result;
-			Console.WriteLine(account == null ? "No signed-in user." : "Signed in: " + account.Username);
+			Console.WriteLine("Named-user authenticator built for client " + settings["NamedUserClientId"] + ", its token cache bound.");
 
 			if (args.Length > 0)
 			{

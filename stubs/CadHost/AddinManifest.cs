@@ -34,6 +34,12 @@ namespace CadHost
                 .ToList();
         }
 
+        /// <summary>The external commands a manifest lists (AddIn elements of Type "Command", the host's external tools):
+        /// class name → availability class (null: none named).</summary>
+        public static IDictionary<string, string> ReadCommands(string path)
+            => XDocument.Load(path).Root.Elements("AddIn").Where(a => (string)a.Attribute("Type") == "Command")
+                .ToDictionary(a => (string)a.Element("FullClassName"), a => (string)a.Element("AvailabilityClassName"));
+
         public Assembly LoadAssembly() => Assembly.LoadFrom(AssemblyPath);
 
         /// <summary>Loads the assembly and creates the application class, as the host does before calling OnStartup.</summary>

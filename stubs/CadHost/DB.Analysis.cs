@@ -193,8 +193,12 @@ namespace Autodesk.Revit.DB.Analysis
     public enum EnergyModelType { SpatialElement = 0, BuildingElement = 1 }
     public enum EnergyAnalysisDetailModelTier { NotComputed = 0, FirstLevelBoundaries = 1, SecondLevelBoundaries = 2, Final = 3 }
     public enum gbXMLExportComplexity { Simple = 0, Complex = 1, SimpleWithShadingSurfaces = 2, ComplexWithShadingSurfaces = 3, ComplexWithMullionsAndShadingSurfaces = 4 }
-    public enum gbXMLExportBuildingEnvelope { UseFunctionParameter = 0, IdentifyExteriorElements = 1 }
+    public enum gbXMLExportBuildingEnvelope { UseFunctionParameter = 0, IdentifyInteriorElements = 1 }
     public enum gbXMLSurfaceType { Shade = 0, Air, ExteriorWall, InteriorWall, InteriorFloor, Ceiling, UndergroundCeiling, UndergroundWall, UndergroundSlab, RaisedFloor, SlabOnGrade, Roof, FreestandingColumn, EmbeddedColumn, NoOfSurfaceTypes }
+    public static class EnergyAnalysisSurfaceType
+    {
+        public const gbXMLSurfaceType InteriorWall = gbXMLSurfaceType.InteriorWall;
+    }
     public enum gbXMLOpeningType { FixedWindow = 0, OperableWindow, FixedSkylight, OperableSkylight, SlidingDoor, NonSlidingDoor, Air }
     public enum gbXMLBuildingType
     {
@@ -207,9 +211,13 @@ namespace Autodesk.Revit.DB.Analysis
         public ElementId ExportCategory { get; set; } = ElementId.InvalidElementId;
         public ElementId ProjectPhase { get; set; } = ElementId.InvalidElementId;
         public gbXMLExportComplexity ExportComplexity { get; set; } = gbXMLExportComplexity.Simple;
-        public gbXMLExportBuildingEnvelope BuildingEnvelopeDeterminationMethod { get; set; } = gbXMLExportBuildingEnvelope.UseFunctionParameter;
+        public gbXMLExportBuildingEnvelope gbXMLBuildingEnvelope { get; set; } = gbXMLExportBuildingEnvelope.UseFunctionParameter;
+        public gbXMLExportBuildingEnvelope BuildingEnvelopeSelectType { get => gbXMLBuildingEnvelope; set => gbXMLBuildingEnvelope = value; }
         public gbXMLBuildingType BuildingType { get; set; } = gbXMLBuildingType.Office;
-        public bool UseCurrentViewOnly { get; set; }
+        public ElementId ViewId { get; set; } = ElementId.InvalidElementId;
+        /// <summary>The category (rooms or spaces) whose boundaries the energy model follows: the export category.</summary>
+        public ElementId GetSpatialElementBoundaryLevelCategory() => ExportCategory;
+        public void SetSpatialElementBoundaryLevelCategory(ElementId categoryId) => ExportCategory = categoryId;
         public static EnergyDataSettings GetFromDocument(Document document) => document.AllElements.OfType<EnergyDataSettings>().FirstOrDefault();
     }
 

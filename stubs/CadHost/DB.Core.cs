@@ -120,6 +120,8 @@ namespace Autodesk.Revit.DB
             return OwnParameters.FirstOrDefault(x => x.IsShared && x.GUID == guid);
         }
 
+        public Parameter LookupParameter(Guid guid) => get_Parameter(guid);
+
         public Parameter get_Parameter(Definition definition)
         {
             Document?.MaterializeBoundParameters(this);
@@ -411,5 +413,13 @@ namespace Autodesk.Revit.DB
         public int Size => Items.Count;
         public Phase get_Item(int index) => Items[index];
         public IEnumerator GetEnumerator() => Items.GetEnumerator();
+    }
+}
+
+namespace Autodesk.Revit.DB
+{
+    /// <summary>The host application as the add-in's ribbon helper names it (its alias only).</summary>
+    public abstract class Application : Autodesk.Revit.ApplicationServices.Application
+    {
     }
 }

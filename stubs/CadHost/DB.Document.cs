@@ -72,6 +72,7 @@ namespace Autodesk.Revit.DB
         public ProjectLocation ActiveProjectLocation { get; internal set; }
         public string PathName { get; internal set; }
         public string Title { get; internal set; }
+        public string DisplayName => Title;
         public bool IsFamilyDocument { get; internal set; }
         public bool IsReadOnly { get; internal set; }
         public bool IsModified { get; internal set; }

@@ -7,7 +7,7 @@ namespace Autodesk.Revit.DB
         INVALID = -1,
         OST_AnalyticSpaces = -2008185,
         OST_AnalyticSurfaces = -2008184,
-        OST_AnalyticalSurfaces = -2008183,
+        OST_AnalyticalSurfaces = OST_AnalyticSurfaces,
         OST_Casework = -2001000,
         OST_Ceilings = -2000038,
         OST_Columns = -2000100,

@@ -25,7 +25,6 @@ namespace Autodesk.Revit.DB
             {
                 case BuiltInCategory.OST_AnalyticSpaces:
                 case BuiltInCategory.OST_AnalyticSurfaces:
-                case BuiltInCategory.OST_AnalyticalSurfaces:
                     CategoryType = CategoryType.AnalyticalModel; break;
                 case BuiltInCategory.OST_Views:
                     CategoryType = CategoryType.Annotation; break;

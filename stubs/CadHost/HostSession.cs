@@ -41,6 +41,12 @@ namespace CadHost
         public IReadOnlyList<string> Dialogs => _dialogs;
         public IList<IUpdater> Updaters => UpdaterRegistry.Registered;
 
+        /// <summary>Commands the add-in manifests list (the host's external tools): class name → availability class.</summary>
+        public IDictionary<string, string> ExternalCommands { get; } = new Dictionary<string, string>();
+
+        /// <summary>The message of a command the host did not run because its availability class answered false.</summary>
+        public const string NotAvailable = "not available";
+
         internal void RecordDialog(string text) => _dialogs.Add(text);
 
         /// <summary>Starts an add-in application as the host does after reading its manifest.</summary>
@@ -83,7 +89,25 @@ namespace CadHost
         }
 
         /// <summary>
-        /// Runs an external command class by name, as a button press does: the command gets the UI application,
+        /// The availability class of a command class: that of the ribbon button naming the class, else that of its
+        /// manifest entry; false when neither names the class (the add-in's buttons name theirs by hidden strings).
+        /// </summary>
+        private bool TryGetAvailability(string className, out string availabilityClassName)
+        {
+            var button = UIState.Of(Application).Tabs.Values.SelectMany(panels => panels).SelectMany(panel => panel.Items)
+                .SelectMany(item => item is PulldownButton pulldown ? pulldown.Items.Cast<RibbonItem>() : new[] { item })
+                .OfType<PushButton>().FirstOrDefault(b => b.ClassName == className);
+            if (button != null)
+            {
+                availabilityClassName = button.AvailabilityClassName;
+                return true;
+            }
+            return ExternalCommands.TryGetValue(className, out availabilityClassName);
+        }
+
+        /// <summary>
+        /// Runs an external command class by name, as a button press does: a button whose availability class answers
+        /// false is greyed and can't be pressed (Cancelled, NotAvailable); else the command gets the UI application,
         /// a message it may fill and the elements it may mark; an exception it lets through fails the command.
         /// </summary>
         public Result RunCommand(Assembly assembly, string className, out string message)
@@ -94,6 +118,11 @@ namespace CadHost
             {
                 message = "No external command class of that name: " + className;
                 return Result.Failed;
+            }
+            if (TryGetAvailability(className, out var availability) && !IsAvailable(assembly, availability))
+            {
+                message = NotAvailable;
+                return Result.Cancelled;
             }
             var command = (IExternalCommand)Activator.CreateInstance(type);
             var data = new ExternalCommandData(UIApplication);
@@ -162,6 +191,23 @@ namespace CadHost
             var e = new DialogBoxShowingEventArgs(dialogId);
             UIState.Of(Application).DialogBoxShowing?.Invoke(UIApplication, e);
             return e.Result;
+        }
+
+        /// <summary>The host shows a dialog box, then goes idle; the user answers the dialogs the add-in shows
+        /// meanwhile with their defaults (Enter).</summary>
+        public int ShowDialogBoxThenIdle(string dialogId)
+        {
+            System.Windows.Forms.Application.Idle += AnswerDialogs;
+            try
+            {
+                int result = ShowDialogBox(dialogId);
+                Idle();
+                return result;
+            }
+            finally
+            {
+                System.Windows.Forms.Application.Idle -= AnswerDialogs;
+            }
         }
 
 

@@ -127,6 +127,14 @@ namespace Autodesk.Windows
     public static class ComponentManager
     {
         public static RibbonControl Ribbon { get; internal set; } = new RibbonControl();
+        public static DockablePaneProviderManager DockablePaneProviderManager { get; } = new DockablePaneProviderManager();
+    }
+
+    /// <summary>The host's document windows and the docking manager that holds them; this host shows no window.</summary>
+    public class DockablePaneProviderManager
+    {
+        public UIFramework.MFCMDIChildFrameControl[] GetActivities() => new UIFramework.MFCMDIChildFrameControl[0];
+        public object GetDockingManager(UIFramework.MFCMDIChildFrameControl frame) => frame?.DockingManager;
     }
 }
 

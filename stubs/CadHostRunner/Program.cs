@@ -1,7 +1,8 @@
 // Stands in for the CAD host program: what a user does at the host to load an add-in and use it, from a console.
-// CadHostRunner <manifest.addin> [model file] [command class ...]
+// CadHostRunner <manifest.addin> [model file] [command class | dialog ...]
 // Reads the manifest, creates the application object, calls OnStartup, opens the model (format: stubs/CadHost/ModelFile.cs),
-// runs each command class by name as its ribbon button would (the host goes idle after each), then calls OnShutdown.
+// runs each command class by name as its ribbon button would (not at all when its availability class answers false; the
+// host goes idle after each), at each step "dialog" shows a host dialog box and goes idle, then calls OnShutdown.
 using System;
 using System.Linq;
 using Autodesk.Revit.UI;
@@ -15,7 +16,7 @@ namespace CadHostRunner
         {
             if (args.Length < 1)
             {
-                Console.Error.WriteLine("usage: CadHostRunner <manifest.addin> [model file] [command class ...]");
+                Console.Error.WriteLine("usage: CadHostRunner <manifest.addin> [model file] [command class | dialog ...]");
                 return 2;
             }
             var manifest = AddinManifest.Read(args[0]).FirstOrDefault();
@@ -26,6 +27,8 @@ namespace CadHostRunner
             }
 
             var host = new HostSession();
+            foreach (var command in AddinManifest.ReadCommands(args[0]))
+                host.ExternalCommands.Add(command);
             var assembly = manifest.LoadAssembly();
             var application = manifest.CreateApplication();
             var started = host.Start(application, manifest.AddInId);
@@ -41,10 +44,19 @@ namespace CadHostRunner
                 host.Idle();
                 foreach (var command in args.Skip(2))
                 {
+                    if (command == "dialog")
+                    {
+                        host.ShowDialogBoxThenIdle("TaskDialog_Save_File");
+                        Console.WriteLine("Host dialog box shown, then idle");
+                        continue;
+                    }
                     var className = command.Contains('.') ? command : manifest.FullClassName.Substring(0, manifest.FullClassName.LastIndexOf('.') + 1) + command;
                     var result = host.RunCommand(assembly, className, out var message);
                     host.Idle();
-                    Console.WriteLine("Command " + className + ": " + result + (string.IsNullOrEmpty(message) ? "" : " (" + message + ")"));
+                    if (message == HostSession.NotAvailable)
+                        Console.WriteLine("Command " + className + ": not available");
+                    else
+                        Console.WriteLine("Command " + className + ": " + result + (string.IsNullOrEmpty(message) ? "" : " (" + message + ")"));
                     if (result == Result.Failed) failures++;
                 }
             }

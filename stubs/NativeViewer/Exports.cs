@@ -51,24 +51,19 @@ namespace NativeViewer
         public static bool AWLink_WebGl2_InitArchICAD(fi* p) { return false; }
         public static bool AWLink_WebGl2_ClientConnectedState(fi* p) { return Find(p)?.Initialized == true; }
 
-        // ---- edition / licence: off unless a test sets the flags ----
+        // ---- edition / licence: not a licensed viewer, no edition, no module, always ----
 
-        public static bool AWLink_WebGl2_IsStandardVersion(fi* p) { return Find(p)?.Standard == true; }
-        public static bool AWLink_WebGl2_IsProfessionalVersion(fi* p) { return Find(p)?.Professional == true; }
-        public static bool AWLink_WebGl2_IsPremiumVersion(fi* p) { return Find(p)?.Premium == true; }
-        public static bool AWLink_WebGl2_IsDemo(fi* p) { return Find(p)?.Demo == true; }
-        public static bool AWLink_WebGl2_IsUKVersion(fi* p) { return Find(p)?.UKVersion == true; }
-        public static bool AWLink_WebGl2_IsEducation(fi* p) { return Find(p)?.Education == true; }
-        public static bool AWLink_WebGl2_IsDev(fi* p) { return Find(p)?.Dev == true; }
-        public static bool AWLink_WebGl2_CheckArch(fi* p, void* arch) { return Find(p)?.LicensedModules.Contains(S(arch) ?? "") == true; }
-        public static bool AWLink_WebGl2_CheckVersion(fi* p, void* module) { return Find(p)?.LicensedModules.Contains(S(module) ?? "") == true; }
-        public static bool AWLink_WebGl2_IsPluginActive(fi* p, void* plugin) { return Find(p)?.LicensedModules.Contains(S(plugin) ?? "") == true; }
-
-        public static bool AWLink_WebGl2_IsRestrictedMode(fi* p)
-        {
-            Viewer v = Find(p);
-            return v != null && !(v.Standard || v.Professional || v.Premium || v.Education || v.Dev);
-        }
+        public static bool AWLink_WebGl2_IsStandardVersion(fi* p) { return false; }
+        public static bool AWLink_WebGl2_IsProfessionalVersion(fi* p) { return false; }
+        public static bool AWLink_WebGl2_IsPremiumVersion(fi* p) { return false; }
+        public static bool AWLink_WebGl2_IsDemo(fi* p) { return false; }
+        public static bool AWLink_WebGl2_IsUKVersion(fi* p) { return false; }
+        public static bool AWLink_WebGl2_IsEducation(fi* p) { return false; }
+        public static bool AWLink_WebGl2_IsDev(fi* p) { return false; }
+        public static bool AWLink_WebGl2_CheckArch(fi* p, void* arch) { return false; }
+        public static bool AWLink_WebGl2_CheckVersion(fi* p, void* module) { return false; }
+        public static bool AWLink_WebGl2_IsPluginActive(fi* p, void* plugin) { return false; }
+        public static bool AWLink_WebGl2_IsRestrictedMode(fi* p) { return Find(p) != null; }
 
         public static bool AWLink_WebGl2_IsRecupProjet(fi* p) { return Find(p)?.RecupProjet == true; }
         public static bool AWLink_WebGl2_IsPocProjet(fi* p) { return Find(p)?.PocProjet == true; }
@@ -187,9 +182,9 @@ namespace NativeViewer
         public static bool AWLink_WebGl2_SaveAWFile(fi* p, void* path) { return Find(p)?.WriteModel(S(path), true) == true; }
         public static bool AWLink_WebGl2_SaveAsAWFile(fi* p, void* path) { return Find(p)?.WriteModel(S(path), true) == true; }
         public static bool AWLink_WebGl2_ExportFile(fi* p, void* path) { return Find(p)?.WriteModel(S(path), false) == true; }
-        // The stand-in renders nothing: no screenshot, no luminous-autonomy images.
+        // The stand-in renders nothing: no screenshot; luminous autonomy leaves blank placeholder images.
         public static bool AWLink_WebGl2_CameraScreenshot(fi* p, void* path) { return false; }
-        public static bool AWLink_WebGl2_RoomLuminousAutonomy(fi* p, void* path) { return false; }
+        public static bool AWLink_WebGl2_RoomLuminousAutonomy(fi* p, void* path) { return Find(p)?.RoomLuminousAutonomy(S(path)) == true; }
 
         // ---- model data ----
 
@@ -291,7 +286,7 @@ namespace NativeViewer
 
         // ---- solar, environment, libraries: modules this stand-in is not licensed for answer nothing ----
 
-        public static void* AWLink_WebGl2_AnalyzeSurfaces(fi* p, void* positions, void* normals) { return Find(p) is Viewer v ? T(v.AnalyzeSurfaces(S(positions), S(normals))) : null; }
+        public static void* AWLink_WebGl2_AnalyzeSurfaces(fi* p, void* positions, void* normals) { return null; }
 
         public static void* AWLink_WebGl2_GetEnv(fi* p, void* section, void* key)
         {

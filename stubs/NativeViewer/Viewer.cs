@@ -1,9 +1,8 @@
 // Stand-in for the native 3D viewer behind part 033 (AWLink): a managed fake viewer object keeping the state
-// the wrapper's calls read back. It is not a licensed viewer: every edition/licence answer is off and only a
-// test's own call may change the public flags below.
+// the wrapper's calls read back. It is not a licensed viewer: every edition, licence and module answer is off,
+// always (Exports answers them).
 using System;
 using System.Collections.Generic;
-using System.Globalization;
 using System.IO;
 using System.Linq;
 using System.Runtime.InteropServices;
@@ -20,10 +19,6 @@ namespace NativeViewer
 
     public sealed class Viewer
     {
-        // Edition and licence answers: all off.
-        public bool Standard, Professional, Premium, Demo, UKVersion, Education, Dev;
-        public readonly HashSet<string> LicensedModules = new HashSet<string>();
-
         public IntPtr HostWindow;
         public string DllPath, QtConfRccFile, AppDataPath;
         public bool Initialized, Visible = true, RevitHidden, Enabled = true, Focused, MenusVisible = true, BarVisible = true;
@@ -49,6 +44,9 @@ namespace NativeViewer
         public readonly List<string[]> MissingThermalAssets = new List<string[]>();
         public readonly Dictionary<string, string> HeatMaps = new Dictionary<string, string>();
         public double[] Camera = new double[7];
+        // The model's space nodes and their name parameter, under the names the CAD side sends them (the opaque
+        // tokens its hidden-string holder gives for them; nothing is decoded).
+        public const string SpaceNode = "0000e665-0000-0000-0000-000000000000", NameParameter = "0000e837-0000-0000-0000-000000000000";
 
         // Model data: node path -> objects, each with its key (CAD unique id or element id) and parameters.
         public sealed class Item
@@ -276,6 +274,32 @@ namespace NativeViewer
             return (s ?? "").Replace("\\", "\\\\").Replace("\t", "\\t").Replace("\n", "\\n");
         }
 
+        /// <summary>
+        /// Luminous autonomy of the model's rooms: the stand-in computes none and leaves a blank placeholder image per
+        /// room (path/room name/overheat.hdr); false if the folders can't be written.
+        /// </summary>
+        public bool RoomLuminousAutonomy(string path)
+        {
+            if (string.IsNullOrEmpty(path))
+                return false;
+            try
+            {
+                foreach (Item room in NodeItems(SpaceNode))
+                {
+                    string name;
+                    if (!room.Values.TryGetValue(NameParameter, out name) || name.Length == 0)
+                        continue;
+                    Directory.CreateDirectory(Path.Combine(path, name));
+                    File.WriteAllBytes(Path.Combine(path, name, "overheat.hdr"), new byte[0]);
+                }
+            }
+            catch (Exception)
+            {
+                return false;
+            }
+            return true;
+        }
+
         public string Title
         {
             get { return CurrentFile.Length == 0 ? "" : Path.GetFileNameWithoutExtension(CurrentFile); }
@@ -308,38 +332,6 @@ namespace NativeViewer
         public string LastMessage
         {
             get { return Log.Count == 0 ? "" : Log[Log.Count - 1]; }
-        }
-
-        // ---- solar ----
-
-        /// <summary>
-        /// One value per point of the normals, when the solar module is licensed:
-        /// the sky view factor (1 + nz/|n|) / 2 of a surface with that normal.
-        /// </summary>
-        public string AnalyzeSurfaces(string positions, string normals)
-        {
-            if (!LicensedModules.Contains("Solar Map"))
-                return null;
-            var values = new List<string>();
-            // The CAD side opens each point with '{' ("{x,y,z") and writes a point it skips as "0 ": a space closes a
-            // skipped point (its '0' may have been cut off as the list's first character).
-            string[] chunks = (normals ?? "").Split(' ');
-            for (int i = 0; i < chunks.Length; i++)
-            {
-                string chunk = chunks[i];
-                bool closesSkipped = i < chunks.Length - 1;
-                if (closesSkipped && chunk.EndsWith("0"))
-                    chunk = chunk.Substring(0, chunk.Length - 1);
-                foreach (string n in chunk.Split(new[] { '{' }, StringSplitOptions.RemoveEmptyEntries))
-                {
-                    double[] c = n.Split(',').Select(x => double.Parse(x, CultureInfo.InvariantCulture)).ToArray();
-                    double len = Math.Sqrt(c.Sum(x => x * x));
-                    values.Add((len == 0 ? 0 : (1 + c[c.Length - 1] / len) / 2).ToString(CultureInfo.InvariantCulture));
-                }
-                if (closesSkipped)
-                    values.Add("0");
-            }
-            return string.Join(" ", values);
         }
     }
 }

@@ -82,13 +82,12 @@ namespace NamedUser.Tests
 		}
 
 		[Fact]
-		public async Task AuthenticatorBuildsItsClientAndHasNoSignedInUser()
+		public void AuthenticatorBuildsItsClientWithItsPoliciesAndScope()
 		{
 			var authenticator = new Probe();
 			Assert.EndsWith("/B2C_1_signin/", authenticator.App.Authority, StringComparison.OrdinalIgnoreCase);
 			Assert.EndsWith("/B2C_1_reset", authenticator.ResetAuthority);
 			Assert.Equal(new[] { "https://named-user.test/api/access" }, authenticator.Scopes);
-			Assert.Null(await authenticator.GetSignedInAccountAsync());
 		}
 	}
 }

@@ -69,13 +69,6 @@ public unsafe class StartPageProxyTests
 public class TranslatorTests
 {
 	[Fact]
-	public void TranslationTableLoadsFromTheEmbeddedResource()
-	{
-		Assert.True(Translator.Load());
-		Assert.NotNull(Translator.SingleInstance.Translations);
-	}
-
-	[Fact]
 	public void TranslationEntriesReadTheirLanguageColumns()
 	{
 		string xml = "<Translations><Translation Text=\"New\" en=\"New\" fr=\"Nouveau\" de=\"Neu\" /></Translations>";

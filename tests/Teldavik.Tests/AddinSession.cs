@@ -36,6 +36,8 @@ namespace Teldavik.Tests
         public AddinSession(bool start = true)
         {
             Host = new HostSession();
+            foreach (var command in AddinManifest.ReadCommands(ManifestPath))
+                Host.ExternalCommands.Add(command);
             Manifest = AddinManifest.Read(ManifestPath).Single();
             Addin = Manifest.LoadAssembly();
             FreshStatics();

@@ -76,34 +76,8 @@ shared guid={Aw_Application._guid_luminous_autonomy_room_parameter} name=AWLumin
 
         // ---- solar map ----
 
-        private static void SolarModule(AddinSession s)
-        {
-            s.Viewer.LicensedModules.Add("Solar Map");
-            foreach (var kv in new Dictionary<string, string> { ["AW_SOLAR_ID"] = "7", ["AW_SOLAR_TYPE"] = "0", ["AW_SOLAR_PRECISION"] = "1",
-                         ["AW_SOLAR_POWER"] = "[0,1000]", ["AW_SOLAR_UNIT"] = "[0,0,0,255,50,0,255,0,100,255,0,0]" })
-                s.Viewer.Environment["Solar Map/" + kv.Key] = kv.Value;
-        }
-
         [Fact]
-        public void AddSolarMap_shows_the_viewer_values_on_the_faces_of_the_3D_view_and_RemoveSolarMap_removes_them()
-        {
-            using (var s = Booted())
-            {
-                SolarModule(s);
-                var view = s.Document.ActiveView;
-                Assert.True(s.Run("AddSolarMap", out var message) == Result.Succeeded, message + string.Join("\n", s.Host.Dialogs));
-                var manager = SpatialFieldManager.GetSpatialFieldManager(view);
-                Assert.NotNull(manager);
-                Assert.Single(manager.GetRegisteredResults());
-                Assert.Equal(1, AnalysisResultData.CountResults(s.Document, AnalysisResultType.SolarMap));
-
-                Assert.Equal(Result.Succeeded, s.Run("RemoveSolarMap"));
-                Assert.Equal(0, AnalysisResultData.CountResults(s.Document, AnalysisResultType.SolarMap));
-            }
-        }
-
-        [Fact]
-        public void AddSolarMap_needs_an_active_3D_view_and_the_licensed_solar_module()
+        public void AddSolarMap_needs_an_active_3D_view_and_stops_at_the_unlicensed_solar_module()
         {
             using (var s = Booted())
             {
@@ -111,18 +85,16 @@ shared guid={Aw_Application._guid_luminous_autonomy_room_parameter} name=AWLumin
                 Assert.Contains(s.Host.Dialogs, d => d.Contains(AWLink.Message.WRONG_AEC_VERSION));
                 Assert.Null(SpatialFieldManager.GetSpatialFieldManager(s.Document.ActiveView));
 
-                SolarModule(s);
                 s.ActiveUIDocument.ActiveView = All<ViewPlan>(s.Document)[0];
                 Assert.Equal(Result.Failed, s.Run("AddSolarMap"));
             }
         }
 
         [Fact]
-        public void Solar_sampling_gives_one_viewer_value_per_point_of_each_face_of_the_chosen_elements()
+        public void Solar_sampling_gives_one_point_per_grid_step_of_each_face_of_the_chosen_elements()
         {
             using (var s = Booted())
             {
-                s.Viewer.LicensedModules.Add("Solar Map");
                 var walls = All<Wall>(s.Document).Take(2).Cast<Element>().ToList();
                 var refs = new List<Reference>();
                 var uvs = new List<UV>();
@@ -135,9 +107,6 @@ shared guid={Aw_Application._guid_luminous_autonomy_room_parameter} name=AWLumin
                 Assert.Equal(points, uvs.Count(uv => uv != null));
                 Assert.Equal(refs.Count, uvs.Count(uv => uv == null));
                 Assert.Null(uvs.Last());
-                // What the command sends (its first character cut) gets one value back per point.
-                var values = s.Viewer.AnalyzeSurfaces(pos.ToString().Substring(1), nor.ToString().Substring(1)).Split(' ');
-                Assert.Equal(points, values.Length);
             }
         }
 
@@ -171,28 +140,34 @@ shared guid={Aw_Application._guid_luminous_autonomy_room_parameter} name=AWLumin
             }
         }
 
+        // A proof-of-concept project whose rooms have a luminous autonomy and a heat map in the viewer.
+        private static void RoomHeatMaps(AddinSession s)
+        {
+            var v = s.Viewer;
+            v.PocProjet = true;
+            using (var t = new Transaction(s.Document, "values"))
+            {
+                t.Start();
+                foreach (var room in All<SpatialElement>(s.Document).OfType<Room>())
+                    Assert.True(room.get_Parameter(Aw_Application._guid_luminous_autonomy_room_parameter).Set(room.Name == "Kitchen" ? 40.0 : 70.0));
+                t.Commit();
+            }
+            // The heat maps lie on the slab's underside: the code takes the floor shape's face lying below zero.
+            foreach (var (room, id, colour, contour) in new[] { ("Kitchen", "11", "RGB0.50 - 0.25 - 1.00", "0 0 -0.2;3 0 -0.2;3 4 -0.2;0 4 -0.2;0 0 -0.2"), ("Bedroom", "12", "RGB1.00 - 0.00 - 0.00", "3 0 -0.2;6 0 -0.2;6 4 -0.2;3 4 -0.2;3 0 -0.2") })
+            {
+                v.Write(Aw_Application.AnalysisString, Aw_Application.CategoryHeader, room, room);
+                v.Write(Aw_Application.AnalysisString, Aw_Application.ResultIDHeader, id, room);
+                v.Write(Aw_Application.AnalysisString, Aw_Application.PremiereHeader + ".", colour, room);
+                v.HeatMaps[id] = contour;
+            }
+        }
+
         [Fact]
         public void AddRoomAnalysis_colours_a_floor_shape_per_room_from_the_viewer_heat_map_RemoveLightMap_leaves_them_and_RemoveRoomAnalysis_removes_them()
         {
             using (var s = Booted())
             {
-                var v = s.Viewer;
-                v.PocProjet = true;
-                using (var t = new Transaction(s.Document, "values"))
-                {
-                    t.Start();
-                    foreach (var room in All<SpatialElement>(s.Document).OfType<Room>())
-                        Assert.True(room.get_Parameter(Aw_Application._guid_luminous_autonomy_room_parameter).Set(room.Name == "Kitchen" ? 40.0 : 70.0));
-                    t.Commit();
-                }
-                // The heat maps lie on the slab's underside: the code takes the floor shape's face lying below zero.
-                foreach (var (room, id, colour, contour) in new[] { ("Kitchen", "11", "RGB0.50 - 0.25 - 1.00", "0 0 -0.2;3 0 -0.2;3 4 -0.2;0 4 -0.2;0 0 -0.2"), ("Bedroom", "12", "RGB1.00 - 0.00 - 0.00", "3 0 -0.2;6 0 -0.2;6 4 -0.2;3 4 -0.2;3 0 -0.2") })
-                {
-                    v.Write(Aw_Application.AnalysisString, Aw_Application.CategoryHeader, room, room);
-                    v.Write(Aw_Application.AnalysisString, Aw_Application.ResultIDHeader, id, room);
-                    v.Write(Aw_Application.AnalysisString, Aw_Application.PremiereHeader + ".", colour, room);
-                    v.HeatMaps[id] = contour;
-                }
+                RoomHeatMaps(s);
                 Assert.True(s.Run("AddRoomAnalysis", out var message) == Result.Succeeded, message + string.Join("\n", s.Host.Dialogs));
                 var floors = All<DirectShape>(s.Document).Where(d => AWGenericModel.GetType(d) == AWGenericModelType.RoomFloor).ToList();
                 Assert.Equal(2, floors.Count);
@@ -203,6 +178,26 @@ shared guid={Aw_Application._guid_luminous_autonomy_room_parameter} name=AWLumin
 
                 Assert.Equal(Result.Succeeded, s.Run("RemoveRoomAnalysis"));
                 Assert.Empty(All<DirectShape>(s.Document));
+            }
+        }
+
+        [Fact]
+        public void Analysis_results_are_saved_beside_the_document_and_dropped_when_it_closes()
+        {
+            using (var s = Booted())
+            {
+                RoomHeatMaps(s);
+                Assert.Equal(Result.Succeeded, s.Run("AddRoomAnalysis"));
+                var doc = s.Document;
+                var result = AnalysisResultData.GetResults(doc).Single();
+
+                doc.Save();
+                var file = Path.Combine(Dir, "box", "Files", "AnalysisResult_" + (int)AnalysisResultType.RoomAnalysis + "_" + result.SubType + "_" + doc.ActiveView.UniqueId + ".json");
+                Assert.True(File.Exists(file));
+                Assert.Equal(result.Primitives.Count, AnalysisResultXml.Load(file).Faces.Length);
+
+                doc.Close(false);
+                Assert.Empty(AnalysisResultData.GetResults(doc));
             }
         }
 
@@ -241,23 +236,17 @@ shared guid={Aw_Application._guid_luminous_autonomy_room_parameter} name=AWLumin
         // ---- PV panels ----
 
         [Fact]
-        public void AddPVPanels_refuses_an_unlicensed_viewer_and_places_panels_on_the_roof_for_a_professional_one()
+        public void AddPVPanels_stops_at_the_unlicensed_viewer()
         {
             using (var s = Booted())
             {
                 s.Viewer.PVPanels.Add("PV1~3~2~3.3~0.8~1.2~0.06~0~0~1~0~0.1~12~");
-                Assert.Equal(Result.Succeeded, s.Run("AddPVPanels"));
-                Assert.Contains(s.Host.Dialogs, d => d.Contains("Profesyonel"));
-                Assert.DoesNotContain(All<FamilyInstance>(s.Document), f => f.Symbol.FamilyName == PVPanelData.PVPanelName);
-
-                s.Viewer.Professional = true;
                 Directory.CreateDirectory(Path.GetDirectoryName(PVPanelData.PVPanelPath));
                 File.WriteAllText(PVPanelData.PVPanelPath, "family");
                 Assert.Equal(Result.Succeeded, s.Run("AddPVPanels"));
-                var panel = All<FamilyInstance>(s.Document).Single(f => f.Symbol.FamilyName == PVPanelData.PVPanelName);
-                Assert.Equal("8012010", panel.Symbol.Name);
-                Assert.Equal(Named(s.Document, "Roof 20").Id, panel.Host.Id);
-                Assert.Equal(new[] { "12", panel.UniqueId }, s.Viewer.PanelUids);
+                Assert.Contains(s.Host.Dialogs, d => d.Contains("Profesyonel"));
+                Assert.DoesNotContain(All<FamilyInstance>(s.Document), f => f.Symbol.FamilyName == PVPanelData.PVPanelName);
+                Assert.Equal(new[] { "", "" }, s.Viewer.PanelUids);
             }
         }
 

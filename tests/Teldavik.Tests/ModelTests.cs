@@ -8,6 +8,7 @@ using System.Windows.Forms;
 using Autodesk.Revit.DB;
 using teldavik;
 using Xunit;
+using Application = System.Windows.Forms.Application;
 using Form = System.Windows.Forms.Form;
 
 namespace Teldavik.Tests
@@ -93,6 +94,43 @@ namespace Teldavik.Tests
         }
 
         [Fact]
+        public void After_a_host_dialog_and_an_idle_the_viewer_holds_the_model_and_its_rooms()
+        {
+            using (var s = new AddinSession())
+            {
+                var doc = s.Open().Document;
+                s.Run("SetObjectMode");
+                s.Idle();
+                Assert.False(Aw_Application.AW_transfer_class.Complete);
+
+                s.Host.ShowDialogBoxThenIdle("TaskDialog_Save_File");
+                Assert.True(Aw_Application.AW_transfer_class.Complete);
+                string spaces = StringLookup.Lookup("", 58981);
+                Assert.Equal(2, Aw_Application.AW_transfer_class.GetNodeCount(spaces, "", ""));
+                var kitchen = new FilteredElementCollector(doc).OfClass(typeof(SpatialElement)).Single(e => e.Name == "Kitchen");
+                Assert.Equal("Kitchen", s.Viewer.ReadByKey(spaces, StringLookup.Lookup("", 59447), kitchen.UniqueId));
+            }
+        }
+
+        [Fact]
+        public void RoomLuminousAutonomy_after_a_sync_gives_each_room_of_the_model_an_image_type()
+        {
+            var path = Export(Sample);
+            using (var s = new AddinSession())
+            {
+                var doc = s.Open(path).Document;
+                s.Run("SetObjectMode");
+                s.Host.ShowDialogBoxThenIdle("TaskDialog_Save_File");
+
+                Assert.Equal(Autodesk.Revit.UI.Result.Succeeded, s.Run("RoomLuminousAutonomy"));
+                var images = new FilteredElementCollector(doc).OfClass(typeof(ImageType)).Cast<ImageType>().Select(i => i.Path).OrderBy(p => p);
+                var tmp = Path.Combine(Path.GetDirectoryName(path), "house", "tmp");
+                Assert.Equal(new[] { Path.Combine(tmp, "Kitchen", "overheat.hdr"), Path.Combine(tmp, "Living room", "overheat.hdr") }, images);
+            }
+            Directory.Delete(Path.GetDirectoryName(path), true);
+        }
+
+        [Fact]
         public void A_model_without_rooms_gives_a_tree_without_spaces()
         {
             var path = Export(string.Join("\n", Sample.Split('\n').Where(l => !l.StartsWith("room") && !l.StartsWith("value"))));
@@ -109,36 +147,6 @@ namespace Teldavik.Tests
                 Assert.NotEmpty(s.Host.Dialogs);   // the host refuses an energy model without rooms
             }
             Directory.Delete(Path.GetDirectoryName(path), true);
-        }
-    
-        [Fact]
-        public void Analysis_results_are_saved_beside_the_document_and_dropped_when_it_closes()
-        {
-            var path = Export(Sample);
-            var dir = Path.GetDirectoryName(path);
-            using (var s = new AddinSession())
-            {
-                var doc = s.Open(path).Document;
-                s.Run("SetObjectMode");   // the document becomes the viewer's model: saving it writes the viewer's folder beside it
-                s.Viewer.LicensedModules.Add("Solar Map");   // the test's own call: the solar module answers
-                foreach (var kv in new Dictionary<string, string> { ["AW_SOLAR_ID"] = "7", ["AW_SOLAR_TYPE"] = "0", ["AW_SOLAR_PRECISION"] = "1",
-                             ["AW_SOLAR_POWER"] = "[0,1000]", ["AW_SOLAR_UNIT"] = "[0,0,0,255,50,0,255,0,100,255,0,0]" })
-                    s.Viewer.Environment["Solar Map/" + kv.Key] = kv.Value;
-                var view = doc.ActiveView;
-                using (new Answer<SolarMapConfForm>(f => f.DialogResult = DialogResult.OK))
-                    Assert.Equal(Autodesk.Revit.UI.Result.Succeeded, s.Run("AddSolarMap"));
-                var result = AnalysisResultData.GetResults(doc).Single();
-
-                doc.Save();
-                var file = Path.Combine(dir, "house", "Files", "AnalysisResult_1_" + result.SubType + "_" + view.UniqueId + ".json");
-                Assert.True(File.Exists(file));
-                Assert.Equal(result.Primitives.Count, AnalysisResultXml.Load(file).Faces.Length);
-
-                doc.Close(false);
-                Assert.Empty(AnalysisResultData.GetResults(doc));
-                Assert.Empty(s.Host.Dialogs);
-            }
-            Directory.Delete(dir, true);
         }
     
         [Fact]

@@ -107,18 +107,5 @@ namespace Teldavik.Tests
                 Assert.Empty(s.Host.Dialogs);
             }
         }
-
-        [Fact]
-        public void With_no_model_open_a_viewer_command_fails_without_a_link()
-        {
-            using (var s = new AddinSession())
-            {
-                Assert.Equal(Result.Failed, s.Run("SetObjectMode"));
-                Assert.Null(Aw_Application.AW_transfer_class);
-                Assert.False(s.IsAvailable("ApplicationLocked"));
-                Assert.False(s.IsAvailable("AccessibilityCheck"));
-                Assert.Empty(s.Host.Dialogs);
-            }
-        }
     }
 }

@@ -80,16 +80,16 @@ namespace Teldavik.Tests
             using (var s = Booted())
             {
                 Assert.NotNull(s.Viewer);
-                var libraries = new[] { ("ShowACV", AWString.LIB_PLAUSIBILITY), ("ShowLibraryBrowser", AWString.LIB_LIBRARY_BROWSER), ("ShowRT2012", AWString.LIB_RT2012), ("ShowRTEx", AWString.LIB_RT_EX_XML) };
+                var libraries = new[] { ("ShowLibraryBrowser", AWString.LIB_LIBRARY_BROWSER), ("ShowRTEx", AWString.LIB_RT_EX_XML) };
                 foreach (var (command, library) in libraries)
                 {
                     Assert.Equal(Result.Succeeded, s.Run(command));
                     Assert.Equal(library, s.Viewer.OpenedItem);
                 }
 
-                foreach (var command in new[] { "ShowEN12831", "ShowEnergyPlus", "ShowMaskManager", "ShowReportManager", "ShowResultManager" })
+                foreach (var command in new[] { "ShowMaskManager", "ShowReportManager", "ShowResultManager" })
                     Assert.Equal(Result.Succeeded, s.Run(command));
-                Assert.Equal(new[] { AWString.HOTSPOT_ID_EN12831, AWString.HOTSPOT_ID_ENERGYPLUS, AWString.HOTSPOT_ID_MASK_MANAGER, AWString.HOTSPOT_ID_REPORT_MANAGER, AWString.HOTSPOT_ID_RESULT_MANAGER }, s.Viewer.ShownDialogs);
+                Assert.Equal(new[] { AWString.HOTSPOT_ID_MASK_MANAGER, AWString.HOTSPOT_ID_REPORT_MANAGER, AWString.HOTSPOT_ID_RESULT_MANAGER }, s.Viewer.ShownDialogs);
 
                 bool bar = s.Viewer.BarVisible;
                 Assert.Equal(Result.Succeeded, s.Run("ToggleBar"));
@@ -103,12 +103,29 @@ namespace Teldavik.Tests
         }
 
         [Fact]
+        public void A_module_command_whose_availability_class_answers_false_is_not_run()
+        {
+            using (var s = Booted())
+            {
+                Assert.NotNull(s.Viewer);
+                // The unlicensed viewer makes no calculation module available: the host does not run their commands.
+                foreach (var command in new[] { "ShowRT2012", "ShowACV", "ShowEN12831", "ShowEnergyPlus" })
+                {
+                    Assert.Equal(Result.Cancelled, s.Run(command, out var message));
+                    Assert.Equal(CadHost.HostSession.NotAvailable, message);
+                }
+                Assert.Equal("", s.Viewer.OpenedItem);
+                Assert.Empty(s.Viewer.ShownDialogs);
+            }
+        }
+
+        [Fact]
         public void Viewer_commands_fail_while_there_is_no_viewer_link()
         {
             using (var s = new AddinSession())
             {
                 foreach (var command in new[] { "AWUndo", "AWRedo", "aw_play", "aw_pause", "SetObjectMode", "SetWallMode", "SetRoomMode", "SetThermalBridgeMode",
-                    "ShowACV", "ShowLibraryBrowser", "ShowRT2012", "ShowRTEx", "ShowEN12831", "ShowEnergyPlus", "ShowMaskManager", "ShowReportManager", "ShowResultManager",
+                    "ShowLibraryBrowser", "ShowMaskManager", "ShowReportManager", "ShowResultManager",
                     "ToggleBar", "MeteoConfiguration" })
                     Assert.Equal((command, Result.Failed), (command, s.Run(command)));
                 Assert.Null(Aw_Application.AW_transfer_class);

@@ -188,9 +188,11 @@ namespace teldavik
     public static class AwPipeJSONClass
     {
         /// <summary>
-        /// Full: the open model is translated into the viewer's node tree (aw_translator.translate_full_context) and
-        /// written, node after node as the viewer's XML, to the document's temporary file (%TEMP%/title, removed on
-        /// closing), and the document becomes the viewer's model. State: only the model state is signalled.
+        /// Full: the open model is translated into the viewer's node tree (aw_translator.translate_full_context), each
+        /// node's values are handed to the viewer through the link, keyed by the element's unique id where the node
+        /// carries one (else by the node's id), the tree is written, node after node as the viewer's XML, to the
+        /// document's temporary file (%TEMP%/title, removed on closing), and the document becomes the viewer's model.
+        /// State: only the model state is signalled.
         /// </summary>
         public static bool ResponseModel(AWLinkClass link, bool full)
         {
@@ -207,6 +209,13 @@ namespace teldavik
             tree.fill_ids(ref id);
             List<aw_node> nodes = new List<aw_node>();
             tree.flatten(nodes);
+            string unique_id = StringLookup.Lookup("", 63124);
+            foreach (aw_node node in nodes.Where(n => !string.IsNullOrEmpty(n._type)))
+            {
+                string key = node._parameters.FirstOrDefault(p => p._name == unique_id)?._value ?? node.Id.ToString();
+                foreach (aw_parameter p in node._parameters.Where(p => p._value != null))
+                    link.WriteParameterByNodeUniqueId(node._type, p._name, p._value, key);
+            }
             File.WriteAllText(Path.Combine(Path.GetTempPath(), document.Title + ""), string.Join(Environment.NewLine, nodes.Select(n => n.write_to_xml_string())));
             Aw_Application._model_path = document.PathName;
             Aw_Application._model_title = document.Title;

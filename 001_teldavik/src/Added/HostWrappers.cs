@@ -8,6 +8,7 @@ using Autodesk.Revit.ApplicationServices;
 using Autodesk.Revit.DB;
 using Autodesk.Revit.DB.Analysis;
 using Autodesk.Revit.DB.Architecture;
+using Application = Autodesk.Revit.ApplicationServices.Application;
 
 namespace teldavik
 {

@@ -9,7 +9,7 @@ using System.Windows.Media.Imaging;
 using Autodesk.Revit.DB;
 using Autodesk.Revit.UI;
 using teldavik;
-using DbApplication = Autodesk.Revit.ApplicationServices.Application;
+using DbApplication = Autodesk.Revit.DB.Application;
 using UIApplication = Autodesk.Revit.UI.UIApplication;
 
 // ReSharper disable once CheckNamespace
