@@ -28,10 +28,10 @@ namespace teldavik
 
                 Aw_Application.AW_transfer_class.SetSelectionMode(1);
 
-                Aw_Application._btn_aw_selection_list[0].IsChecked = false;
-                Aw_Application._btn_aw_selection_list[1].IsChecked = true;
-                Aw_Application._btn_aw_selection_list[2].IsChecked = false;
-                Aw_Application._btn_aw_selection_list[3].IsChecked = false;
+                Aw_Application._btn_aw_selection_list[0].Checked = false;
+                Aw_Application._btn_aw_selection_list[1].Checked = true;
+                Aw_Application._btn_aw_selection_list[2].Checked = false;
+                Aw_Application._btn_aw_selection_list[3].Checked = false;
             }
             catch (Exception ex)
             {

@@ -12,7 +12,6 @@ namespace CadHost
 {
     public class AddinManifest
     {
-        public string Name { get; private set; }
         /// <summary>Full path of the add-in's assembly (a relative path in the manifest is taken from the manifest's folder).</summary>
         public string AssemblyPath { get; private set; }
         public string FullClassName { get; private set; }
@@ -26,7 +25,6 @@ namespace CadHost
                 .Where(a => (string)a.Attribute("Type") == "Application")
                 .Select(a => new AddinManifest
                 {
-                    Name = (string)a.Element("Name"),
                     AssemblyPath = Path.Combine(dir, ((string)a.Element("Assembly")).Replace('\\', Path.DirectorySeparatorChar)),
                     FullClassName = (string)a.Element("FullClassName"),
                     AddInId = new Guid((string)a.Element("AddInId")),

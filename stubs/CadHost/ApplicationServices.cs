@@ -8,7 +8,7 @@ using Autodesk.Revit.DB.Events;
 
 namespace Autodesk.Revit.ApplicationServices
 {
-    public enum LanguageType { Unknown = -1, English_USA = 0, German = 1, Spanish = 2, French = 3, Italian = 4, Dutch = 5, Chinese_Simplified = 6, Chinese_Traditional = 7, Japanese = 8, Korean = 9, Russian = 10, Czech = 11, Polish = 12, Hungarian = 13, Brazilian_Portuguese = 14, English_GB = 15 }
+    public enum LanguageType { English_USA = 0, French = 3 }
 
 
     /// <summary>The host application: documents, shared parameter file, events.</summary>
@@ -25,8 +25,7 @@ namespace Autodesk.Revit.ApplicationServices
         public double ShortCurveTolerance => 1.0 / 256.0;
         public string VersionNumber => "2024";
         public LanguageType Language { get; internal set; } = LanguageType.English_USA;
-        public string RecordingJournalFilename { get; internal set; } = string.Empty;
-        public bool IsValidObject => true;
+        public string RecordingJournalFilename { get; } = string.Empty;
         public DocumentSet Documents { get { var s = new DocumentSet(); foreach (var d in _documents) s.Insert(d); return s; } }
 
         public DefinitionFile OpenSharedParameterFile() => DefinitionFile.Open(SharedParametersFilename);
@@ -52,7 +51,6 @@ namespace Autodesk.Revit.ApplicationServices
             doc.Loading = true; // reading a file is no change of the model: no updaters, no change event
             try { CadHost.HostSession.ModelReader?.Invoke(doc, fileName); }
             finally { doc.Loading = false; }
-            doc.IsModified = false;
             _documents.Add(doc);
             DocumentOpened?.Invoke(this, new DocumentOpenedEventArgs(doc, RevitAPIEventStatus.Succeeded));
             return doc;
@@ -80,7 +78,6 @@ namespace Autodesk.Revit.ApplicationServices
                 doc.PathName = pathName;
                 doc.Title = Path.GetFileNameWithoutExtension(pathName);
             }
-            doc.IsModified = false;
             return true;
         }
 
@@ -112,10 +109,6 @@ namespace Autodesk.Revit.ApplicationServices
         internal ControlledApplication(Application app) { App = app; }
 
         public LanguageType Language => App.Language;
-        public string VersionNumber => App.VersionNumber;
-        public string SharedParametersFilename { get => App.SharedParametersFilename; set => App.SharedParametersFilename = value; }
-        public Autodesk.Revit.Creation.Application Create => App.Create;
-        public DefinitionFile OpenSharedParameterFile() => App.OpenSharedParameterFile();
 
         public event EventHandler<DocumentChangedEventArgs> DocumentChanged { add => App.DocumentChanged += value; remove => App.DocumentChanged -= value; }
         public event EventHandler<DocumentClosingEventArgs> DocumentClosing { add => App.DocumentClosing += value; remove => App.DocumentClosing -= value; }
@@ -133,7 +126,6 @@ namespace Autodesk.Revit.DB
     public class DocumentSet : APIObject, System.Collections.IEnumerable
     {
         private readonly List<Document> _items = new List<Document>();
-        public int Size => _items.Count;
         public bool Insert(Document item) { if (_items.Contains(item)) return false; _items.Add(item); return true; }
         public System.Collections.IEnumerator GetEnumerator() => _items.GetEnumerator();
     }
@@ -147,7 +139,6 @@ namespace Autodesk.Revit.Creation
         internal Application() { }
         public CategorySet NewCategorySet() => new CategorySet();
         public InstanceBinding NewInstanceBinding(CategorySet categorySet) => new InstanceBinding(categorySet);
-        public InstanceBinding NewInstanceBinding() => new InstanceBinding(new CategorySet());
         public Options NewGeometryOptions() => new Options();
     }
 
@@ -157,7 +148,7 @@ namespace Autodesk.Revit.Creation
         internal ItemFactoryBase(Autodesk.Revit.DB.Document document) { Doc = document; }
 
         public ModelCurve NewModelCurve(Curve curve, SketchPlane sketchPlane)
-            => Doc.AddElement(new ModelCurve { GeometryCurve = curve, SketchPlane = sketchPlane, Name = "Model Lines", Category = Doc.Settings.Categories.get_Item(BuiltInCategory.OST_Lines) });
+            => Doc.AddElement(new ModelCurve { Name = "Model Lines", Category = Doc.Settings.Categories.get_Item(BuiltInCategory.OST_Lines) });
     }
 
     public class FamilyItemFactory : ItemFactoryBase
@@ -175,7 +166,7 @@ namespace Autodesk.Revit.Creation
             if (!symbol.IsActive) throw new Autodesk.Revit.Exceptions.ArgumentException("The symbol is not active.");
             var fi = Doc.AddElement(new FamilyInstance
             {
-                Name = symbol.Name, Category = symbol.Category, TypeId = symbol.Id, StructuralType = structuralType,
+                Name = symbol.Name, Category = symbol.Category, TypeId = symbol.Id,
                 LevelId = level?.Id ?? host?.LevelId ?? ElementId.InvalidElementId, HostId = host?.Id ?? ElementId.InvalidElementId
             });
             location.Owner = fi;
@@ -186,14 +177,8 @@ namespace Autodesk.Revit.Creation
             return fi;
         }
 
-        public FamilyInstance NewFamilyInstance(XYZ location, FamilySymbol symbol, Autodesk.Revit.DB.Structure.StructuralType structuralType)
-            => Place(symbol, new LocationPoint(location), null, structuralType, null);
-
         public FamilyInstance NewFamilyInstance(XYZ location, FamilySymbol symbol, Level level, Autodesk.Revit.DB.Structure.StructuralType structuralType)
             => Place(symbol, new LocationPoint(location), level, structuralType, null);
-
-        public FamilyInstance NewFamilyInstance(XYZ location, FamilySymbol symbol, Element host, Autodesk.Revit.DB.Structure.StructuralType structuralType)
-            => Place(symbol, new LocationPoint(location), null, structuralType, host);
 
         public FamilyInstance NewFamilyInstance(Curve curve, FamilySymbol symbol, Level level, Autodesk.Revit.DB.Structure.StructuralType structuralType)
             => Place(symbol, new LocationCurve(curve), level, structuralType, null);
@@ -205,21 +190,17 @@ namespace Autodesk.Revit.Creation
             var lp = new LocationPoint(location) { Rotation = Math.Atan2(referenceDirection.Y, referenceDirection.X) };
             return Place(symbol, lp, null, Autodesk.Revit.DB.Structure.StructuralType.NonStructural, host);
         }
-
-        public FamilyInstance NewFamilyInstance(Face face, XYZ location, XYZ referenceDirection, FamilySymbol symbol)
-            => NewFamilyInstance(face.Reference, location, referenceDirection, symbol);
     }
 }
 
 namespace Autodesk.Revit.Attributes
 {
-    public enum TransactionMode { Manual = 1, ReadOnly = 2 }
+    public enum TransactionMode { Manual = 1 }
 
     [AttributeUsage(AttributeTargets.Class)]
     public class TransactionAttribute : Attribute
     {
-        public TransactionAttribute(TransactionMode mode) { Mode = mode; }
-        public TransactionMode Mode { get; }
+        public TransactionAttribute(TransactionMode mode) { }
     }
 
 }
@@ -228,29 +209,23 @@ namespace Autodesk.Revit.Exceptions
 {
     public class ApplicationException : System.ApplicationException
     {
-        public ApplicationException() { }
         public ApplicationException(string message) : base(message) { }
-        public ApplicationException(string message, Exception innerException) : base(message, innerException) { }
     }
 
     public class InvalidOperationException : ApplicationException
     {
-        public InvalidOperationException() { }
         public InvalidOperationException(string message) : base(message) { }
     }
 
     public class OperationCanceledException : ApplicationException
     {
-        public OperationCanceledException() { }
         public OperationCanceledException(string message) : base(message) { }
     }
 
     public class ArgumentException : ApplicationException
     {
-        public ArgumentException() { }
         public ArgumentException(string message) : base(message) { }
-        public ArgumentException(string message, string paramName) : base(message) { ParamName = paramName; }
-        public string ParamName { get; }
+        public ArgumentException(string message, string paramName) : base(message) { }
     }
 
     public class ArgumentNullException : ArgumentException

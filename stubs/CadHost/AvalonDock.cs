@@ -13,7 +13,7 @@ namespace Xceed.Wpf.AvalonDock
 {
     public class DockingManager : Control
     {
-        public LayoutRoot Layout { get; set; } = new LayoutRoot();
+        public LayoutRoot Layout { get; } = new LayoutRoot();
     }
 }
 
@@ -22,7 +22,6 @@ namespace Xceed.Wpf.AvalonDock.Layout
     public interface ILayoutElement
     {
         ILayoutContainer Parent { get; }
-        ILayoutRoot Root { get; }
     }
 
     public interface ILayoutContainer : ILayoutElement
@@ -40,28 +39,19 @@ namespace Xceed.Wpf.AvalonDock.Layout
 
     public interface ILayoutPositionableElementWithActualSize : ILayoutPositionableElement
     {
-        double ActualWidth { get; set; }
-        double ActualHeight { get; set; }
+        double ActualWidth { get; }
+        double ActualHeight { get; }
     }
 
     public abstract class LayoutElement : ILayoutElement
     {
         public ILayoutContainer Parent { get; internal set; }
-        public ILayoutRoot Root
-        {
-            get
-            {
-                ILayoutElement e = this;
-                while (e.Parent != null) e = e.Parent;
-                return e as ILayoutRoot;
-            }
-        }
     }
 
     /// <summary>A container keeping its children's parent link up to date.</summary>
     public abstract class LayoutGroup<T> : LayoutElement, ILayoutContainer where T : class, ILayoutElement
     {
-        private object _dockWidth, _dockHeight;
+        private object _dockWidth;
 
         protected LayoutGroup()
         {
@@ -79,8 +69,8 @@ namespace Xceed.Wpf.AvalonDock.Layout
         public event EventHandler ChildrenCollectionChanged;
 
         public GridLength DockWidth { get => _dockWidth == null ? new GridLength(1, GridUnitType.Star) : (GridLength)_dockWidth; set => _dockWidth = value; }
-        public double ActualWidth { get; set; }
-        public double ActualHeight { get; set; }
+        public double ActualWidth { get; }
+        public double ActualHeight { get; }
 
         public void InsertChildAt(int index, ILayoutElement element) => Children.Insert(index, (T)element);
         public void RemoveChild(ILayoutElement element) => Children.Remove((T)element);
@@ -93,10 +83,7 @@ namespace Xceed.Wpf.AvalonDock.Layout
 
     public class LayoutPanel : LayoutGroup<ILayoutElement>
     {
-        private object _orientation;
-        public LayoutPanel() { }
         public LayoutPanel(ILayoutElement firstChild) { Children.Add(firstChild); }
-        public Orientation Orientation { get => _orientation == null ? default(Orientation) : (Orientation)_orientation; set => _orientation = value; }
     }
 
     public class LayoutDocumentPane : LayoutGroup<LayoutContent>, ILayoutDocumentPane, ILayoutPositionableElementWithActualSize
@@ -109,7 +96,6 @@ namespace Xceed.Wpf.AvalonDock.Layout
     {
         private object _orientation;
         public LayoutDocumentPaneGroup() { }
-        public LayoutDocumentPaneGroup(LayoutDocumentPane documentPane) { Children.Add(documentPane); }
         public Orientation Orientation { get => _orientation == null ? default(Orientation) : (Orientation)_orientation; set => _orientation = value; }
     }
 
@@ -131,7 +117,7 @@ namespace Xceed.Wpf.AvalonDock.Layout
         private bool _isActive;
         public string Title { get; set; }
         public object Content { get; set; }
-        public string ContentId { get; set; }
+        public string ContentId { get; }
         public object ToolTip { get; set; }
         public bool IsSelected { get; set; }
         public bool IsActive
@@ -139,7 +125,7 @@ namespace Xceed.Wpf.AvalonDock.Layout
             get => _isActive;
             set { if (_isActive == value) return; _isActive = value; IsActiveChanged?.Invoke(this, EventArgs.Empty); }
         }
-        public bool IsFloating { get; internal set; }
+        public bool IsFloating { get; }
         public double FloatingHeight { get; set; }
         public ImageSource IconSource { get => (ImageSource)_iconSource; set => _iconSource = value; }
         public event EventHandler Closed;
@@ -159,8 +145,6 @@ namespace Xceed.Wpf.AvalonDock.Layout
 
     public class LayoutAnchorable : LayoutContent
     {
-        public bool IsVisible => Parent != null;
-        public bool IsHidden => Parent == null;
     }
 
     public static class LayoutExtensions
@@ -177,11 +161,5 @@ namespace Xceed.Wpf.AvalonDock.Layout
     }
 }
 
-namespace Xceed.Wpf.AvalonDock.Layout.Serialization
-{
-    public class XmlLayoutSerializer
-    {
-        public XmlLayoutSerializer(DockingManager manager) { Manager = manager; }
-        public DockingManager Manager { get; }
-    }
-}
+// The add-in names this namespace in using directives and uses none of its types: it holds only a marker.
+namespace Xceed.Wpf.AvalonDock.Layout.Serialization { internal static class Marker { } }

@@ -9,11 +9,9 @@ namespace Autodesk.Revit.DB.Analysis
 
     public class AnalysisDisplayColorEntry
     {
-        public AnalysisDisplayColorEntry(Color color) { Color = color; }
-        public AnalysisDisplayColorEntry(Color color, double value) { Color = color; Value = value; IsBound = true; }
+        public AnalysisDisplayColorEntry(Color color, double value) { Color = color; Value = value; }
         public Color Color { get; set; }
         public double Value { get; set; }
-        public bool IsBound { get; }
     }
 
     public class AnalysisDisplayColorSettings
@@ -35,7 +33,6 @@ namespace Autodesk.Revit.DB.Analysis
     {
         public AnalysisDisplayColoredSurfaceSettings() { }
         public bool ShowGridLines { get; set; }
-        public int Transparency { get; set; }
     }
 
     public class AnalysisDisplayLegendSettings
@@ -46,24 +43,20 @@ namespace Autodesk.Revit.DB.Analysis
         public double Rounding { get; set; }
         public int NumberOfSteps { get; set; } = 10;
         public ElementId TextTypeId { get; set; } = ElementId.InvalidElementId;
-        public double Width { get; set; }
     }
 
     public class AnalysisDisplayLegend : Element
     {
-        public ElementId TextTypeId { get; set; } = ElementId.InvalidElementId;
     }
 
     public class AnalysisDisplayStyle : Element
     {
         private AnalysisDisplayColorSettings _colors;
-        private AnalysisDisplayColoredSurfaceSettings _surface;
-        private AnalysisDisplayLegendSettings _legend;
 
         public static AnalysisDisplayStyle CreateAnalysisDisplayStyle(Document document, string name, AnalysisDisplayColoredSurfaceSettings coloredSurfaceSettings, AnalysisDisplayColorSettings colorSettings, AnalysisDisplayLegendSettings legendSettings)
         {
             if (!IsNameUnique(document, name, null)) throw new Autodesk.Revit.Exceptions.ArgumentException("The name of the analysis display style is already used.");
-            return document.AddElement(new AnalysisDisplayStyle { Name = name, _colors = colorSettings, _surface = coloredSurfaceSettings, _legend = legendSettings });
+            return document.AddElement(new AnalysisDisplayStyle { Name = name, _colors = colorSettings });
         }
 
         public static bool IsNameUnique(Document document, string name, AnalysisDisplayStyle styleToExclude)
@@ -71,14 +64,12 @@ namespace Autodesk.Revit.DB.Analysis
 
         public AnalysisDisplayColorSettings GetColorSettings() => _colors == null ? null : new AnalysisDisplayColorSettings(_colors);
         public void SetColorSettings(AnalysisDisplayColorSettings colorSettings) { _colors = colorSettings; Touch(null); }
-        public void SetColoredSurfaceSettings(AnalysisDisplayColoredSurfaceSettings coloredSurfaceSettings) { _surface = coloredSurfaceSettings; Touch(null); }
-        public void SetLegendSettings(AnalysisDisplayLegendSettings legendSettings) { _legend = legendSettings; Touch(null); }
+        public void SetColoredSurfaceSettings(AnalysisDisplayColoredSurfaceSettings coloredSurfaceSettings) { Touch(null); }
+        public void SetLegendSettings(AnalysisDisplayLegendSettings legendSettings) { Touch(null); }
     }
 
     public class AnalysisResultSchema
     {
-        private List<string> _unitNames = new List<string>();
-        private List<double> _multipliers = new List<double>();
         public AnalysisResultSchema(string name, string description) { Name = name; Description = description; }
         public string Name { get; set; }
         public string Description { get; set; }
@@ -87,7 +78,6 @@ namespace Autodesk.Revit.DB.Analysis
         public void SetUnits(IList<string> names, IList<double> multipliers)
         {
             if (names.Count != multipliers.Count) throw new Autodesk.Revit.Exceptions.ArgumentException("names and multipliers differ in size.");
-            _unitNames = names.ToList(); _multipliers = multipliers.ToList();
         }
         internal AnalysisResultSchema Copy() => (AnalysisResultSchema)MemberwiseClone();
     }
@@ -121,13 +111,11 @@ namespace Autodesk.Revit.DB.Analysis
     {
         internal class Primitive
         {
-            public Reference Reference;
             public readonly Dictionary<int, (FieldDomainPoints points, FieldValues values)> Results = new Dictionary<int, (FieldDomainPoints, FieldValues)>();
         }
 
         private readonly List<AnalysisResultSchema> _schemas = new List<AnalysisResultSchema>();
         internal readonly Dictionary<int, Primitive> Primitives = new Dictionary<int, Primitive>();
-        private List<string> _measurementNames = new List<string>();
         private int _nextPrimitive;
         private AnalysisDisplayLegend _legend;
 
@@ -157,18 +145,15 @@ namespace Autodesk.Revit.DB.Analysis
         public void SetMeasurementNames(IList<string> names)
         {
             if (names.Count != NumberOfMeasurements) throw new Autodesk.Revit.Exceptions.ArgumentException("One name per measurement is needed.");
-            _measurementNames = names.ToList();
         }
 
-        public int AddSpatialFieldPrimitive() => AddSpatialFieldPrimitive(null);
         public int AddSpatialFieldPrimitive(Reference reference)
         {
             var idx = _nextPrimitive++;
-            Primitives[idx] = new Primitive { Reference = reference };
+            Primitives[idx] = new Primitive();
             return idx;
         }
         public void RemoveSpatialFieldPrimitive(int idx) { Primitives.Remove(idx); Touch(null); }
-        public void Clear() { Primitives.Clear(); Touch(null); }
 
         public void UpdateSpatialFieldPrimitive(int idx, FieldDomainPoints fieldDomainPoints, FieldValues fieldValues, int resultIndex)
         {
@@ -189,17 +174,16 @@ namespace Autodesk.Revit.DB.Analysis
 
     // ---- energy analysis ----
 
-    public enum AnalysisMode { ConceptualMasses = 0, BuildingElements = 1, ConceptualMassesAndBuildingElements = 2, RoomsOrSpaces = 3 }
-    public enum EnergyModelType { SpatialElement = 0, BuildingElement = 1 }
-    public enum EnergyAnalysisDetailModelTier { NotComputed = 0, FirstLevelBoundaries = 1, SecondLevelBoundaries = 2, Final = 3 }
-    public enum gbXMLExportComplexity { Simple = 0, Complex = 1, SimpleWithShadingSurfaces = 2, ComplexWithShadingSurfaces = 3, ComplexWithMullionsAndShadingSurfaces = 4 }
+    public enum AnalysisMode { RoomsOrSpaces = 3 }
+    public enum EnergyModelType { SpatialElement = 0 }
+    public enum EnergyAnalysisDetailModelTier { Final = 3 }
+    public enum gbXMLExportComplexity { Simple = 0, Complex = 1 }
     public enum gbXMLExportBuildingEnvelope { UseFunctionParameter = 0, IdentifyInteriorElements = 1 }
-    public enum gbXMLSurfaceType { Shade = 0, Air, ExteriorWall, InteriorWall, InteriorFloor, Ceiling, UndergroundCeiling, UndergroundWall, UndergroundSlab, RaisedFloor, SlabOnGrade, Roof, FreestandingColumn, EmbeddedColumn, NoOfSurfaceTypes }
+    public enum gbXMLSurfaceType { Shade = 0, Air, ExteriorWall, InteriorWall, InteriorFloor, Ceiling, UndergroundCeiling, UndergroundWall, UndergroundSlab, RaisedFloor, SlabOnGrade, Roof }
     public static class EnergyAnalysisSurfaceType
     {
         public const gbXMLSurfaceType InteriorWall = gbXMLSurfaceType.InteriorWall;
     }
-    public enum gbXMLOpeningType { FixedWindow = 0, OperableWindow, FixedSkylight, OperableSkylight, SlidingDoor, NonSlidingDoor, Air }
     public enum gbXMLBuildingType
     {
         AutomotiveFacility, ConventionCenter, Courthouse, DiningBarLoungeOrLeisure, DiningCafeteriaFastFood, DiningFamily, Dormitory, ExerciseCenter, FireStation, Gymnasium, HospitalOrHealthcare, Hotel, Library, Manufacturing, Motel, MotionPictureTheatre, MultiFamily, Museum, Office, ParkingGarage, Penitentiary, PerformingArtsTheater, PoliceStation, PostOffice, ReligiousBuilding, Retail, SchoolOrUniversity, SportsArena, TownHall, Transportation, Warehouse, Workshop, NoOfBuildingTypes, SingleFamily
@@ -213,7 +197,7 @@ namespace Autodesk.Revit.DB.Analysis
         public gbXMLExportComplexity ExportComplexity { get; set; } = gbXMLExportComplexity.Simple;
         public gbXMLExportBuildingEnvelope gbXMLBuildingEnvelope { get; set; } = gbXMLExportBuildingEnvelope.UseFunctionParameter;
         public gbXMLExportBuildingEnvelope BuildingEnvelopeSelectType { get => gbXMLBuildingEnvelope; set => gbXMLBuildingEnvelope = value; }
-        public gbXMLBuildingType BuildingType { get; set; } = gbXMLBuildingType.Office;
+        public gbXMLBuildingType BuildingType { get; } = gbXMLBuildingType.Office;
         public ElementId ViewId { get; set; } = ElementId.InvalidElementId;
         /// <summary>The category (rooms or spaces) whose boundaries the energy model follows: the export category.</summary>
         public ElementId GetSpatialElementBoundaryLevelCategory() => ExportCategory;
@@ -246,7 +230,6 @@ namespace Autodesk.Revit.DB.Analysis
 
     public class EnergyAnalysisSpace : Element
     {
-        internal ElementId SpatialElementId = ElementId.InvalidElementId;
         public string CADObjectUniqueId { get; internal set; } = string.Empty;
         public string SpaceName { get; internal set; } = string.Empty;
         public double Area { get; internal set; }
@@ -259,15 +242,12 @@ namespace Autodesk.Revit.DB.Analysis
         internal ElementId AdjacentSpaceId = ElementId.InvalidElementId;
         internal Polyloop Loop;
         public string CADObjectUniqueId { get; internal set; } = string.Empty;
-        public string CADLinkUniqueId { get; internal set; } = string.Empty;
+        public string CADLinkUniqueId { get; } = string.Empty;
         public string OriginatingElementDescription { get; internal set; } = string.Empty;
         public gbXMLSurfaceType SurfaceType { get; internal set; }
         public XYZ Normal { get; internal set; } = XYZ.BasisZ;
-        public XYZ Corner { get; internal set; } = XYZ.Zero;
         public double Width { get; internal set; }
         public double Height { get; internal set; }
-        public double Tilt { get; internal set; }
-        public double Azimuth { get; internal set; }
         public EnergyAnalysisSpace GetAnalyticalSpace() => Document.GetElement(SpaceId) as EnergyAnalysisSpace;
         public EnergyAnalysisSpace GetAdjacentAnalyticalSpace() => Document.GetElement(AdjacentSpaceId) as EnergyAnalysisSpace;
         public IList<Polyloop> GetPolyloops() => Loop == null ? new List<Polyloop>() : new List<Polyloop> { Loop };
@@ -275,10 +255,7 @@ namespace Autodesk.Revit.DB.Analysis
 
     public class EnergyAnalysisOpening : Element
     {
-        internal ElementId SurfaceId = ElementId.InvalidElementId;
         public string CADObjectUniqueId { get; internal set; } = string.Empty;
-        public string CADLinkUniqueId { get; internal set; } = string.Empty;
-        public gbXMLOpeningType OpeningType { get; internal set; }
     }
 
     /// <summary>
@@ -306,7 +283,7 @@ namespace Autodesk.Revit.DB.Analysis
                 if (solid == null) continue;
                 var space = document.AddElement(new EnergyAnalysisSpace
                 {
-                    Name = se.Name, SpaceName = se.Name, CADObjectUniqueId = se.UniqueId, SpatialElementId = se.Id,
+                    Name = se.Name, SpaceName = se.Name, CADObjectUniqueId = se.UniqueId,
                     Area = se.Area, AnalyticalVolume = solid.Volume, OwnerViewId = ElementId.InvalidElementId
                 });
                 // The space's own parameters the host schedules (ids as the host numbers them): its room's number and
@@ -376,14 +353,11 @@ namespace Autodesk.Revit.DB.Analysis
                         OriginatingElementDescription = host.Category?.Name ?? string.Empty,
                         SurfaceType = type,
                         Normal = a.face.FaceNormal.Negate(),
-                        Corner = bb.Min,
                         Loop = new Polyloop(a.poly),
                         SpaceId = a.space.Id,
                         AdjacentSpaceId = match >= 0 ? pieces[match].space.Id : ElementId.InvalidElementId,
                         Width = Math.Sqrt((bb.Max.X - bb.Min.X) * (bb.Max.X - bb.Min.X) + (bb.Max.Y - bb.Min.Y) * (bb.Max.Y - bb.Min.Y)),
-                        Height = bb.Max.Z - bb.Min.Z,
-                        Tilt = Math.Acos(Math.Max(-1, Math.Min(1, -a.face.FaceNormal.Z))),
-                        Azimuth = Math.Atan2(-a.face.FaceNormal.X, -a.face.FaceNormal.Y)
+                        Height = bb.Max.Z - bb.Min.Z
                     });
                     // The surface's own scheduled sizes: area, volume (none for a surface) and perimeter.
                     surface.BuiltIn((BuiltInParameter)(-1114246), StorageType.Double).Set(new PlanarFace(a.poly).Area);
@@ -397,8 +371,7 @@ namespace Autodesk.Revit.DB.Analysis
                         inserts.Remove(insert);
                         document.AddElement(new EnergyAnalysisOpening
                         {
-                            Name = insert.Name, CADObjectUniqueId = insert.UniqueId, SurfaceId = surface.Id,
-                            OpeningType = cat == BuiltInCategory.OST_Doors ? gbXMLOpeningType.NonSlidingDoor : gbXMLOpeningType.FixedWindow
+                            Name = insert.Name, CADObjectUniqueId = insert.UniqueId
                         });
                     }
                 }

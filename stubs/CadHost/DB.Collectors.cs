@@ -10,7 +10,6 @@ namespace Autodesk.Revit.DB
     {
         public bool Inverted { get; protected set; }
         public bool PassesFilter(Element element) => Passes(element) != Inverted;
-        public bool PassesFilter(Document document, ElementId elementId) => PassesFilter(document.GetElement(elementId));
         internal abstract bool Passes(Element element);
     }
 
@@ -30,8 +29,6 @@ namespace Autodesk.Revit.DB
     {
         private readonly ElementId _categoryId;
         public ElementCategoryFilter(BuiltInCategory category) : this(new ElementId(category), false) { }
-        public ElementCategoryFilter(BuiltInCategory category, bool inverted) : this(new ElementId(category), inverted) { }
-        public ElementCategoryFilter(ElementId categoryId) : this(categoryId, false) { }
         public ElementCategoryFilter(ElementId categoryId, bool inverted) { _categoryId = categoryId; Inverted = inverted; }
         internal override bool Passes(Element element) => element?.Category != null && element.Category.Id == _categoryId;
     }
@@ -46,7 +43,6 @@ namespace Autodesk.Revit.DB
 
     public class ElementIsElementTypeFilter : ElementQuickFilter
     {
-        public ElementIsElementTypeFilter() : this(false) { }
         public ElementIsElementTypeFilter(bool inverted) { Inverted = inverted; }
         internal override bool Passes(Element element) => element is ElementType;
     }
@@ -62,16 +58,7 @@ namespace Autodesk.Revit.DB
     {
         private readonly List<ElementFilter> _filters;
         public LogicalOrFilter(IList<ElementFilter> filters) { _filters = filters.ToList(); }
-        public LogicalOrFilter(ElementFilter filter1, ElementFilter filter2) { _filters = new List<ElementFilter> { filter1, filter2 }; }
         internal override bool Passes(Element element) => _filters.Any(f => f.PassesFilter(element));
-    }
-
-    /// <summary>A filter given by a predicate (used by the stand-in's own collectors).</summary>
-    internal class PredicateFilter : ElementFilter
-    {
-        private readonly Func<Element, bool> _predicate;
-        public PredicateFilter(Func<Element, bool> predicate) { _predicate = predicate; }
-        internal override bool Passes(Element element) => element != null && _predicate(element);
     }
 
     public class FilteredElementCollector : IEnumerable<Element>, IDisposable
@@ -91,12 +78,6 @@ namespace Autodesk.Revit.DB
             if (!(document.GetElement(viewId) is View))
                 throw new Autodesk.Revit.Exceptions.ArgumentException("viewId is not a view of this document.");
             _viewId = viewId;
-        }
-
-        public FilteredElementCollector(Document document, ICollection<ElementId> elementIds) : this(document)
-        {
-            var ids = new HashSet<long>(elementIds.Select(i => i.Value));
-            _filters.Add(new PredicateFilter(e => ids.Contains(e.Id.Value)));
         }
 
         public FilteredElementCollector OfClass(Type type) { _filters.Add(new ElementClassFilter(type)); return this; }

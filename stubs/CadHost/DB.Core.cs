@@ -32,14 +32,11 @@ namespace Autodesk.Revit.DB
 
         public static bool operator ==(ElementId a, ElementId b) => a is null ? b is null : a.Equals(b);
         public static bool operator !=(ElementId a, ElementId b) => !(a == b);
-        public static bool operator <(ElementId a, ElementId b) => a.CompareTo(b) < 0;
-        public static bool operator >(ElementId a, ElementId b) => a.CompareTo(b) > 0;
     }
 
     public class WorksetId
     {
-        public WorksetId(int id) { IntegerValue = id; }
-        public int IntegerValue { get; }
+        public WorksetId(int id) { }
     }
 
     public enum ElementOnPhaseStatus { None, Past, Existing, Demolished, New, Temporary, Future }
@@ -68,8 +65,8 @@ namespace Autodesk.Revit.DB
         public Category Category { get; internal set; }
         public ElementId LevelId { get; internal set; } = ElementId.InvalidElementId;
         public ElementId OwnerViewId { get; internal set; } = ElementId.InvalidElementId;
-        public DesignOption DesignOption { get; internal set; }
-        public WorksetId WorksetId { get; internal set; } = new WorksetId(0);
+        public DesignOption DesignOption { get; }
+        public WorksetId WorksetId { get; } = new WorksetId(0);
         public Location Location { get; internal set; }
         public bool IsValidObject => !Deleted;
         internal ElementId TypeId = ElementId.InvalidElementId;
@@ -122,13 +119,6 @@ namespace Autodesk.Revit.DB
 
         public Parameter LookupParameter(Guid guid) => get_Parameter(guid);
 
-        public Parameter get_Parameter(Definition definition)
-        {
-            Document?.MaterializeBoundParameters(this);
-            return OwnParameters.FirstOrDefault(x => x.Definition == definition
-                || (definition is ExternalDefinition e && x.IsShared && x.GUID == e.GUID));
-        }
-
         public BoundingBoxXYZ get_BoundingBox(View view)
         {
             if (Box != null) return Box.Copy();
@@ -161,7 +151,6 @@ namespace Autodesk.Revit.DB
 
         public static ChangeType GetChangeTypeAny() => new ChangeType(0);
         public static ChangeType GetChangeTypeParameter(ElementId parameterId) => new ChangeType(3, parameterId);
-        public static ChangeType GetChangeTypeParameter(Parameter parameter) => new ChangeType(3, parameter.Id);
 
         public virtual void Dispose() { }
 
@@ -216,7 +205,6 @@ namespace Autodesk.Revit.DB
         public override bool IsReadOnly => ReadOnlyFlag;
         public bool IsShared => Definition is ExternalDefinition;
         public Guid GUID => Definition is ExternalDefinition e ? e.GUID : throw new Autodesk.Revit.Exceptions.InvalidOperationException("The parameter is not a shared parameter.");
-        public bool UserModifiable => !(Definition is ExternalDefinition e) || e.UserModifiable;
 
         public double AsDouble() => StorageType == StorageType.Double ? _double : 0.0;
         public int AsInteger() => StorageType == StorageType.Integer ? _int : 0;
@@ -281,19 +269,13 @@ namespace Autodesk.Revit.DB
     public class ParameterSet : APIObject, IEnumerable
     {
         private readonly List<Parameter> _items = new List<Parameter>();
-        public int Size => _items.Count;
         public bool Insert(Parameter item) { if (_items.Contains(item)) return false; _items.Add(item); return true; }
-        public bool Contains(Parameter item) => _items.Contains(item);
         public IEnumerator GetEnumerator() => _items.GetEnumerator();
     }
 
     public class ElementSet : APIObject, IEnumerable
     {
         private readonly List<Element> _items = new List<Element>();
-        public int Size => _items.Count;
-        public bool Insert(Element element) { if (_items.Contains(element)) return false; _items.Add(element); return true; }
-        public bool Contains(Element element) => _items.Contains(element);
-        public void Clear() => _items.Clear();
         public IEnumerator GetEnumerator() => _items.GetEnumerator();
     }
 
@@ -368,7 +350,6 @@ namespace Autodesk.Revit.DB
             DataType = dataType ?? new ForgeTypeId();
         }
         public BuiltInParameter BuiltInParameter { get; }
-        public bool Visible => true;
     }
 
     public class ExternalDefinition : Definition
@@ -380,13 +361,11 @@ namespace Autodesk.Revit.DB
             Visible = options.Visible;
             UserModifiable = options.UserModifiable;
             Description = options.Description ?? string.Empty;
-            OwnerGroup = group;
         }
         public Guid GUID { get; }
         public bool Visible { get; }
         public bool UserModifiable { get; }
         public string Description { get; }
-        public DefinitionGroup OwnerGroup { get; }
     }
 
     public class SharedParameterElement : Element
@@ -402,7 +381,7 @@ namespace Autodesk.Revit.DB
 
     public class DesignOption : Element
     {
-        public bool IsPrimary { get; internal set; } = true;
+        public bool IsPrimary { get; } = true;
     }
 
     public class Phase : Element { }

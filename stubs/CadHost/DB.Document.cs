@@ -73,9 +73,8 @@ namespace Autodesk.Revit.DB
         public string PathName { get; internal set; }
         public string Title { get; internal set; }
         public string DisplayName => Title;
-        public bool IsFamilyDocument { get; internal set; }
-        public bool IsReadOnly { get; internal set; }
-        public bool IsModified { get; internal set; }
+        public bool IsFamilyDocument { get; }
+        public bool IsReadOnly { get; }
         public bool IsValidObject => !_closed;
         public View ActiveView { get; internal set; }
 
@@ -157,8 +156,6 @@ namespace Autodesk.Revit.DB
 
         public void Save() { if (string.IsNullOrEmpty(PathName)) throw new Autodesk.Revit.Exceptions.InvalidOperationException("The document has never been saved."); Application.SaveDocument(this, null); }
 
-        public bool Close() => Close(false);
-
         public bool Close(bool saveModified)
         {
             if (_closed) return false;
@@ -190,7 +187,6 @@ namespace Autodesk.Revit.DB
         internal void RecordModified(Element element, ElementId parameterId)
         {
             if (element.Document != this || element.Id == ElementId.InvalidElementId) return;
-            IsModified = true;
             if (!Modified.TryGetValue(element.Id.Value, out var set)) Modified[element.Id.Value] = set = new HashSet<long>();
             if (parameterId != null) set.Add(parameterId.Value);
         }
@@ -232,12 +228,11 @@ namespace Autodesk.Revit.DB
             var deleted = DeletedIds.Where(v => !Added.Contains(v)).Select(v => new ElementId(v)).ToList();
             OpenTransaction = null;
             UndoLog.Clear(); Added.Clear(); Modified.Clear(); DeletedIds.Clear();
-            if (added.Count + modified.Count + deleted.Count > 0) IsModified = true;
             Application.RaiseDocumentChanged(new DocumentChangedEventArgs(this, added, modified, UndoOperation.TransactionCommitted));
         }
     }
 
-    public enum TransactionStatus { Uninitialized, Started, RolledBack, Committed, Pending, Error, Proceed }
+    public enum TransactionStatus { Uninitialized, Started, RolledBack, Committed, Pending, Error }
 
     public class Transaction : IDisposable
     {
@@ -254,7 +249,6 @@ namespace Autodesk.Revit.DB
             _name = name;
         }
 
-        public string GetName() => _name;
         public TransactionStatus GetStatus() => _status;
         public bool HasStarted() => _status == TransactionStatus.Started;
         public bool HasEnded() => _status == TransactionStatus.Committed || _status == TransactionStatus.RolledBack;
@@ -333,7 +327,6 @@ namespace Autodesk.Revit.DB
             for (int i = _document.UndoLog.Count - 1; i >= _mark; i--) { _document.UndoLog[i](); _document.UndoLog.RemoveAt(i); }
             return _status = TransactionStatus.RolledBack;
         }
-        public TransactionStatus GetStatus() => _status;
         public void Dispose() { if (_status == TransactionStatus.Started) RollBack(); }
     }
 

@@ -34,7 +34,7 @@ namespace Autodesk.Revit.DB
         internal override void CopyStateTo(Element copy) { ((HostObjAttributes)copy).Structure = Structure; }
     }
 
-    public enum WallKind { Unknown = -1, Basic = 0, Curtain = 1, Stacked = 2 }
+    public enum WallKind { Basic = 0, Curtain = 1 }
 
     public class WallType : HostObjAttributes
     {
@@ -50,7 +50,6 @@ namespace Autodesk.Revit.DB
     public class Wall : HostObject
     {
         public WallType WallType => Document?.GetElement(TypeId) as WallType;
-        public double Width => WallType?.Width ?? 0.0;
         public CurtainGrid CurtainGrid { get; internal set; }
         public XYZ Orientation { get; internal set; } = XYZ.BasisY;
     }
@@ -65,22 +64,20 @@ namespace Autodesk.Revit.DB
     public class RoofBase : HostObject
     {
         public RoofType RoofType => Document?.GetElement(TypeId) as RoofType;
-        public CurtainGridSet CurtainGrids { get; internal set; } = new CurtainGridSet();
+        public CurtainGridSet CurtainGrids { get; } = new CurtainGridSet();
     }
 
     public class FootPrintRoof : RoofBase { }
 
-    public enum MaterialFunctionAssignment { None, Structure, Substrate, Insulation, Finish1, Finish2, Membrane, StructuralDeck }
+    public enum MaterialFunctionAssignment { None, Structure }
 
     public class CompoundStructureLayer
     {
-        public CompoundStructureLayer() { }
         public CompoundStructureLayer(double width, MaterialFunctionAssignment function, ElementId materialId)
         {
-            Width = width; Function = function; MaterialId = materialId;
+            Width = width; MaterialId = materialId;
         }
         public double Width { get; set; }
-        public MaterialFunctionAssignment Function { get; set; }
         public ElementId MaterialId { get; set; } = ElementId.InvalidElementId;
     }
 
@@ -159,7 +156,6 @@ namespace Autodesk.Revit.DB
         public Autodesk.Revit.DB.Architecture.Room FromRoom => Document?.GetElement(FromRoomId) as Autodesk.Revit.DB.Architecture.Room;
         public Autodesk.Revit.DB.Architecture.Room ToRoom => Document?.GetElement(ToRoomId) as Autodesk.Revit.DB.Architecture.Room;
         public XYZ FacingOrientation { get; internal set; } = XYZ.BasisY;
-        public Autodesk.Revit.DB.Structure.StructuralType StructuralType { get; internal set; }
 
     }
 
@@ -182,10 +178,8 @@ namespace Autodesk.Revit.DB
 
         public Color Color { get => _color; set { _color = value; Touch(null); } }
         public int Transparency { get; set; }
-        public string MaterialCategory { get; set; } = string.Empty;
-        public string MaterialClass { get; set; } = string.Empty;
+        public string MaterialClass { get; } = string.Empty;
         public ElementId ThermalAssetId { get => _thermalAssetId; set { _thermalAssetId = value ?? ElementId.InvalidElementId; Touch(null); } }
-        public ElementId SurfaceForegroundPatternId { get; set; } = ElementId.InvalidElementId;
 
         public static ElementId Create(Document document, string name)
         {
@@ -195,14 +189,6 @@ namespace Autodesk.Revit.DB
 
         public static bool IsNameUnique(Document document, string name)
             => !document.AllElements.OfType<Material>().Any(m => string.Equals(m.Name, name, StringComparison.OrdinalIgnoreCase));
-
-        public Material Duplicate(string name)
-        {
-            var id = Create(Document, name);
-            var m = (Material)Document.GetElement(id);
-            m._color = _color; m.Transparency = Transparency; m._thermalAssetId = _thermalAssetId; m.MaterialCategory = MaterialCategory; m.MaterialClass = MaterialClass;
-            return m;
-        }
     }
 
     public enum ThermalMaterialType { Undefined = 0, Solid = 1, Liquid = 2, Gas = 3 }
@@ -211,9 +197,8 @@ namespace Autodesk.Revit.DB
 
     public class ThermalAsset
     {
-        public ThermalAsset(string name, ThermalMaterialType type) { Name = name; ThermalMaterialType = type; }
+        public ThermalAsset(string name, ThermalMaterialType type) { Name = name; }
         public string Name { get; set; }
-        public ThermalMaterialType ThermalMaterialType { get; }
         public StructuralBehavior Behavior { get; set; }
         public double ThermalConductivity { get; set; }
         public double SpecificHeat { get; set; }
@@ -233,9 +218,6 @@ namespace Autodesk.Revit.DB
             e.Write(thermalAsset, false);
             return e;
         }
-
-        public static bool IsNameUnique(Document document, string name)
-            => !document.AllElements.OfType<PropertySetElement>().Any(p => p.Name == name);
 
         public ThermalAsset GetThermalAsset()
         {
@@ -276,7 +258,6 @@ namespace Autodesk.Revit.DB
         public double Latitude { get => _latitude; set { _latitude = value; Touch(null); } }
         /// <summary>Radians.</summary>
         public double Longitude { get => _longitude; set { _longitude = value; Touch(null); } }
-        public double Elevation { get; set; }
         public string PlaceName { get; set; } = string.Empty;
     }
 
@@ -315,7 +296,7 @@ namespace Autodesk.Revit.DB
 
     // ---- spatial elements ----
 
-    public enum SpatialElementBoundaryLocation { Finish = 0, Center = 1, CoreBoundary = 2, CoreCenter = 3 }
+    public enum SpatialElementBoundaryLocation { Finish = 0, Center = 1 }
 
     public class SpatialElementBoundaryOptions
     {
@@ -378,9 +359,7 @@ namespace Autodesk.Revit.DB
 
     public class SpatialElementGeometryCalculator
     {
-        private readonly Document _document;
-        public SpatialElementGeometryCalculator(Document document) : this(document, new SpatialElementBoundaryOptions()) { }
-        public SpatialElementGeometryCalculator(Document document, SpatialElementBoundaryOptions options) { _document = document; }
+        public SpatialElementGeometryCalculator(Document document, SpatialElementBoundaryOptions options) { }
         public SpatialElementGeometryResults CalculateSpatialElementGeometry(SpatialElement spatialElement)
         {
             var solid = spatialElement.SolidOf() ?? throw new Autodesk.Revit.Exceptions.ArgumentException("The spatial element is not bounded.");
@@ -415,28 +394,24 @@ namespace Autodesk.Revit.DB
 
     public class CurveElement : Element
     {
-        public Curve GeometryCurve { get; internal set; }
-        public SketchPlane SketchPlane { get; internal set; }
     }
 
     public class ModelCurve : CurveElement { }
 
     public class SketchPlane : Element
     {
-        internal Plane PlaneData;
-        public static SketchPlane Create(Document document, Plane plane) => document.AddElement(new SketchPlane { PlaneData = plane, Name = string.Empty });
+        public static SketchPlane Create(Document document, Plane plane) => document.AddElement(new SketchPlane { Name = string.Empty });
     }
 
     public class GraphicsStyle : Element
     {
-        public Category GraphicsStyleCategory { get; internal set; }
+        public Category GraphicsStyleCategory { get; }
     }
 
 
     public class FillPattern : APIObject
     {
-        public bool IsSolidFill { get; internal set; }
-        public string Name { get; internal set; }
+        public bool IsSolidFill { get; }
     }
 
     public class FillPatternElement : Element
@@ -445,24 +420,21 @@ namespace Autodesk.Revit.DB
         public FillPattern GetFillPattern() => Pattern;
     }
 
-    public enum ImageTypeSource { Import = 0, Link = 1 }
+    public enum ImageTypeSource { Import = 0 }
 
     public class ImageTypeOptions
     {
-        public ImageTypeOptions(string path, bool useRelativePath, ImageTypeSource sourceType) { Path = path; UseRelativePath = useRelativePath; SourceType = sourceType; }
+        public ImageTypeOptions(string path, bool useRelativePath, ImageTypeSource sourceType) { Path = path; }
         public string Path { get; set; }
-        public bool UseRelativePath { get; set; }
-        public ImageTypeSource SourceType { get; set; }
     }
 
     public class ImageType : ElementType
     {
         public string Path { get; internal set; }
-        public ImageTypeSource Source { get; internal set; }
         public static ImageType Create(Document document, ImageTypeOptions options)
         {
             if (!System.IO.File.Exists(options.Path)) throw new Autodesk.Revit.Exceptions.ArgumentException("The image file does not exist.");
-            return document.AddElement(new ImageType { Path = options.Path, Source = options.SourceType, Name = System.IO.Path.GetFileName(options.Path) });
+            return document.AddElement(new ImageType { Path = options.Path, Name = System.IO.Path.GetFileName(options.Path) });
         }
     }
 
@@ -486,7 +458,6 @@ namespace Autodesk.Revit.DB
 
     public class AddInId
     {
-        public AddInId(Guid val) { GUID = val; }
-        public Guid GUID { get; }
+        public AddInId(Guid val) { }
     }
 }

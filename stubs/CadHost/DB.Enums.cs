@@ -70,7 +70,5 @@ namespace Autodesk.Revit.DB
         PROJECT_BUILDING_NAME,
         ROOM_AREA,
         ROOM_VOLUME,
-        ELEM_FAMILY_PARAM,
-        ELEM_TYPE_PARAM,
     }
 }

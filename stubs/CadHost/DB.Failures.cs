@@ -5,9 +5,9 @@ using System.Linq;
 
 namespace Autodesk.Revit.DB
 {
-    public enum FailureSeverity { None = 0, Warning = 1, Error = 2, DocumentCorruption = 3 }
+    public enum FailureSeverity { Warning = 1 }
 
-    public enum FailureProcessingResult { Continue = 0, ProceedWithRollBack = 1, ProceedWithCommit = 2, WaitForUserInput = 3 }
+    public enum FailureProcessingResult { Continue = 0, ProceedWithRollBack = 1 }
 
     public class FailureDefinitionId
     {
@@ -20,10 +20,8 @@ namespace Autodesk.Revit.DB
     public class FailureDefinition
     {
         internal static readonly Dictionary<Guid, FailureDefinition> Registry = new Dictionary<Guid, FailureDefinition>();
-        private FailureDefinition(FailureDefinitionId id, FailureSeverity severity, string messageString) { Id = id; Severity = severity; Description = messageString; }
-        public FailureDefinitionId Id { get; }
+        private FailureDefinition(FailureDefinitionId id, FailureSeverity severity, string messageString) { Severity = severity; }
         public FailureSeverity Severity { get; }
-        public string Description { get; }
 
         public static FailureDefinition CreateFailureDefinition(FailureDefinitionId id, FailureSeverity severity, string messageString)
         {
@@ -46,8 +44,7 @@ namespace Autodesk.Revit.DB
 
     public class FailureMessageKey
     {
-        internal FailureMessageKey(int value) { Value = value; }
-        internal int Value { get; }
+        internal FailureMessageKey(int value) { }
     }
 
     public class FailureMessageAccessor
@@ -62,11 +59,8 @@ namespace Autodesk.Revit.DB
     {
         private readonly Document _document;
         internal FailuresAccessor(Document document) { _document = document; }
-        public Document GetDocument() => _document;
         public IList<FailureMessageAccessor> GetFailureMessages() => _document.PostedFailures.Select(m => new FailureMessageAccessor(m)).ToList();
-        public IList<FailureMessageAccessor> GetFailureMessages(FailureSeverity severity) => GetFailureMessages().Where(m => m.GetSeverity() == severity).ToList();
         public void DeleteWarning(FailureMessageAccessor failure) => _document.PostedFailures.Remove(failure.Message);
-        public FailureSeverity GetSeverity() => _document.PostedFailures.Count == 0 ? FailureSeverity.None : _document.PostedFailures.Max(m => m.GetSeverity());
     }
 
     public interface IFailuresPreprocessor
@@ -85,13 +79,12 @@ namespace Autodesk.Revit.DB
 
     public enum ChangePriority
     {
-        Annotations = 0, Views, GridsLevelsReferencePlanes, FloorsRoofsStructuralWalls, Structure, InteriorWalls, FreeStandingComponents, DoorsOpeningsWindows, MEPAccessoriesFittingsSegmentsWires, MEPCalculations, MEPFixtures, MEPSystems, RoomsSpacesZones, Massing, Topography
+        Annotations = 0, Views, GridsLevelsReferencePlanes, FloorsRoofsStructuralWalls, Structure, InteriorWalls, FreeStandingComponents
     }
 
     public class UpdaterId
     {
-        public UpdaterId(AddInId addInId, Guid updaterGuid) { AddInId = addInId; Guid = updaterGuid; }
-        public AddInId AddInId { get; }
+        public UpdaterId(AddInId addInId, Guid updaterGuid) { Guid = updaterGuid; }
         public Guid Guid { get; }
         public override bool Equals(object obj) => obj is UpdaterId o && o.Guid == Guid;
         public override int GetHashCode() => Guid.GetHashCode();
@@ -109,13 +102,12 @@ namespace Autodesk.Revit.DB
     public class UpdaterData
     {
         private readonly Document _document;
-        private readonly List<ElementId> _added, _modified;
+        private readonly List<ElementId> _modified;
         internal UpdaterData(Document document, List<ElementId> added, List<ElementId> modified)
         {
-            _document = document; _added = added; _modified = modified;
+            _document = document; _modified = modified;
         }
         public Document GetDocument() => _document;
-        public ICollection<ElementId> GetAddedElementIds() => _added.ToList();
         public ICollection<ElementId> GetModifiedElementIds() => _modified.ToList();
     }
 
@@ -143,10 +135,7 @@ namespace Autodesk.Revit.DB
             Entries[id.Guid] = new Entry { Updater = updater };
         }
 
-        public static void RegisterUpdater(IUpdater updater, Document document, bool isOptional) => RegisterUpdater(updater, isOptional);
-
         public static void AddTrigger(UpdaterId id, ElementFilter filter, ChangeType change) => Get(id).Triggers.Add((filter, change));
-        public static void AddTrigger(UpdaterId id, Document document, ElementFilter filter, ChangeType change) => AddTrigger(id, filter, change);
         public static void EnableUpdater(UpdaterId id) => Get(id).Enabled = true;
         public static void DisableUpdater(UpdaterId id) => Get(id).Enabled = false;
 

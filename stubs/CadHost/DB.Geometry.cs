@@ -8,7 +8,6 @@ namespace Autodesk.Revit.DB
 {
     public class XYZ
     {
-        public XYZ() { }
         public XYZ(double x, double y, double z) { X = x; Y = y; Z = z; }
         public double X { get; }
         public double Y { get; }
@@ -36,17 +35,10 @@ namespace Autodesk.Revit.DB
             var d = Normalize().DotProduct(source.Normalize());
             return Math.Acos(Math.Max(-1.0, Math.Min(1.0, d)));
         }
-        public double AngleOnPlaneTo(XYZ right, XYZ normal)
-        {
-            var a = Math.Atan2(normal.DotProduct(CrossProduct(right)), DotProduct(right));
-            return a < 0 ? a + 2 * Math.PI : a;
-        }
 
         public static XYZ operator +(XYZ a, XYZ b) => a.Add(b);
         public static XYZ operator -(XYZ a, XYZ b) => a.Subtract(b);
-        public static XYZ operator -(XYZ a) => a.Negate();
         public static XYZ operator *(XYZ a, double b) => a.Multiply(b);
-        public static XYZ operator *(double a, XYZ b) => b.Multiply(a);
         public static XYZ operator /(XYZ a, double b) => a.Divide(b);
 
         public override string ToString() => string.Format(System.Globalization.CultureInfo.InvariantCulture, "({0:0.000000000}, {1:0.000000000}, {2:0.000000000})", X, Y, Z);
@@ -54,19 +46,12 @@ namespace Autodesk.Revit.DB
 
     public class UV
     {
-        public UV() { }
         public UV(double u, double v) { U = u; V = v; }
         public double U { get; }
         public double V { get; }
         public static UV Zero { get; } = new UV(0, 0);
-        public UV Add(UV source) => new UV(U + source.U, V + source.V);
         public UV Subtract(UV source) => new UV(U - source.U, V - source.V);
-        public UV Multiply(double value) => new UV(U * value, V * value);
-        public double GetLength() => Math.Sqrt(U * U + V * V);
-        public double DistanceTo(UV source) => Subtract(source).GetLength();
-        public static UV operator +(UV a, UV b) => a.Add(b);
         public static UV operator -(UV a, UV b) => a.Subtract(b);
-        public static UV operator *(UV a, double b) => a.Multiply(b);
         public override string ToString() => string.Format(System.Globalization.CultureInfo.InvariantCulture, "({0:0.000000000}, {1:0.000000000})", U, V);
     }
 
@@ -108,9 +93,6 @@ namespace Autodesk.Revit.DB
             BasisY = OfVector(right.BasisY),
             BasisZ = OfVector(right.BasisZ)
         };
-
-
-        public static Transform operator *(Transform left, Transform right) => left.Multiply(right);
     }
 
     public class BoundingBoxXYZ : APIObject
@@ -138,7 +120,6 @@ namespace Autodesk.Revit.DB
 
     public class BoundingBoxUV : APIObject
     {
-        public BoundingBoxUV() { }
         public BoundingBoxUV(double minU, double minV, double maxU, double maxV) { Min = new UV(minU, minV); Max = new UV(maxU, maxV); }
         public UV Min { get; set; } = UV.Zero;
         public UV Max { get; set; } = UV.Zero;
@@ -148,22 +129,13 @@ namespace Autodesk.Revit.DB
     {
         internal Element Owner;
         public ElementId GraphicsStyleId { get; internal set; } = ElementId.InvalidElementId;
-        public Visibility Visibility => Visibility.Visible;
     }
-
-    public enum Visibility { Invisible = 0, Visible = 1 }
 
     public abstract class Curve : GeometryObject
     {
         public abstract XYZ GetEndPoint(int index);
         public virtual double Length => GetEndPoint(0).DistanceTo(GetEndPoint(1));
         public bool IsBound { get; internal set; } = true;
-        public virtual XYZ Evaluate(double parameter, bool normalized)
-        {
-            var a = GetEndPoint(0); var b = GetEndPoint(1);
-            var t = normalized ? parameter : parameter / Math.Max(Length, 1e-12);
-            return a + (b - a) * t;
-        }
         public abstract Curve CreateTransformed(Transform transform);
     }
 
@@ -198,28 +170,11 @@ namespace Autodesk.Revit.DB
     {
         private XYZ _start, _end;
         private Arc() { }
-        public static Arc Create(XYZ end0, XYZ end1, XYZ pointOnArc)
-        {
-            // Circle through three points.
-            var a = end0; var b = end1; var c = pointOnArc;
-            var ab = b - a; var ac = c - a;
-            var n = ab.CrossProduct(ac);
-            var center = a + (n.CrossProduct(ab) * ac.DotProduct(ac) + ac.CrossProduct(n) * ab.DotProduct(ab)) / (2 * n.DotProduct(n));
-            return new Arc { _start = end0, _end = end1, Center = center, Normal = n.Normalize(), Radius = center.DistanceTo(a) };
-        }
         public XYZ Center { get; private set; }
         public XYZ Origin => Center;
         public XYZ Normal { get; private set; }
         public double Radius { get; private set; }
         public override XYZ GetEndPoint(int index) => index == 0 ? _start : _end;
-        public override double Length
-        {
-            get
-            {
-                var u = (_start - Center).Normalize(); var v = (_end - Center).Normalize();
-                return Radius * u.AngleOnPlaneTo(v, Normal);
-            }
-        }
         public override Curve CreateTransformed(Transform transform)
             => new Arc { _start = transform.OfPoint(_start), _end = transform.OfPoint(_end), Center = transform.OfPoint(Center), Normal = transform.OfVector(Normal), Radius = Radius };
     }
@@ -248,15 +203,11 @@ namespace Autodesk.Revit.DB
         public static Plane CreateByNormalAndOrigin(XYZ normal, XYZ origin)
         {
             var n = normal.Normalize();
-            var x = Math.Abs(n.Z) < 0.9 ? XYZ.BasisZ.CrossProduct(n).Normalize() : XYZ.BasisX.CrossProduct(n).CrossProduct(n).Negate().Normalize();
-            return new Plane { Normal = n, Origin = origin, XVec = x, YVec = n.CrossProduct(x) };
+            return new Plane { Normal = n };
         }
         public static Plane CreateByThreePoints(XYZ point1, XYZ point2, XYZ point3)
             => CreateByNormalAndOrigin((point2 - point1).CrossProduct(point3 - point1), point1);
         public XYZ Normal { get; private set; }
-        public XYZ Origin { get; private set; }
-        public XYZ XVec { get; private set; }
-        public XYZ YVec { get; private set; }
     }
 
     public abstract class Face : GeometryObject
@@ -270,7 +221,6 @@ namespace Autodesk.Revit.DB
         public abstract BoundingBoxUV GetBoundingBox();
         public abstract bool IsInside(UV point);
         public abstract Mesh Triangulate();
-        public Mesh Triangulate(double levelOfDetail) => Triangulate();
         public abstract UV ProjectToUV(XYZ point);
     }
 
@@ -418,9 +368,8 @@ namespace Autodesk.Revit.DB
 
     public class MeshTriangle : APIObject
     {
-        private readonly Mesh _mesh;
         private readonly uint[] _index;
-        internal MeshTriangle(Mesh mesh, int a, int b, int c) { _mesh = mesh; _index = new[] { (uint)a, (uint)b, (uint)c }; }
+        internal MeshTriangle(Mesh mesh, int a, int b, int c) { _index = new[] { (uint)a, (uint)b, (uint)c }; }
         public uint get_Index(int idx) => _index[idx];
     }
 
@@ -441,7 +390,7 @@ namespace Autodesk.Revit.DB
         public GeometryElement GetInstanceGeometry() => _symbolGeometry.GetTransformed(Transform);
     }
 
-    public enum ViewDetailLevel { Undefined, Coarse, Medium, Fine }
+    public enum ViewDetailLevel { Undefined, Coarse, Medium }
 
     public class Options : APIObject
     {
@@ -523,7 +472,7 @@ namespace Autodesk.Revit.DB
         }
     }
 
-    public enum FindReferenceTarget { Element, Mesh, Edge, Curve, Face, All }
+    public enum FindReferenceTarget { Element, Mesh, Edge, Curve, Face }
 
     public class Reference : APIObject
     {
@@ -537,9 +486,6 @@ namespace Autodesk.Revit.DB
         }
         public Reference(Element element) : this(element, -1) { }
         public ElementId ElementId { get; }
-        public XYZ GlobalPoint { get; internal set; }
-        public UV UVPoint { get; internal set; }
-        public ElementReferenceType ElementReferenceType => FaceIndex >= 0 ? ElementReferenceType.REFERENCE_TYPE_SURFACE : ElementReferenceType.REFERENCE_TYPE_NONE;
 
         public string ConvertToStableRepresentation(Document document) => FaceIndex >= 0 ? UniqueId + ":" + FaceIndex : UniqueId;
 
@@ -550,8 +496,6 @@ namespace Autodesk.Revit.DB
             return new Reference(e, parts.Length > 1 && int.TryParse(parts[1], out var i) ? i : -1);
         }
     }
-
-    public enum ElementReferenceType { REFERENCE_TYPE_NONE, REFERENCE_TYPE_LINEAR, REFERENCE_TYPE_SURFACE, REFERENCE_TYPE_FOREIGN, REFERENCE_TYPE_INSTANCE, REFERENCE_TYPE_CUT_EDGE, REFERENCE_TYPE_MESH, REFERENCE_TYPE_SUBELEMENT }
 
     public class ReferenceWithContext : APIObject
     {
@@ -568,10 +512,8 @@ namespace Autodesk.Revit.DB
         private readonly View3D _view;
         public ReferenceIntersector(ElementFilter filter, FindReferenceTarget targetType, View3D view3d)
         {
-            _filter = filter; TargetType = targetType; _view = view3d;
+            _filter = filter; _view = view3d;
         }
-        public ReferenceIntersector(View3D view3d) : this(null, FindReferenceTarget.Face, view3d) { }
-        public FindReferenceTarget TargetType { get; set; }
 
         public IList<ReferenceWithContext> Find(XYZ origin, XYZ direction)
         {
@@ -585,7 +527,7 @@ namespace Autodesk.Revit.DB
                 {
                     var t = face.Intersect(origin, dir);
                     if (t == null) continue;
-                    var r = new Reference(e, face.Index) { GlobalPoint = origin + dir * t.Value, UVPoint = face.ProjectToUV(origin + dir * t.Value) };
+                    var r = new Reference(e, face.Index);
                     hits.Add(new ReferenceWithContext(r, t.Value));
                 }
             }

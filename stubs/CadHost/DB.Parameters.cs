@@ -13,10 +13,8 @@ namespace Autodesk.Revit.DB
 
     public class Category : APIObject
     {
-        internal readonly Document Document;
         internal Category(Document document, BuiltInCategory bic)
         {
-            Document = document;
             BuiltInCategory = bic;
             Id = new ElementId(bic);
             var n = bic.ToString();
@@ -40,8 +38,7 @@ namespace Autodesk.Revit.DB
         public string Name { get; }
         public BuiltInCategory BuiltInCategory { get; }
         public CategoryType CategoryType { get; }
-        public Material Material { get; set; }
-        public Category Parent => null;
+        public Material Material { get; }
 
         public bool get_AllowsVisibilityControl(View view) => CategoryType == CategoryType.Model || CategoryType == CategoryType.AnalyticalModel || CategoryType == CategoryType.Annotation;
         public bool get_Visible(View view) => view == null || !view.HiddenCategories.Contains(Id.Value);
@@ -66,10 +63,8 @@ namespace Autodesk.Revit.DB
             foreach (BuiltInCategory bic in Enum.GetValues(typeof(BuiltInCategory)))
                 if (bic != BuiltInCategory.INVALID && !_items.ContainsKey(bic)) _items[bic] = new Category(document, bic);
         }
-        public int Size => _items.Count;
         public Category get_Item(BuiltInCategory categoryId) => _items.TryGetValue(categoryId, out var c) ? c : null;
         public Category get_Item(string name) => _items.Values.FirstOrDefault(c => c.Name == name);
-        public bool Contains(string name) => get_Item(name) != null;
         public IEnumerator<Category> GetEnumerator() => _items.Values.GetEnumerator();
         IEnumerator IEnumerable.GetEnumerator() => GetEnumerator();
     }
@@ -77,7 +72,6 @@ namespace Autodesk.Revit.DB
     public class CategorySet : APIObject, IEnumerable
     {
         private readonly List<Category> _items = new List<Category>();
-        public int Size => _items.Count;
         public bool Insert(Category category)
         {
             if (category == null || Contains(category)) return false;
@@ -85,7 +79,6 @@ namespace Autodesk.Revit.DB
             return true;
         }
         public bool Contains(Category category) => category != null && _items.Any(c => c.Id == category.Id);
-        public void Clear() => _items.Clear();
         public IEnumerator GetEnumerator() => _items.GetEnumerator();
     }
 
@@ -115,8 +108,6 @@ namespace Autodesk.Revit.DB
         internal readonly Dictionary<Definition, Binding> Entries = new Dictionary<Definition, Binding>();
         internal BindingMap(Document document) { _document = document; }
 
-        public int Size => Entries.Count;
-
         private Definition Key(Definition key)
         {
             if (key is ExternalDefinition e)
@@ -125,9 +116,6 @@ namespace Autodesk.Revit.DB
         }
 
         public bool Contains(Definition key) => key != null && Key(key) != null;
-        public Binding get_Item(Definition key) { var k = key == null ? null : Key(key); return k == null ? null : Entries[k]; }
-
-        public bool Insert(Definition key, Binding item) => Insert(key, item, GroupTypeId.Data);
 
         public bool Insert(Definition key, Binding item, ForgeTypeId groupTypeId)
         {
@@ -230,9 +218,7 @@ namespace Autodesk.Revit.DB
         private readonly DefinitionFile _file;
         private readonly List<DefinitionGroup> _items = new List<DefinitionGroup>();
         internal DefinitionGroups(DefinitionFile file) { _file = file; }
-        public int Size => _items.Count;
         public DefinitionGroup get_Item(string name) => _items.FirstOrDefault(g => g.Name == name);
-        public bool Contains(DefinitionGroup group) => _items.Contains(group);
 
         public DefinitionGroup Create(string name)
         {
@@ -266,9 +252,7 @@ namespace Autodesk.Revit.DB
         private readonly DefinitionGroup _group;
         private readonly List<Definition> _items = new List<Definition>();
         internal Definitions(DefinitionFile file, DefinitionGroup group) { _file = file; _group = group; }
-        public int Size => _items.Count;
         public Definition get_Item(string name) => _items.FirstOrDefault(d => d.Name == name);
-        public bool Contains(Definition definition) => _items.Contains(definition);
 
         public Definition Create(ExternalDefinitionCreationOptions option)
         {
@@ -311,7 +295,6 @@ namespace Autodesk.Revit.DB
     {
         public static ForgeTypeId General { get; } = new ForgeTypeId("group:general");
         public static ForgeTypeId Data { get; } = new ForgeTypeId("group:data");
-        public static ForgeTypeId Text { get; } = new ForgeTypeId("group:text");
     }
 
     public static class SpecTypeId

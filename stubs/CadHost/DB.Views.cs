@@ -5,13 +5,13 @@ using System.Linq;
 
 namespace Autodesk.Revit.DB
 {
-    public enum ViewType { Undefined = 0, FloorPlan = 1, CeilingPlan = 2, Elevation = 3, ThreeD = 4, Schedule = 5, DrawingSheet = 6, ProjectBrowser = 7, Report = 8, DraftingView = 10, Legend = 11, EngineeringPlan = 115, AreaPlan = 116, Section = 117, Detail = 118, CostReport = 119, LoadsReport = 120, PresureLossReport = 121, ColumnSchedule = 122, PanelSchedule = 123, Walkthrough = 124, Rendering = 125, SystemsAnalysisReport = 126, Internal = 214 }
+    public enum ViewType { Undefined = 0, FloorPlan = 1, ThreeD = 4, Schedule = 5 }
 
-    public enum ViewFamily { Invalid = 0, ThreeDimensional = 102, Walkthrough = 103, ImageView = 104, CostReport = 106, Sheet = 107, Drafting = 108, Legend = 109, FloorPlan = 109 + 1, CeilingPlan = 111, AreaPlan = 112, Elevation = 113, Section = 114, Detail = 115, StructuralPlan = 116, Schedule = 117, GraphicalColumnSchedule = 118, PanelSchedule = 119, LoadsReport = 120, PressureLossReport = 121, SystemsAnalysisReport = 122 }
+    public enum ViewFamily { ThreeDimensional = 102, FloorPlan = 109 + 1, Schedule = 117 }
 
-    public enum DisplayStyle { Undefined = 0, Wireframe = 1, HLR = 2, Shading = 3, ShadingWithEdges = 4, Rendering = 6, Realistic = 7, FlatColors = 8, RealisticWithEdges = 9 }
+    public enum DisplayStyle { Wireframe = 1, HLR = 2, FlatColors = 8 }
 
-    public enum ViewDiscipline { Architectural = 1, Structural = 2, Mechanical = 4, Electrical = 8, Plumbing = 16, Coordination = 4095 }
+    public enum ViewDiscipline { Mechanical = 4, Coordination = 4095 }
 
     public class ViewFamilyType : ElementType
     {
@@ -59,13 +59,11 @@ namespace Autodesk.Revit.DB
         private DisplayStyle _displayStyle = DisplayStyle.HLR;
 
         public ViewType ViewType { get; internal set; } = ViewType.Undefined;
-        public bool IsTemplate { get; internal set; }
+        public bool IsTemplate { get; }
         public DisplayStyle DisplayStyle { get => _displayStyle; set { _displayStyle = value; Touch(null); } }
         public ViewDiscipline Discipline { get; set; } = ViewDiscipline.Coordination;
-        public ViewDetailLevel DetailLevel { get; set; } = ViewDetailLevel.Coarse;
         public bool AreAnnotationCategoriesHidden { get; set; }
         public bool AreAnalyticalModelCategoriesHidden { get; set; }
-        public ElementId AnalysisDisplayStyleId { get; set; } = ElementId.InvalidElementId;
 
         internal override void AddBuiltIns(Document document)
             => BuiltIn(BuiltInParameter.VIEW_PHASE, StorageType.ElementId).Set(document.Phases.get_Item(document.Phases.Size - 1).Id);
@@ -96,7 +94,6 @@ namespace Autodesk.Revit.DB
         public ICollection<ElementId> GetFilters() => Filters.ToList();
         public bool GetIsFilterEnabled(ElementId filterElementId) => !DisabledFilters.Contains(filterElementId.Value);
         public bool GetFilterVisibility(ElementId filterElementId) => !HiddenFilters.Contains(filterElementId.Value);
-        public void AddFilter(ElementId filterElementId) { if (!Filters.Contains(filterElementId)) Filters.Add(filterElementId); }
     }
 
     public class View3D : View
@@ -144,9 +141,9 @@ namespace Autodesk.Revit.DB
 
     public class TableView : View { }
 
-    public enum ScheduleFieldType { Instance = 0, ElementType = 1, Count = 2, ViewBased = 3, Formula = 4, Percentage = 5 }
+    public enum ScheduleFieldType { Instance = 0 }
 
-    public enum ScheduleFilterType { Invalid = -1, Equal = 0, NotEqual = 1, GreaterThan = 2, GreaterThanOrEqual = 3, LessThan = 4, LessThanOrEqual = 5, Contains = 6, NotContains = 7, BeginsWith = 8, NotBeginsWith = 9, EndsWith = 10, NotEndsWith = 11, HasParameter = 12, HasValue = 13, HasNoValue = 14 }
+    public enum ScheduleFilterType { }
 
     public class ScheduleFieldId
     {
@@ -158,43 +155,31 @@ namespace Autodesk.Revit.DB
 
     public class SchedulableField
     {
-        public SchedulableField() { }
         public SchedulableField(ScheduleFieldType fieldType, ElementId parameterId) { FieldType = fieldType; ParameterId = parameterId; }
         public ScheduleFieldType FieldType { get; set; }
         public ElementId ParameterId { get; set; } = ElementId.InvalidElementId;
         public bool IsValidObject => true;
         internal string Name = string.Empty;
-        public string GetName(Document document) => Name;
     }
 
     public class ScheduleField
     {
-        internal ScheduleField(ScheduleFieldId id, SchedulableField source) { FieldId = id; ParameterId = source.ParameterId; FieldType = source.FieldType; ColumnHeading = source.Name; }
+        internal ScheduleField(ScheduleFieldId id, SchedulableField source) { FieldId = id; ColumnHeading = source.Name; }
         public ScheduleFieldId FieldId { get; }
-        public ElementId ParameterId { get; }
-        public ScheduleFieldType FieldType { get; }
         public string ColumnHeading { get; set; }
         public double GridColumnWidth { get; set; } = 1.0 / 12.0;
         public bool IsHidden { get; set; }
         public bool IsValidObject => true;
-        public string GetName() => ColumnHeading;
     }
 
     public class ScheduleFilter
     {
-        public ScheduleFilter() { }
-        public ScheduleFilter(ScheduleFieldId fieldId, ScheduleFilterType filterType) { FieldId = fieldId; FilterType = filterType; }
-        public ScheduleFilter(ScheduleFieldId fieldId, ScheduleFilterType filterType, string value) : this(fieldId, filterType) { StringValue = value; }
-        public ScheduleFieldId FieldId { get; set; }
-        public ScheduleFilterType FilterType { get; set; }
-        public string StringValue { get; set; }
+        public ScheduleFilter(ScheduleFieldId fieldId, ScheduleFilterType filterType) { }
     }
 
     public class ScheduleSortGroupField
     {
-        public ScheduleSortGroupField() { }
-        public ScheduleSortGroupField(ScheduleFieldId fieldId) { FieldId = fieldId; }
-        public ScheduleFieldId FieldId { get; set; }
+        public ScheduleSortGroupField(ScheduleFieldId fieldId) { }
         public bool ShowHeader { get; set; }
         public bool ShowFooter { get; set; }
     }
@@ -240,7 +225,6 @@ namespace Autodesk.Revit.DB
             _fields.Add(f);
             return f;
         }
-        public ScheduleField AddField(ScheduleFieldType fieldType, ElementId parameterId) => AddField(new SchedulableField(fieldType, parameterId));
         public void AddFilter(ScheduleFilter filter) => _filters.Add(filter);
         public void AddSortGroupField(ScheduleSortGroupField sortGroupField) => _sorts.Add(sortGroupField);
     }

@@ -13,8 +13,8 @@ namespace CadHost
 {
     public class HostSession
     {
-        /// <summary>Reads a model file into a new document (the host's model reader; set by whoever knows the file format).</summary>
-        public static Action<Document, string> ModelReader { get; set; } = ModelFile.Read;
+        /// <summary>Reads a model file into a new document (the host's model reader).</summary>
+        public static Action<Document, string> ModelReader { get; } = ModelFile.Read;
 
         public static HostSession Current { get; private set; }
 
@@ -56,10 +56,9 @@ namespace CadHost
             return application.OnStartup(UIControlledApplication);
         }
 
-        /// <summary>The host exits: it says it is closing, closes the open documents, then shuts the add-in down.</summary>
+        /// <summary>The host exits: it closes the open documents, then shuts the add-in down.</summary>
         public Result Shutdown(IExternalApplication application)
         {
-            UIState.Of(Application).ApplicationClosing?.Invoke(UIApplication, new ApplicationClosingEventArgs());
             foreach (var d in Application.Documents.Cast<Document>().ToList()) d.Close(false);
             return application.OnShutdown(UIControlledApplication);
         }
@@ -179,7 +178,6 @@ namespace CadHost
                 case "ViewActivated": d = ui.ViewActivated; break;
                 case "ViewActivating": d = ui.ViewActivating; break;
                 case "DialogBoxShowing": d = ui.DialogBoxShowing; break;
-                case "ApplicationClosing": d = ui.ApplicationClosing; break;
                 default: d = Application.Handlers(eventName); break;
             }
             return d?.GetInvocationList().Length ?? 0;

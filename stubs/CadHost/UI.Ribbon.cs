@@ -8,14 +8,13 @@ using Autodesk.Revit.UI.Events;
 
 namespace Autodesk.Revit.UI
 {
-    public enum RibbonItemType { PushButton = 0, PulldownButton = 1, SplitButton = 2, ToggleButton = 3, RadioButtonGroup = 4, ComboBoxMember = 5, ComboBox = 6, TextBox = 7, SearchBox = 8 }
+    public enum RibbonItemType { PushButton = 0, PulldownButton = 1, SplitButton = 2, ToggleButton = 3, TextBox = 7 }
 
     public abstract class RibbonItemData
     {
         protected RibbonItemData(string name) { Name = name; }
         public string Name { get; set; }
         public string ToolTip { get; set; }
-        public string LongDescription { get; set; }
     }
 
     public abstract class ButtonData : RibbonItemData
@@ -56,9 +55,7 @@ namespace Autodesk.Revit.UI
 
     public class TextBoxData : RibbonItemData
     {
-        private object _image;
         public TextBoxData(string name) : base(name) { }
-        public ImageSource Image { get => (ImageSource)_image; set => _image = value; }
     }
 
     public class RibbonItem
@@ -68,18 +65,12 @@ namespace Autodesk.Revit.UI
         {
             Name = data.Name;
             ToolTip = data.ToolTip;
-            LongDescription = data.LongDescription;
-            ItemType = type;
             Win = win;
             if (win != null) { win.Id = data.Name; win.Name = data.Name; win.ToolTip = data.ToolTip; }
         }
         public string Name { get; }
-        public string ItemText { get; set; }
         public string ToolTip { get; set; }
-        public string LongDescription { get; set; }
-        public RibbonItemType ItemType { get; }
         public bool Enabled { get => Win?.IsEnabled ?? true; set { if (Win != null) Win.IsEnabled = value; } }
-        public bool Visible { get => Win?.IsVisible ?? true; set { if (Win != null) Win.IsVisible = value; } }
     }
 
     public class RibbonButton : RibbonItem
@@ -87,7 +78,6 @@ namespace Autodesk.Revit.UI
         private object _image, _largeImage;
         internal RibbonButton(ButtonData data, Autodesk.Windows.RibbonItem win, RibbonItemType type) : base(data, win, type)
         {
-            ItemText = data.Text;
             _image = data.ImageObject;
             _largeImage = data.LargeImageObject;
             if (win != null) win.Text = data.Text;
@@ -100,11 +90,9 @@ namespace Autodesk.Revit.UI
     {
         internal PushButton(PushButtonData data, Autodesk.Windows.RibbonItem win, RibbonItemType type) : base(data, win, type)
         {
-            AssemblyName = data.AssemblyName;
             ClassName = data.ClassName;
             AvailabilityClassName = data.AvailabilityClassName;
         }
-        public string AssemblyName { get; set; }
         public string ClassName { get; set; }
         public string AvailabilityClassName { get; set; }
     }
@@ -170,18 +158,12 @@ namespace Autodesk.Revit.UI
         internal RibbonPanel(string name, string tabName)
         {
             Name = name;
-            TabName = tabName;
             Win = new Autodesk.Windows.RibbonPanel();
-            Win.Source.Id = name;
             Win.Source.Title = name;
             Win.Source.Name = name;
         }
 
         public string Name { get; }
-        public string Title { get => Win.Source.Title; set => Win.Source.Title = value; }
-        internal string TabName { get; }
-        public bool Enabled { get => Win.IsEnabled; set => Win.IsEnabled = value; }
-        public bool Visible { get => Win.IsVisible; set => Win.IsVisible = value; }
 
         internal static PushButton MakeButton(PushButtonData data)
         {

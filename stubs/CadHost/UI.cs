@@ -32,7 +32,7 @@ namespace Autodesk.Revit.UI
         string GetName();
     }
 
-    public enum ExternalEventRequest { Accepted = 0, Pending = 1, Denied = -1, TimedOut = -2 }
+    public enum ExternalEventRequest { Accepted = 0, Pending = 1, Denied = -1 }
 
     /// <summary>An event an add-in raises from outside the API context; the host runs its handler when it is next idle.</summary>
     public class ExternalEvent : IDisposable
@@ -74,14 +74,12 @@ namespace Autodesk.Revit.UI
 
         internal readonly Dictionary<string, List<RibbonPanel>> Tabs = new Dictionary<string, List<RibbonPanel>>();
         internal readonly Dictionary<Guid, DockablePane> Panes = new Dictionary<Guid, DockablePane>();
-        internal readonly List<string> Dialogs = new List<string>();
         internal UIDocument ActiveUIDocument;
         internal AddInId ActiveAddInId;
         internal EventHandler<IdlingEventArgs> Idling;
         internal EventHandler<ViewActivatedEventArgs> ViewActivated;
         internal EventHandler<ViewActivatingEventArgs> ViewActivating;
         internal EventHandler<DialogBoxShowingEventArgs> DialogBoxShowing;
-        internal EventHandler<Autodesk.Revit.UI.Events.ApplicationClosingEventArgs> ApplicationClosing;
 
         internal static UIState Of(Autodesk.Revit.ApplicationServices.Application app) => app.UI ?? (app.UI = new UIState());
 
@@ -103,7 +101,7 @@ namespace Autodesk.Revit.UI
             if (Tabs.ContainsKey(tabName)) throw new Autodesk.Revit.Exceptions.ArgumentException("A tab of that name already exists: " + tabName);
             if (Tabs.Count >= 20) throw new Autodesk.Revit.Exceptions.InvalidOperationException("No more custom tabs can be created.");
             Tabs[tabName] = new List<RibbonPanel>();
-            Autodesk.Windows.ComponentManager.Ribbon.Tabs.Add(new Autodesk.Windows.RibbonTab { Id = tabName, Title = tabName, Name = tabName });
+            Autodesk.Windows.ComponentManager.Ribbon.Tabs.Add(new Autodesk.Windows.RibbonTab { Id = tabName, Title = tabName });
         }
 
         internal void RegisterPane(DockablePaneId id, string title, IDockablePaneProvider provider)
@@ -126,30 +124,15 @@ namespace Autodesk.Revit.UI
         public AddInId ActiveAddInId => State.ActiveAddInId;
 
         public void CreateRibbonTab(string tabName) => State.CreateTab(tabName);
-        public RibbonPanel CreateRibbonPanel(string panelName) => CreateRibbonPanel(Tab.AddIns, panelName);
         public RibbonPanel CreateRibbonPanel(string tabName, string panelName) => State.CreatePanel(tabName, panelName);
-        public RibbonPanel CreateRibbonPanel(Tab tab, string panelName)
-        {
-            var name = tab.ToString();
-            if (!State.Tabs.ContainsKey(name)) State.Tabs[name] = new List<RibbonPanel>();
-            return State.CreatePanel(name, panelName);
-        }
-        public List<RibbonPanel> GetRibbonPanels(string tabName)
-            => State.Tabs.TryGetValue(tabName, out var p) ? p.ToList() : throw new Autodesk.Revit.Exceptions.ArgumentException("The ribbon tab does not exist: " + tabName);
-        public List<RibbonPanel> GetRibbonPanels() => GetRibbonPanels(Tab.AddIns);
-        public List<RibbonPanel> GetRibbonPanels(Tab tab) => State.Tabs.TryGetValue(tab.ToString(), out var p) ? p.ToList() : new List<RibbonPanel>();
 
         public void RegisterDockablePane(DockablePaneId id, string title, IDockablePaneProvider provider) => State.RegisterPane(id, title, provider);
-        public DockablePane GetDockablePane(DockablePaneId id) => State.Panes.TryGetValue(id.Guid, out var p) ? p : throw new Autodesk.Revit.Exceptions.InvalidOperationException("The dockable pane has not been registered.");
 
         public event EventHandler<IdlingEventArgs> Idling { add => State.Idling += value; remove => State.Idling -= value; }
         public event EventHandler<ViewActivatedEventArgs> ViewActivated { add => State.ViewActivated += value; remove => State.ViewActivated -= value; }
         public event EventHandler<ViewActivatingEventArgs> ViewActivating { add => State.ViewActivating += value; remove => State.ViewActivating -= value; }
         public event EventHandler<DialogBoxShowingEventArgs> DialogBoxShowing { add => State.DialogBoxShowing += value; remove => State.DialogBoxShowing -= value; }
-        public event EventHandler<ApplicationClosingEventArgs> ApplicationClosing { add => State.ApplicationClosing += value; remove => State.ApplicationClosing -= value; }
     }
-
-    public enum Tab { AddIns = 0, Analyze = 1 }
 
     public class UIApplication : IDisposable
     {
@@ -159,16 +142,10 @@ namespace Autodesk.Revit.UI
 
         public Autodesk.Revit.ApplicationServices.Application Application { get; }
         public UIDocument ActiveUIDocument => State.ActiveUIDocument != null && State.ActiveUIDocument.Document.IsValidObject ? State.ActiveUIDocument : null;
-        public AddInId ActiveAddInId => State.ActiveAddInId;
-        public bool IsValidObject => true;
 
-        public void CreateRibbonTab(string tabName) => State.CreateTab(tabName);
-        public RibbonPanel CreateRibbonPanel(string tabName, string panelName) => State.CreatePanel(tabName, panelName);
         public List<RibbonPanel> GetRibbonPanels(string tabName)
             => State.Tabs.TryGetValue(tabName, out var p) ? p.ToList() : throw new Autodesk.Revit.Exceptions.ArgumentException("The ribbon tab does not exist: " + tabName);
-        public List<RibbonPanel> GetRibbonPanels() => State.Tabs.TryGetValue(Tab.AddIns.ToString(), out var p) ? p.ToList() : new List<RibbonPanel>();
 
-        public void RegisterDockablePane(DockablePaneId id, string title, IDockablePaneProvider provider) => State.RegisterPane(id, title, provider);
         public DockablePane GetDockablePane(DockablePaneId id) => State.Panes.TryGetValue(id.Guid, out var p) ? p : throw new Autodesk.Revit.Exceptions.InvalidOperationException("The dockable pane has not been registered.");
 
         /// <summary>Opens a model file and makes it the active document (its 3D view, else its first view, becomes active).</summary>
@@ -190,11 +167,6 @@ namespace Autodesk.Revit.UI
             if (view != null) uidoc.ActiveView = view;
         }
 
-        public event EventHandler<IdlingEventArgs> Idling { add => State.Idling += value; remove => State.Idling -= value; }
-        public event EventHandler<ViewActivatedEventArgs> ViewActivated { add => State.ViewActivated += value; remove => State.ViewActivated -= value; }
-        public event EventHandler<ViewActivatingEventArgs> ViewActivating { add => State.ViewActivating += value; remove => State.ViewActivating -= value; }
-        public event EventHandler<DialogBoxShowingEventArgs> DialogBoxShowing { add => State.DialogBoxShowing += value; remove => State.DialogBoxShowing -= value; }
-
         public void Dispose() { }
     }
 
@@ -205,7 +177,6 @@ namespace Autodesk.Revit.UI
         public Document Document { get; }
         public UIApplication Application => new UIApplication(Document.Application);
         public Autodesk.Revit.UI.Selection.Selection Selection { get; }
-        public bool IsValidObject => Document.IsValidObject;
 
         /// <summary>Setting it raises ViewActivating then ViewActivated, as a user switching views would.</summary>
         public View ActiveView
@@ -231,7 +202,6 @@ namespace Autodesk.Revit.UI
     {
         internal ExternalCommandData(UIApplication application) { Application = application; }
         public UIApplication Application { get; }
-        public View View => Application.ActiveUIDocument?.ActiveView;
     }
 
     // ---- dockable panes ----
@@ -244,7 +214,7 @@ namespace Autodesk.Revit.UI
         public override int GetHashCode() => Guid.GetHashCode();
     }
 
-    public enum DockPosition { Top = 56, Left = 59, Right = 60, Bottom = 57, Tabbed = 58, Floating = 61 }
+    public enum DockPosition { Bottom = 57, Tabbed = 58, Floating = 61 }
 
     public class DockablePaneState
     {
@@ -269,11 +239,7 @@ namespace Autodesk.Revit.UI
     public class DockablePane
     {
         private bool _shown;
-        internal DockablePane(DockablePaneId id, string title, DockablePaneProviderData data) { Id = id; Title = title; Data = data; _shown = data.VisibleByDefault; }
-        internal DockablePaneProviderData Data { get; }
-        public DockablePaneId Id { get; }
-        public string Title { get; }
-        public bool IsValidObject => true;
+        internal DockablePane(DockablePaneId id, string title, DockablePaneProviderData data) { _shown = data.VisibleByDefault; }
         public bool IsShown() => _shown;
         public void Show() => _shown = true;
         public void Hide() => _shown = false;
@@ -282,9 +248,9 @@ namespace Autodesk.Revit.UI
     // ---- dialogs ----
 
     [Flags]
-    public enum TaskDialogCommonButtons { None = 0, Ok = 1, Yes = 2, No = 4, Cancel = 8, Retry = 16, Close = 32 }
+    public enum TaskDialogCommonButtons { Ok = 1, Yes = 2, No = 4, Cancel = 8, Close = 32 }
 
-    public enum TaskDialogResult { None = 0, Ok = 1, Cancel = 2, Retry = 4, Yes = 6, No = 7, Close = 8, CommandLink1 = 1001, CommandLink2 = 1002, CommandLink3 = 1003, CommandLink4 = 1004 }
+    public enum TaskDialogResult { Ok = 1, Cancel = 2, Yes = 6, No = 7, Close = 8 }
 
     /// <summary>No window here: the host writes the dialog to its console, keeps it, and answers as a user who closes it would.</summary>
     public class TaskDialog
@@ -292,7 +258,7 @@ namespace Autodesk.Revit.UI
         public TaskDialog(string title) { Title = title; }
         public string Title { get; set; }
         public string MainInstruction { get; set; }
-        public string MainContent { get; set; }
+        public string MainContent { get; }
         public TaskDialogCommonButtons CommonButtons { get; set; } = TaskDialogCommonButtons.Close;
 
         public TaskDialogResult Show()
@@ -326,42 +292,32 @@ namespace Autodesk.Revit.UI.Events
 
     public class ViewActivatedEventArgs : RevitAPIPostEventArgs
     {
-        internal ViewActivatedEventArgs(Document document, View previous, View current) { Document = document; PreviousActiveView = previous; CurrentActiveView = current; }
+        internal ViewActivatedEventArgs(Document document, View previous, View current) { Document = document; CurrentActiveView = current; }
         public Document Document { get; }
-        public View PreviousActiveView { get; }
         public View CurrentActiveView { get; }
     }
 
     public class ViewActivatingEventArgs : RevitAPIPreEventArgs
     {
-        internal ViewActivatingEventArgs(Document document, View current, View next) { Document = document; CurrentActiveView = current; NewActiveView = next; }
-        public Document Document { get; }
+        internal ViewActivatingEventArgs(Document document, View current, View next) { CurrentActiveView = current; NewActiveView = next; }
         public View CurrentActiveView { get; }
         public View NewActiveView { get; }
     }
 
     public class DialogBoxShowingEventArgs : RevitAPIPreEventArgs
     {
-        internal DialogBoxShowingEventArgs(string dialogId) { DialogId = dialogId; }
-        public string DialogId { get; }
+        internal DialogBoxShowingEventArgs(string dialogId) { }
         internal int Result;
-    }
-
-    public class ApplicationClosingEventArgs : RevitAPIPreEventArgs
-    {
-        internal ApplicationClosingEventArgs() { Cancellable = true; }
     }
 
     public class TextBoxEnterPressedEventArgs : RevitAPIEventArgs
     {
-        internal TextBoxEnterPressedEventArgs(Document document) { CurrentDocument = document; }
-        public Document CurrentDocument { get; }
     }
 }
 
 namespace Autodesk.Revit.UI.Selection
 {
-    public enum ObjectType { Nothing = 0, Element = 1, PointOnElement = 2, Edge = 3, Face = 4, LinkedElement = 5, Subelement = 6 }
+    public enum ObjectType { Element = 1 }
 
     public interface ISelectionFilter
     {

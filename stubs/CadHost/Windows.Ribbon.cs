@@ -29,8 +29,7 @@ namespace Autodesk.Windows
         public Orientation Orientation { get => _orientation == null ? default(Orientation) : (Orientation)_orientation; set => _orientation = value; }
         public RibbonItemSize Size { get; set; } = RibbonItemSize.Standard;
         public bool IsEnabled { get; set; } = true;
-        public bool IsVisible { get; set; } = true;
-        public object Tag { get; set; }
+        public object Tag { get; }
         public object Parent => GetValue(ParentProperty);
 
         public void ApplyTemplate() { }
@@ -55,6 +54,7 @@ namespace Autodesk.Windows
     public class RibbonToggleButton : RibbonButton
     {
         public bool IsChecked { get; set; }
+        public bool Checked { get => IsChecked; set => IsChecked = value; }
     }
 
     public class RibbonListButton : RibbonButton
@@ -81,14 +81,11 @@ namespace Autodesk.Windows
     public class RibbonToolTip
     {
         private object _expandedImage;
-        public string Title { get; set; }
-        public object Content { get; set; }
         public ImageSource ExpandedImage { get => (ImageSource)_expandedImage; set => _expandedImage = value; }
     }
 
     public class RibbonPanelSource
     {
-        public string Id { get; set; }
         public string Name { get; set; }
         public string Title { get; set; }
         public RibbonItemCollection Items { get; } = new RibbonItemCollection();
@@ -97,25 +94,15 @@ namespace Autodesk.Windows
 
     public class RibbonPanel
     {
-        public RibbonPanelSource Source { get; set; } = new RibbonPanelSource();
-        public bool IsEnabled { get; set; } = true;
-        public bool IsVisible { get; set; } = true;
-        public RibbonTab Tab { get; internal set; }
+        public RibbonPanelSource Source { get; } = new RibbonPanelSource();
     }
 
     public class RibbonTab
     {
-        public RibbonTab()
-        {
-            Panels.CollectionChanged += (s, e) => { if (e.NewItems != null) foreach (RibbonPanel p in e.NewItems) p.Tab = this; };
-        }
         public string Id { get; set; }
-        public string Name { get; set; }
         public string Title { get; set; }
         public ObservableCollection<RibbonPanel> Panels { get; } = new ObservableCollection<RibbonPanel>();
         public bool IsVisible { get; set; } = true;
-        public bool IsActive { get; set; }
-        public bool IsEnabled { get; set; } = true;
     }
 
     public class RibbonControl
@@ -159,6 +146,6 @@ namespace UIFramework
 
     public class MFCMDIChildFrameControl : Control
     {
-        public object DockingManager { get; set; }
+        public object DockingManager { get; }
     }
 }
