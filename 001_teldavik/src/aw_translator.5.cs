@@ -69,9 +69,8 @@ namespace teldavik
             id1 = BinarySearch(pts, new XYZ(xmax, ymax, zmax), comp);
             if (id1 < 0)
                 id1 = ~id1;
-            // id1 stays below Count, so the last element of pts is never visited by the loop
-            // below.
-            if (id1 < pts.Count() - 1)
+            // id1 is capped at Count, so the loop below never reads past the end of pts.
+            if (id1 < pts.Count())
                 id1++;
 
             List<XYZ> result = new List<XYZ>();
