@@ -316,8 +316,8 @@ namespace BRAROTO_PAC_MG
             Q_cons = Data.Rdim * m_Pgaz_cons_LR;
             Q_fou = Data.Rdim * m_Pfou_LR;
 
-            // With zero gas use this is 0/0, so Eta_eff is NaN on the no-load path.
-            Eta_eff = Q_fou / Q_cons;
+            // With zero gas use the ratio is undefined, so Eta_eff is set to 0 on the no-load path.
+            Eta_eff = (Q_cons == 0.0) ? 0.0 : Q_fou / Q_cons;
 
             Qrest = Data.Rdim * (Qreqact - m_Pfou_LR );
             // Math.Min with 0 means the value can only be zero or negative.
