@@ -375,7 +375,8 @@ namespace BRAROTO_PAC_MG
 
             // The denominator is zero if two neighbouring axis values are equal, which can happen
             // in heating because the stratification temperature replaces the -7 point.
-            double lCoefTAmont = (Math.Max(Math.Min(aTamont, m_Val_Theta_Amont_Ch[iLastAmont]), m_Val_Theta_Amont_Ch[0]) - m_Val_Theta_Amont_Ch[iAmont - 1]) /
+            double lCoefTAmont = (m_Val_Theta_Amont_Ch[iAmont] == m_Val_Theta_Amont_Ch[iAmont - 1]) ? 0.0 :
+                                    (Math.Max(Math.Min(aTamont, m_Val_Theta_Amont_Ch[iLastAmont]), m_Val_Theta_Amont_Ch[0]) - m_Val_Theta_Amont_Ch[iAmont - 1]) /
                                     (m_Val_Theta_Amont_Ch[iAmont] - m_Val_Theta_Amont_Ch[iAmont - 1]);
 
             // Bilinear weighting of the four neighbouring cells; the weights always add up to 1.
