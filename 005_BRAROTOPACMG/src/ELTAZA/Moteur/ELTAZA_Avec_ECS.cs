@@ -209,9 +209,9 @@ namespace ELTAZA.Moteur
             double Q_Cons = 0;
             Init_Variables();
             Q_Cons =  m_Production_Indirecte_ECS.Run_Ecs(aQreq, aTheta_aval, aRat_puiDispo);
-            // Overwrites the hourly auxiliary total with only the pump consumption, discarding any
-            // auxiliary energy accumulated earlier this hour.
-            Waux_Pro = m_Production_Indirecte_ECS.Wpompe_ecs;
+            // Adds the pump consumption to the hourly auxiliary total, keeping any auxiliary
+            // energy accumulated earlier this hour.
+            Waux_Pro += m_Production_Indirecte_ECS.Wpompe_ecs;
             Q_Cef_Ecs[RT_Types_Energies.Auxiliaires] = m_Production_Indirecte_ECS.Wpompe_ecs;
             return Q_Cons;
         }
