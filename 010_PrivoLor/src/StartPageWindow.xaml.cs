@@ -34,6 +34,16 @@ namespace PrivoLor
             // Content must be set before RegisterCommands, which casts Content to StartPage.
             Content = new StartPage(app, nLanguage, appName, imgPathBackground);
             RegisterCommands();
+            IsVisibleChanged += Window_IsVisibleChanged;
+            Closed += delegate (object e, EventArgs x)
+            {
+                CreatePage.getInstance().GetStartedEvent -= OnGetStarted;
+            };
+        }
+
+        private void OnGetStarted(object e, EventArgs x)
+        {
+            IssueCommand(eCommandsEX.kNew, "New");
         }
 
         void RegisterCommands()
@@ -51,12 +61,9 @@ namespace PrivoLor
                 IssueCommand(eCommandsEX.kHelp, "Help");
             };
 
-            // CreatePage is a shared singleton, so each window constructed adds another handler to
-            // it. Get Started sends the same kNew command as the New button.
-            CreatePage.getInstance().GetStartedEvent += delegate (object e, EventArgs x)
-            {
-                IssueCommand(eCommandsEX.kNew, "New");
-            };
+            // CreatePage is a shared singleton, so the handler is removed when this window closes.
+            // Get Started sends the same kNew command as the New button.
+            CreatePage.getInstance().GetStartedEvent += OnGetStarted;
 
         }
 
