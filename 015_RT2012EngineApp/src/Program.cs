@@ -34,7 +34,7 @@ namespace RT2012EngineApp
                 if (File.Exists(args[0]))
                 {
                     string pOuput = Path.GetTempPath();
-                    if (args.Length == 2)
+                    if (args.Length >= 2)
                     {
                         pOuput = args[1];
                     }
