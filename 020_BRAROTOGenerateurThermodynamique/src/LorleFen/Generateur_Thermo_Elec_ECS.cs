@@ -43,7 +43,7 @@ namespace LorleFen
 
 
 		/// <summary>
-		/// Used as a numeric factor in the auxiliary power formula, not only as a flag.
+		/// Used as a flag in the auxiliary power formula: only 1 keeps the idle share.
 		/// </summary>
 		public int IdEcs_Seul { get; set; }							// 1-oui,  2-non, (3-E_fonctionnementECS.SansObjet)
 		
@@ -212,9 +212,9 @@ namespace LorleFen
 
 		private void Finalisation_Calcul_Performances_Charge_Partielle()
 		{
-			// Auxiliaries run in proportion to LR, plus IdEcs_Seul times the idle share. With LR
+			// Auxiliaries run in proportion to LR, plus the idle share when IdEcs_Seul is 1. With LR
 			// 0.5, IdEcs_Seul 1 and Paux 100 W this gives 50 + 50 = 100 W.
-			m_Paux = m_LR * m_Paux_Ecs + IdEcs_Seul * (1 - m_LR) * m_Paux_Ecs;
+			m_Paux = m_LR * m_Paux_Ecs + (IdEcs_Seul == 1 ? 1.0 : 0.0) * (1 - m_LR) * m_Paux_Ecs;
 			m_Pabs_LR = m_Pcomp_LR + m_Paux + m_Pcompma;
 			// A zero absorbed power yields a non-finite COP.
 			m_COP_LR = m_Pfou_LR / m_Pabs_LR;
