@@ -50,7 +50,7 @@ namespace RE2020EngineApp
                 if (File.Exists(args[0]))
                 {
                     RT_Facade fref = new RT_Facade("Extensions");
-                    if (args.Length == 2)
+                    if (args.Length == 2 || args.Length == 3)
                     {
                         fref.OutputPath = args[1];
                     }
@@ -60,7 +60,7 @@ namespace RE2020EngineApp
                     }
 
                     // No separator is added, so a path given as the second argument must end with
-                    // one. With three arguments, results still go to the temporary folder.
+                    // one.
                     string RE2020_Error_Path = fref.OutputPath + "RE2020_computation_error.txt";
                     if (args.Length == 3)
                     {
