@@ -11,7 +11,7 @@ namespace PrivoLor
     public partial class LearnPage : Frame, IDisposable
     {
         /// <summary>
-        /// Single shared page hosting the WebView2. Dispose only clears this reference.
+        /// Single shared page hosting the WebView2. Dispose releases the WebView2 and clears this reference.
         /// </summary>
         private static LearnPage m_Instance;
         public static LearnPage getInstance()
@@ -30,6 +30,8 @@ namespace PrivoLor
         }
         public void Dispose()
         {
+            Loaded -= LearnPage_Loaded;
+            webPage?.Dispose();
             m_Instance = null;
         }
         /// <summary>
@@ -102,13 +104,13 @@ namespace PrivoLor
             string folder = Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.LocalApplicationData),
                                         @"Welvidex\WebView2\" + getStringApplication());
 
-            // Create environment with custom User Data Folder
-            var environment = await Microsoft.Web.WebView2.Core.CoreWebView2Environment
-                .CreateAsync(null, folder);
-
             // Initialize WebView with the custom environment
             try
             {
+                // Create environment with custom User Data Folder
+                var environment = await Microsoft.Web.WebView2.Core.CoreWebView2Environment
+                    .CreateAsync(null, folder);
+
                 if (webPage != null)
                     await webPage.EnsureCoreWebView2Async(environment);
 
