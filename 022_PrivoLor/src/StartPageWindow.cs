@@ -31,6 +31,8 @@ namespace PrivoLor
 
         private Welvidex.WelneRel.Strings m_Strings;
 
+        private static object s_getStartedPage;
+
         private String m_strProductDate = "";
 
         public String ProductDate
@@ -71,11 +73,15 @@ namespace PrivoLor
             {
                 IssueCommand(eCommandsEX.kHelp, "Help");
             };
-            // CreatePage is one shared instance, so every StartPageWindow built while it lives
-            // adds one more handler to the same GetStartedEvent.
-            CreatePage.getInstance().GetStartedEvent += (e, x) => {
-                IssueCommand(eCommandsEX.kNew, "New");
-            };
+            // CreatePage is one shared instance, so GetStartedEvent gets one handler per instance.
+            var page = CreatePage.getInstance();
+            if (!ReferenceEquals(page, s_getStartedPage))
+            {
+                s_getStartedPage = page;
+                page.GetStartedEvent += (e, x) => {
+                    IssueCommand(eCommandsEX.kNew, "New");
+                };
+            }
         }
 
         /// <summary>
