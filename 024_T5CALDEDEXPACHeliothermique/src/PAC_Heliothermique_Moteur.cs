@@ -1,5 +1,6 @@
 using System;
 using System.Collections.Generic;
+using System.Globalization;
 using System.Linq;
 using RT2012.Extensions;
 using RT2012.Extensions.Boucle_Solaire;
@@ -344,7 +345,7 @@ namespace T5_CALDEDEX_PAC_Heliothermique
                 double LRProg = (Pu_pivo_fou / _Pu_cont_pivo_pivo_max);
 
                 // Consommation auxiliaire base régime continu [kW]                                                               
-                double Paux_base_fct_cont = (Taux_charge * Paux_commune_Ch) + ((IdEcs_Seul * (1 - Taux_charge)) * Paux_commune_Ch);
+                double Paux_base_fct_cont = (Taux_charge * Paux_commune_Ch) + (((IdEcs_Seul == 1 ? 1.0 : 0.0) * (1 - Taux_charge)) * Paux_commune_Ch);
 
                 // Puissance absorbée à pleine charge hors auxiliaires [kW] 
                 double P_Abs_P_plnch = (Rs - Paux_commune_Ch);
@@ -550,8 +551,8 @@ namespace T5_CALDEDEX_PAC_Heliothermique
             this.Phi_Rejet = _Att_rej;
 
             // Row 4 is the 45 downstream row and column 2 the 7 upstream column, which is the
-            // pivot point. The factor 1000 matches the scaling applied to the Pabs table.
-            Pn_Gen_Ecs = this.TableauPabs_Ecs[4, 2] * this.TableauPerformance_Ecs[4, 2] * 1000;
+            // pivot point. The Pabs table already carries the factor 1000.
+            Pn_Gen_Ecs = this.TableauPabs_Ecs[4, 2] * this.TableauPerformance_Ecs[4, 2];
 
             this.Pmax = Q_fou;
             return Q_fou;
@@ -800,7 +801,7 @@ namespace T5_CALDEDEX_PAC_Heliothermique
                         //Dates de début et de fin choisie pour l'horloge 2
                         case PAC_Heliothermique_Data.E_Horloge.Horloge_2:   
                             Debut_fonct = new double[13] { 0, 10, 10, 10, 11, 11, 11, 11, 11, 11, 10, 10, 10 };
-                            Fin_fonct = new double[13] { 0, 17, 17, 17, 17, 17, 17, 17, 17, 17, 17, 17, 17 };
+                            Fin_fonct = new double[13] { 0, 18, 18, 18, 18, 18, 18, 18, 18, 18, 18, 18, 18 };
                             break;
 
                         default:
@@ -1456,10 +1457,10 @@ namespace T5_CALDEDEX_PAC_Heliothermique
             if (typeof(T) == typeof(double))
             {
                 double d;
-                // The value is tried as written, then with '.' and ',' swapped either way, so both
-                // decimal separators parse. Unparsable text becomes 0, which the build treats as a
-                // missing value.
-                if (!double.TryParse(ipChaine, out d) && !double.TryParse(ipChaine.Replace('.', ','), out d) && !double.TryParse(ipChaine.Replace(',', '.'), out d))
+                // The value is tried as written with the invariant culture, then with '.' and ','
+                // swapped either way, so both decimal separators parse. Unparsable text becomes 0,
+                // which the build treats as a missing value.
+                if (!double.TryParse(ipChaine, NumberStyles.Float, CultureInfo.InvariantCulture, out d) && !double.TryParse(ipChaine.Replace('.', ','), NumberStyles.Float, CultureInfo.InvariantCulture, out d) && !double.TryParse(ipChaine.Replace(',', '.'), NumberStyles.Float, CultureInfo.InvariantCulture, out d))
                 {
                     d = 0.0;
                 }
