@@ -620,8 +620,8 @@ namespace BRAROTO_GenerateurThermodynamiqueGazDoubleService
             Q_cons = Data.Rdim * (m_Pgaz_cons_LR);
             Q_fou = Data.Rdim * m_Pfou_LR;
 
-            // When the machine is stopped, Q_cons is 0, so this gives NaN.
-            Eta_eff = Q_fou / Q_cons;
+            // When the machine is stopped, Q_cons is 0, so the efficiency is set to 0.
+            Eta_eff = (Q_cons == 0) ? 0 : Q_fou / Q_cons;
 
             // Unmet load: Qreqact minus the delivered part, scaled back by Rdim. For example,
             // Qreqact = 1.2 with full-load capacity 1 leaves 0.2·Rdim.
