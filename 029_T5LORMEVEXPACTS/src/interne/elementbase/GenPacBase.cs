@@ -1,4 +1,5 @@
 using System;
+using System.Globalization;
 using RT2012.Extensions;
 using RT2012;
 
@@ -292,7 +293,7 @@ namespace T5_LORMEVEX_PAC_TS.interne.elementbase
             return null;
         }
         /// <summary>
-        /// A double is tried with the current culture, then with '.' replaced by ',', then with ','
+        /// A double is tried with the invariant culture, then with '.' replaced by ',', then with ','
         /// replaced by '.'; unparsable text becomes 0 rather than an error. Types other than double
         /// and int give default(T).
         /// </summary>
@@ -303,11 +304,11 @@ namespace T5_LORMEVEX_PAC_TS.interne.elementbase
             if (type == typeof(double))
             {
                 double ldouble;
-                if (!double.TryParse(ipChaine, out ldouble))
+                if (!double.TryParse(ipChaine, NumberStyles.Float, CultureInfo.InvariantCulture, out ldouble))
                 {
-                    if (!double.TryParse(ipChaine.Replace('.', ','), out ldouble))
+                    if (!double.TryParse(ipChaine.Replace('.', ','), NumberStyles.Float, CultureInfo.InvariantCulture, out ldouble))
                     {
-                        if (!double.TryParse(ipChaine.Replace(',', '.'), out ldouble))
+                        if (!double.TryParse(ipChaine.Replace(',', '.'), NumberStyles.Float, CultureInfo.InvariantCulture, out ldouble))
                         {
                             ldouble = 0;
                         }
