@@ -310,9 +310,9 @@ namespace T5_LORMEVEX_PAC_TS.interne.elementbase
                 lv_Taux_Charge = lv_Pf_act / lv_Pmax;
                 double lv_LR = lv_Pf_act/lv_QpreAuxApel;
 
-                // With IdEcs_Seul set to 1, the auxiliaries are charged for the whole hour; with
-                // 0, only in proportion to the load ratio.
-                lv_Pec = lv_Taux_Charge * this.Paux_Commune + IdEcs_Seul * (1 - lv_Taux_Charge) * this.Paux_Commune;
+                // With IdEcs_Seul set to 1, the auxiliaries are charged for the whole hour;
+                // otherwise only in proportion to the load ratio.
+                lv_Pec = lv_Taux_Charge * this.Paux_Commune + (IdEcs_Seul == 1 ? 1.0 : 0.0) * (1 - lv_Taux_Charge) * this.Paux_Commune;
                 
                 double lv_Pebpcr = lv_Pabs - lv_Pec;
                 // Part load degradation coefficient derived from the minimum continuous load ratio
@@ -381,7 +381,7 @@ namespace T5_LORMEVEX_PAC_TS.interne.elementbase
             Qrest = lv_Qrest_act * Donnees.Rdim;
             // Min with zero keeps only negative values, that is when delivered heat exceeds the
             // electricity used.
-            Phi_Rejet = Donnees.Rdim * System.Math.Min(0d, lv_Pelec_trans + lv_RetProd_Pabs_ouv - Q_fou);
+            Phi_Rejet = Donnees.Rdim * System.Math.Min(0d, lv_Pelec_trans + lv_RetProd_Pabs_ouv - lv_Pf_act);
             Pmax = lv_Pmax;
 
             Qprelec = 0.0;
