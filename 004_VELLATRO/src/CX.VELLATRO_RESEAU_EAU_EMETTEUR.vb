@@ -611,7 +611,7 @@ Public Class VELLATRO_RESEAU_EAU_EMETTEUR
                             ' the same exponent n used when P50 was sized. At P = P50 the excess
                             ' is exactly 50. At P = P50/2 with n 1.3 it is 50·0.5^0.769 ≈ 29.3.
                             fI_Temp_Me_ch = 50 * (fI_PsensCHAreq / fI_P50) ^ (1 / CST.Coef_n(Type_emetteur_ch))
-                            fI_dTeD_rech = (fI_PsensCHAreq / fI_nbgdis_ch) / (1.163 * Me.fi_Qvnom_ch)
+                            fI_dTeD_rech = fI_PsensCHAreq / (1.163 * Me.fi_Qvnom_ch)
                             ' Inverts the logarithmic mean temperature difference. It turns the
                             ' mean excess fI_Temp_Me_ch and the water drop fI_dTeD_rech into the
                             ' supply excess. Example: drop 10 and mean 30 give x = 1/3 and
