@@ -31,15 +31,16 @@ Public Class CX_TRaite
         Dim objReader As New System.IO.StreamReader(file, System.Text.Encoding.UTF8)
         Do While Not objReader.EndOfStream
             Ligne = objReader.ReadLine
-            ' Lines are joined with no separator, so text split across lines runs together in the
-            ' stored values.
-            c_Buffer = c_Buffer + Ligne
+            ' Lines are joined with a space, so text split across lines stays apart in the stored
+            ' values.
+            c_Buffer = c_Buffer + Ligne + " "
         Loop
         objReader.Close()
         objReader.Dispose()
         ' This order is required: a leftover "<?" would be taken as an element opening, and a tab
         ' would stay inside names and values.
         RemoveComment()
+        RemoveDeclaration()
         RemoveTabul()
         TraiteBuffer()
     End Sub
@@ -52,6 +53,25 @@ Public Class CX_TRaite
             ' D is the position of "<?" and F the position of "?>". F + 2 skips both closing
             ' characters, so "a<?x?>b" gives D = 2, F = 5 and leaves "ab".
             c_Buffer = Left$(c_Buffer, D - 1) & Mid$(c_Buffer, F + 2)
+        Loop
+    End Sub
+    Private Sub RemoveDeclaration()
+        ' retire les sections <!-- --> puis les sections <! > (doctype)
+        Dim D As Integer
+        Dim F As Integer
+        D = InStr(1, c_Buffer, "<!--", vbBinaryCompare)
+        Do While D > 0
+            F = InStr(D + 4, c_Buffer, "-->", vbBinaryCompare)
+            If F = 0 Then Exit Do
+            c_Buffer = Left$(c_Buffer, D - 1) & Mid$(c_Buffer, F + 3)
+            D = InStr(D, c_Buffer, "<!--", vbBinaryCompare)
+        Loop
+        D = InStr(1, c_Buffer, "<!", vbBinaryCompare)
+        Do While D > 0
+            F = InStr(D + 2, c_Buffer, ">", vbBinaryCompare)
+            If F = 0 Then Exit Do
+            c_Buffer = Left$(c_Buffer, D - 1) & Mid$(c_Buffer, F + 1)
+            D = InStr(D, c_Buffer, "<!", vbBinaryCompare)
         Loop
     End Sub
     Private Sub RemoveTabul()
@@ -79,7 +99,7 @@ Public Class CX_TRaite
             Name_i = NoeudNom(c_Buffer, Fin, Attr)
             If Fin = 2 Then
                 chemin = RetireNom(chemin, Name_i)
-            ElseIf Fin = 3 Or Fin = 4 Then
+            ElseIf (Fin = 3 And Not chemin = c_Version) Or Fin = 4 Then
                 If chemin = c_Version Then
                     NODE_ENCOURS = NODE_MAITRE
                 Else
@@ -107,7 +127,7 @@ Public Class CX_TRaite
                     chemin = RetireNom(chemin, Name_i)
                 End If
             Else
-                ' The first plain opening tag renames the root itself instead of adding a child.
+                ' The first opening tag that is not self-closed renames the root itself instead of adding a child.
                 ' From then on paths start with that name, not with c_Version.
                 If chemin = c_Version Then
                     NODE_ENCOURS = NODE_MAITRE
@@ -191,14 +211,14 @@ Public Class CX_TRaite
         End If
     End Function
     ''' <summary>
-    ''' Takes the first "&lt;" and the first "&gt;" in the buffer. L is the tag text without
+    ''' Takes the first "&lt;" and the first "&gt;" after it. L is the tag text without
     ''' brackets. On return, Ligne is consumed through that "&gt;".
     ''' </summary>
     Private Function NoeudNom(ByRef Ligne As String, ByRef DebFin As Integer, ByRef Attr As Collection) As String
         NoeudNom = ""
         Dim D As Integer = Balise_ouverture(Ligne)
-        Dim F As Integer = Balise_fermeture(Ligne)
-        Dim L As String = Mid$(Ligne, D + 1, (F - D) - 1)
+        Dim F As Integer = InStr(D + 1, Ligne, ">", vbBinaryCompare)
+        Dim L As String = If(D > 0, Mid$(Ligne, D + 1, (F - D) - 1), "")
         Dim i As Integer
         Dim LL As String = Mid$(Ligne, D + 1, F - D)
         i = Balise_slash(LL)
@@ -251,7 +271,7 @@ Public Class CX_TRaite
         Dim Attr As Object
         Dim Lattr As CX_ATTRIBUT
         A = New Collection
-        Chaine = noeud
+        Chaine = QuotesSimples(noeud)
         ' neutralisation du '="' remplacement par '? ' en ne traitant que le premier rencontré'="' associé au '"'
         Do
             If InStr(1, Chaine, "=""", vbBinaryCompare) > 0 Then Mid$(Chaine, InStr(1, Chaine, "=""", vbBinaryCompare), 2) = "? "
@@ -271,6 +291,27 @@ Public Class CX_TRaite
         A = Nothing
         Lattr = Nothing
     End Function
+    Private Function QuotesSimples(ByVal Chaine As String) As String
+        ' remplace les délimiteurs ' des valeurs d'attributs par "? " et "?"
+        Dim P As Integer = 1
+        Dim F As Integer
+        Do While P < Len(Chaine)
+            If Mid$(Chaine, P, 1) = """" Then
+                F = InStr(P + 1, Chaine, """", vbBinaryCompare)
+                If F = 0 Then Exit Do
+                P = F + 1
+            ElseIf Mid$(Chaine, P, 2) = "='" Then
+                F = InStr(P + 2, Chaine, "'", vbBinaryCompare)
+                If F = 0 Then Exit Do
+                Mid$(Chaine, P, 2) = "? "
+                Mid$(Chaine, F, 1) = "?"
+                P = F + 1
+            Else
+                P = P + 1
+            End If
+        Loop
+        Return Chaine
+    End Function
     Friend Sub save(ByRef file As String) ' écriture dans un fichier xml 
         Dim MyFileNumber As Integer = FreeFile()
         Dim Ligne As String = ""
@@ -285,10 +326,10 @@ Public Class CX_TRaite
         Dim MyFileNumber As Integer = FreeFile()
         Dim Ligne As String = ""
         Dim objWriter As New System.IO.StreamWriter(file, False, System.Text.Encoding.UTF8)
-        ' The stylesheet reference is written before the XML declaration. The path is used exactly
+        ' The stylesheet reference is written after the XML declaration. The path is used exactly
         ' as given.
+        objWriter.WriteLine("<?xml version=""1.0"" encoding=""utf-8"" ?>")
         objWriter.WriteLine("<?xml-stylesheet type=""text/xsl"" href=""" & FileXslnoPtah & """?>")
-        objWriter.WriteLine("<?xml version=""1.0"" encoding=""iso-8859-1"" ?>")
         objWriter.WriteLine(node.ToXml())
         objWriter.Close()
         objWriter.Dispose()
