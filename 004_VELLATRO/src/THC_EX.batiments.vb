@@ -645,6 +645,8 @@ Public Class VELLATRO_BATIMENT
 		ft_Ubat_max = 0
 		fT_Ubat_Cep_Ref = 0
 		fT_Ubat = 0
+		fT_Hv_hors_permea_moyen = 0
+		ft_Hv_total_moyen = 0
 		For i = 1 To c_PVS.Count
 			c_PVS.Item(i).Clear()
 		Next i
