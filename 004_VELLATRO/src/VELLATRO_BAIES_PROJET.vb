@@ -43,10 +43,10 @@ Public Class VELLATRO_BAIES_PROJET
     Private Function GetByName(ByVal index As String) As Short
         Dim i As Short = 0
         Dim j As Short = 0
-        Do
+        Do While ((j = 0) And (i < List.Count))
             i = CShort(i + 1)
             If LCase(Me.Item(i).name) = LCase(index) Then j = i
-        Loop Until ((j > 0) Or (i = List.Count))
+        Loop
         Return j
     End Function
     Public Sub Add(ByRef MyPAROI As VELLATRO_BAIE_PROJET)
@@ -74,10 +74,10 @@ Public Class VELLATRO_BAIES_PROJET
     Friend Sub FromXML(ByVal Nodes As Collection)
         ' lecture des fichiers xml
         Dim i As Short
-        ' Item(i + 1) only addresses the entry just appended when the list starts empty.
+        ' Item(List.Count) is the entry just appended.
         For i = 0 To CShort((Nodes.Count - 1))
             List.Add(New VELLATRO_BAIE_PROJET)
-            With Me.Item(i + 1)
+            With Me.Item(List.Count)
                 .FromXML(CType(Nodes.Item(i + 1), CX_node))
             End With
         Next
