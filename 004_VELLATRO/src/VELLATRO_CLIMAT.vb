@@ -348,13 +348,13 @@ Public Class VELLATRO_CLIMAT
     End Sub
 
     ''' <summary>
-    ''' Sums hourly Tei and Teau per month. When IMOIS reaches a month whose sum is still zero, the
-    ''' previous month is averaged over ft_NBHM hours. Its length in days is hours divided by 24,
+    ''' Sums hourly Tei and Teau per month. When IMOIS reaches a month whose previous month has no
+    ''' length yet, that month is averaged over ft_NBHM hours. Its length in days is hours divided by 24,
     ''' e.g. 744 hours gives 31.
     ''' </summary>
     Private Sub m_Tei_mois()
-        ' A month counts as new only while its sum is zero. IMOIS 1 never closes a previous month.
-        If Tei_mois(IMOIS) = 0 And IMOIS > 1 Then
+        ' A month counts as new only while the previous month has no length. IMOIS 1 never closes a previous month.
+        If Duree_mois(IMOIS - 1) = 0 And IMOIS > 1 Then
             Tei_mois(IMOIS - 1) = Tei_mois(IMOIS - 1) / ft_NBHM
             Theta_Cw(IMOIS - 1) = Theta_Cw(IMOIS - 1) / ft_NBHM
             Duree_mois(IMOIS - 1) = ft_NBHM / 24
@@ -369,8 +369,8 @@ Public Class VELLATRO_CLIMAT
         End If
         If Err_Renamed = "0020 EOF" Then
             ' ft_NBHM - 1 leaves out the count added by this call, which read no new record.
-            Tei_mois(IMOIS) = Tei_mois(IMOIS) / (ft_NBHM - 1)
-            Theta_Cw(IMOIS) = Theta_Cw(IMOIS) / (ft_NBHM - 1)
+            Tei_mois(IMOIS) = (Tei_mois(IMOIS) - Tei) / (ft_NBHM - 1)
+            Theta_Cw(IMOIS) = (Theta_Cw(IMOIS) - Teau) / (ft_NBHM - 1)
             Duree_mois(IMOIS) = (ft_NBHM - 1) / 24
         End If
     End Sub
