@@ -45,10 +45,10 @@ Public Class VELLATRO_CTAS
     Private Function GetByName(ByVal index As String) As Short
         Dim i = 0S
         Dim j = 0S
-        Do
+        Do While j = 0 And i < List.Count
             i = i + 1
             If LCase$(Item(i).name) = LCase$(index) Then j = i
-        Loop Until j > 0 Or i = List.Count
+        Loop
         GetByName = j
     End Function
     Public Sub Add(ByRef MyCTA As VELLATRO_CTA)
@@ -79,14 +79,13 @@ Public Class VELLATRO_CTAS
     End Function
 
     ''' <summary>
-    ''' Expects an empty list, since Me(i + 1) reaches the entry just added only when positions
-    ''' start at 1. Nodes is also 1-based, hence Nodes(i + 1).
+    ''' Me(List.Count) is the entry just added. Nodes is 1-based, hence Nodes(i + 1).
     ''' </summary>
     Friend Sub FromXML(Nodes As Collection)
         Dim i As Short
         For i = 0 To Nodes.Count - 1
             List.Add(New VELLATRO_CTA)
-            Me(i + 1).FromXML(Nodes(i + 1))
+            Me(List.Count).FromXML(Nodes(i + 1))
         Next
     End Sub
 
