@@ -48,6 +48,7 @@ Public Class VELLATRO_ECLAIRAGES
     Private Function GetByName(ByVal index As String) As Short
         Dim i = 0S
         Dim j = 0S
+        If List.Count = 0 Then Return 0S
         Do
             i = i + 1
             If LCase$(Item(i).name) = LCase$(index) Then j = i
@@ -85,14 +86,13 @@ Public Class VELLATRO_ECLAIRAGES
     End Function
 
     ''' <summary>
-    ''' Assumes the list starts empty, so that Me(i + 1) is the entry just added. Nodes is read
-    ''' 1-based.
+    ''' Me(List.Count) is the entry just added. Nodes is read 1-based.
     ''' </summary>
     Friend Sub FromXML(Nodes As Collection)
         Dim i As Short
         For i = 0 To Nodes.Count - 1
             List.Add(New VELLATRO_ECLAIRAGE)
-            Me(i + 1).FromXML(Nodes(i + 1))
+            Me(List.Count).FromXML(Nodes(i + 1))
         Next
     End Sub
 
