@@ -649,7 +649,7 @@ Public Class VELLATRO_GENERATION
             ' fT_Type_generateur is the code divided by 100. fT_Spe_Type_Generateur is the last
             ' three digits for codes above 999, else the last two. Example: 1205 gives 205 and 905
             ' gives 5.
-            c_GENERATEURS.Item(k).fT_Type_generateur = c_GENERATEURS.Item(k).Type_generateur / 100
+            c_GENERATEURS.Item(k).fT_Type_generateur = c_GENERATEURS.Item(k).Type_generateur \ 100
             If c_GENERATEURS.Item(k).Type_generateur > 999 Then
                 c_GENERATEURS.Item(k).fT_Spe_Type_Generateur = c_GENERATEURS.Item(k).Type_generateur Mod 1000
             Else
@@ -893,9 +893,9 @@ Public Class VELLATRO_GENERATION
 
                 m_Calcul_Consommation_Autres_generateurs_ch_an()
                 For k = 1 To c_GENERATEURS.Count
-                    ' Compares the raw Type_generateur code, not the family fT_Type_generateur.
+                    ' Compares the family fT_Type_generateur, so heat pumps are left out.
                     ' Cooling generators are left out.
-                    If c_GENERATEURS.Item(k).Type_generateur <> 9 And c_GENERATEURS.Item(k).fT_is_FR = False Then
+                    If c_GENERATEURS.Item(k).fT_Type_generateur <> 9 And c_GENERATEURS.Item(k).fT_is_FR = False Then
                         c_GENERATEURS.Item(k).m_consommation_auxilliaires_GENERATEUR_COMBUSTION_ch_ecs_an()
                     End If
                 Next
@@ -2283,14 +2283,14 @@ Public Class VELLATRO_GENERATION
 
             .fI_mois = fI_mois_1
             'convertir en wh
-            tab_Q = .fI_Q_CH
+            tab_Q = CType(.fI_Q_CH.Clone, Double())
             ' Monthly totals are multiplied by 1000 for the solar calculation and divided back by
             ' 1000 below.
             For i As Int16 = 1 To 12
                 tab_Q(i) = tab_Q(i) * 1000
             Next
             .fI_Q_CH = tab_Q
-            tab_Q = .fI_Q_ECS
+            tab_Q = CType(.fI_Q_ECS.Clone, Double())
             For i As Int16 = 1 To 12
                 tab_Q(i) = tab_Q(i) * 1000
             Next
@@ -2370,6 +2370,7 @@ Public Class VELLATRO_GENERATION
                         Else
                             .fT_Part_Global_totale_ch = 0
                         End If
+                        .fI_puis_a_fournir_ch = 0
                     End If
                 End With
             Next
@@ -2515,7 +2516,7 @@ Public Class VELLATRO_GENERATION
                                 temp(b, z) = temp(b, z) + .fI_puis_a_fournir_ecs_z(b, z)
                                 .fI_puis_a_fournir_ecs_z_an = temp
                                 OUT.Add_Energies_requises(b, z, OUT.p_ECS, .fI_puis_a_fournir_ecs_z(b, z))
-                                OUT.Add_Generation_EF_CH_KiloWatt(b, OUT.p_ECS, .Energie_ch, Somme_matrice2D(.fI_puis_a_fournir_ecs_z))
+                                OUT.Add_Generation_EF_CH_KiloWatt(b, OUT.p_ECS, .Energie_ch, .fI_puis_a_fournir_ecs_z(b, z))
                             End If
                         End If
                     End With
@@ -2599,10 +2600,10 @@ Public Class VELLATRO_GENERATION
 
                     If fI_ECS_Flag_bat_generation = 1 Then
 
-                        .Add_synthese_KiloWatt(b, .synt_perte_totale_gene, (fI_Pdis_perdu_fr(b, z) + fI_Pdis_recuperable_fr(b, z) + fI_Pdis_perdu_ch(b, z) + fI_Pdis_recuperable_ch(b, z) + fI_ECS_Qdw_generation_z_an(b, z) + fI_Perte_totale_generation(b, z) + (fI_solaire_ecs_Qdwsa * fI_ECS_Cle_puiss_generation_z(b, z))))
+                        .Add_synthese_KiloWatt(b, .synt_perte_totale_gene, (fI_Pdis_perdu_fr(b, z) + fI_Pdis_recuperable_fr(b, z) + fI_Pdis_perdu_ch(b, z) + fI_Pdis_recuperable_ch(b, z) + fI_ECS_Qdw_generation_z_h(b, z) + fI_Perte_totale_generation(b, z) + (fI_solaire_ecs_Qdwsa * fI_ECS_Cle_puiss_generation_z(b, z))))
                     Else
 
-                        .Add_synthese_KiloWatt(b, .synt_perte_totale_gene, (fI_Pdis_perdu_fr(b, z) + fI_Pdis_recuperable_fr(b, z) + fI_Pdis_perdu_ch(b, z) + fI_Pdis_recuperable_ch(b, z) + fI_ECS_Qdw_generation_z_an(b, z) + fI_Perte_totale_generation(b, z) + (fI_solaire_ecs_Qdwsa * fI_ECS_Cle_surf_generation_z(b, z))))
+                        .Add_synthese_KiloWatt(b, .synt_perte_totale_gene, (fI_Pdis_perdu_fr(b, z) + fI_Pdis_recuperable_fr(b, z) + fI_Pdis_perdu_ch(b, z) + fI_Pdis_recuperable_ch(b, z) + fI_ECS_Qdw_generation_z_h(b, z) + fI_Perte_totale_generation(b, z) + (fI_solaire_ecs_Qdwsa * fI_ECS_Cle_surf_generation_z(b, z))))
                     End If
                 End With
 
@@ -2832,6 +2833,8 @@ Public Class VELLATRO_GENERATION
         End If
 
 
+        Dim puiss_ch_cascade As Double = puiss_a_fournir_ch_totale
+        Dim puiss_fr_cascade As Double = puiss_a_fournir_fr_totale
         For k = 2 To c_GENERATEURS.Count
             With c_GENERATEURS.Item(k)
                 ' Heating is filled in order, each generator up to Pn × Nb_identique.
@@ -2849,16 +2852,16 @@ Public Class VELLATRO_GENERATION
             With c_GENERATEURS.Item(k)
 
                 If .fT_is_CH Then
-                    If puiss_a_fournir_ch_totale > 0 Then
-                        .fT_Part_Global_totale_ch = (.fI_puis_a_fournir_ch * .Nb_identique) / puiss_a_fournir_ch_totale
+                    If puiss_ch_cascade > 0 Then
+                        .fT_Part_Global_totale_ch = .fI_puis_a_fournir_ch / puiss_ch_cascade
                     Else
                         .fT_Part_Global_totale_ch = 0
                     End If
                 End If
 
                 If .fT_is_FR Then
-                    If puiss_a_fournir_fr_totale > 0 Then
-                        .fT_Part_Global_totale_fr = (.fI_puis_a_fournir_fr * .Nb_identique) / puiss_a_fournir_fr_totale
+                    If puiss_fr_cascade > 0 Then
+                        .fT_Part_Global_totale_fr = .fI_puis_a_fournir_fr / puiss_fr_cascade
                     Else
                         .fT_Part_Global_totale_fr = 0
                     End If
