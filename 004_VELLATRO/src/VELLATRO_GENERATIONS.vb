@@ -104,7 +104,7 @@ Public Class VELLATRO_GENERATIONS
         ' Records are appended to any already present. Nodes is 1-based, hence i + 1.
         For i = 0 To Nodes.Count - 1
             List.Add(New VELLATRO_GENERATION)
-            gen = Me(i + 1)
+            gen = Me(List.Count)
             node = Nodes(i + 1)
             gen.FromXML(node)
         Next i
