@@ -960,6 +960,7 @@ Public Class VELLATRO_GROUPE
         Dim lI_Tsat As Double
         For I = 1 To c_EMISSIONS.Count
             Dim sT_EMISSION As VELLATRO_EMISSION = c_EMISSIONS(I)
+            sT_Plat = 0
             If sT_EMISSION.id_DAV = 0 Then
                 If fI_Fsysc_f < 0 Then lI_Tsat = sT_EMISSION.fI_Tsat_fr Else lI_Tsat = CST.Tsat_ch
                 ' The coil's saturation humidity uses the emitter's fI_Tsat_fr only when the group
@@ -1925,6 +1926,7 @@ Public Class VELLATRO_GROUPE
         Next I
         fT_Meagr = 0
         fT_b_equiv = 0
+        fT_Q4pa_gr = 0
         For I = 1 To c_VENTILATIONS.Count
             fT_Q4pa_gr = fT_Q4pa_gr + c_VENTILATIONS(I).fT_Q4pa_v * fT_ATbat_groupe * c_VENTILATIONS(I).Agr_v / c_AGr 'en m3/h.m2
             fT_Meagr = fT_Meagr + c_VENTILATIONS(I).fT_Meagr_v * c_VENTILATIONS(I).Agr_v ' modif d_04_2015
@@ -2571,6 +2573,9 @@ Public Class VELLATRO_GROUPE
     Private Sub m_Calcule_Energie_requise_par_les_Emetteurs_avec_perte_au_dos()
         Dim I As Short
 
+        fI_EnRequis_ch = 0
+        fI_EnRequis_fr = 0
+
         For I = 1 To c_EMISSIONS.Count
             Dim sT_EMISSION As VELLATRO_EMISSION = c_EMISSIONS(I)
 
@@ -2592,8 +2597,6 @@ Public Class VELLATRO_GROUPE
             End If
             If sT_EMISSION.Type_emetteur_ch = 7 Then sT_EMISSION.Xb = 0  ' installation electique direct
             '------true need or dissipation----------
-            fI_EnRequis_ch = 0
-            fI_EnRequis_fr = 0
 
             If fI_Fsysc_f < 0 Then
                 If sT_EMISSION.ratio_emission_fr <> 0 Then
