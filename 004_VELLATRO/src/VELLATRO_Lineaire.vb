@@ -49,7 +49,7 @@ Public Class VELLATRO_LINEAIRE
 
     ''' <summary>
     ''' Commas are turned into dots because Val only reads a dot as the decimal point; "0,45" would
-    ''' otherwise read as 0. S_op_c and S_op_e are not read here and keep their current values.
+    ''' otherwise read as 0. S_op_c and S_op_e are read back from the values ToXml writes.
     ''' </summary>
     Friend Sub FromXML(ByRef node As CX_node)
         With Me
@@ -60,10 +60,8 @@ Public Class VELLATRO_LINEAIRE
             .b = Val(Replace(node.Fieldnode("b").value, ",", "."))
             .c_ori = Val(node.Fieldnode("ori").value)
         End With
-        node.Nodes.Add(New CX_node)
-        node.Nodes(node.Nodes.Count).SetValues("S_op_c", Str(c_S_op_c))
-        node.Nodes.Add(New CX_node)
-        node.Nodes(node.Nodes.Count).SetValues("S_op_e", Str(c_S_op_e))
+        c_S_op_c = Val(Replace(node.Fieldnode("S_op_c").value, ",", "."))
+        c_S_op_e = Val(Replace(node.Fieldnode("S_op_e").value, ",", "."))
 
     End Sub
 
