@@ -1639,7 +1639,7 @@ End Sub
                                 flag_ch_fr_ch_zone2 = True
 
                                 .I_reseau_Humidification = c_GENERATIONS.Item(l)
-                                surf_ech = c_GENERATIONS.Item(l).fI_Surface_fr
+                                surf_ech = c_GENERATIONS.Item(l).fI_Surface_ch
                                 surf_ech(b, g) = Me.c_BATIMENTS.Item(b).ZONES.Item(g).ft_Az
                                 c_GENERATIONS.Item(l).fI_Surface_ch = surf_ech
 
@@ -1892,7 +1892,7 @@ End Sub
 
         End If
 
-        Dim moyenne_processus As Double
+        Static moyenne_processus As Double
         If CLIMAT.IHJ = 1 Then     ' calcul moyenne des sommes de temperature sur un seul passage par jour
             moyenne_processus = 0.0#
             For j = 1 To 28
