@@ -106,6 +106,8 @@ Public Class VELLATRO_PV
         noeud.name = "PHOTOVOLTAIQUE"
 
         noeud.Nodes.Add(New CX_node)
+        noeud.Nodes.Item(noeud.Nodes.Count).SetValues("Name", c_name)
+        noeud.Nodes.Add(New CX_node)
         ' Nodes is indexed from 1, so Item(Count) is the child just added. Str always writes a
         ' period as the decimal sign, with a leading space for values that are not negative.
         noeud.Nodes.Item(noeud.Nodes.Count).SetValues("Rs", Str(c_RS))
