@@ -99,10 +99,9 @@ Public Class VELLATRO_PVS
 
     Friend Sub FromXML(ByVal Nodes As Collection)
         For i As Int16 = 0 To CShort(Nodes.Count - 1)
-            ' Entries are appended. Item(i + 1) is the entry just added only when the list started
-            ' empty.
+            ' Entries are appended. Item(List.Count) is the entry just added.
             List.Add(New VELLATRO_PV)
-            Item(i + 1).FromXML(CType(Nodes.Item(i + 1), CX_node))
+            Item(List.Count).FromXML(CType(Nodes.Item(i + 1), CX_node))
         Next
 
     End Sub
