@@ -491,6 +491,7 @@ Public Class VELLATRO_Reseau_eau_INTER
                         ' raised to 1/fi_Coef_n_ch, so m_Calcul_UL_ch must have run first.
                         Case 1
                             '--------------Chaudière---------------------
+                            If fi_Coef_n_ch <> 0 Then
                             fi_Pm = 50 * (fI_En_Requis_ch / fI_P50) ^ (1 / fi_Coef_n_ch)
 
                             ' Temperature drop across the emitters for this demand and flow. The
@@ -514,6 +515,7 @@ Public Class VELLATRO_Reseau_eau_INTER
                             fi_Delta_T_distrib = fi_Qvnom_ch
                             '
                             fi_Tm = (fi_TetaD_ch + fi_TetaR_ch) / 2
+                            End If
                             '
                             '
                         Case 2
