@@ -89,6 +89,7 @@ Public Class VELLATRO_SOLAIRES_CHAUFFE_EAUX
 
         i = 0
         tmem = 0
+        If List.Count = 0 Then Return 0
         Do
             i = i + 1
             If LCase(Me.Item(i).name) = LCase(index) Then tmem = i
@@ -132,7 +133,7 @@ Public Class VELLATRO_SOLAIRES_CHAUFFE_EAUX
         For i = 0 To Nodes.Count - 1
 
             Me.List.Add(New VELLATRO_SOLAIRE_CHAUFFE_EAU)
-            Me.Item(i + 1).FromXML(CType(Nodes.Item(i + 1), CX_node))
+            Me.Item(Me.List.Count).FromXML(CType(Nodes.Item(i + 1), CX_node))
         Next
     End Sub
 
