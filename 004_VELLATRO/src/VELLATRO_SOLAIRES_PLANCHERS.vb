@@ -72,6 +72,7 @@ Public Class VELLATRO_SOLAIRES_PLANCHERS
 
         i = 0
         tmem = 0
+        If List.Count = 0 Then Return 0
         Do
             i = i + 1
             If LCase(Me.Item(i).name) = LCase(index) Then tmem = i
@@ -115,7 +116,7 @@ Public Class VELLATRO_SOLAIRES_PLANCHERS
         For i = 0 To Nodes.Count - 1
 
             Me.List.Add(New VELLATRO_SOLAIRE_PLANCHER)
-            Me.Item(i + 1).FromXML(CType(Nodes.Item(i + 1), CX_node))
+            Me.Item(List.Count).FromXML(CType(Nodes.Item(i + 1), CX_node))
         Next
     End Sub
 
