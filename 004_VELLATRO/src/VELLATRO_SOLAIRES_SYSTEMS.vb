@@ -57,6 +57,7 @@ Public Class VELLATRO_SOLAIRES_SYSTEMS
 
         i = 0
         tmem = 0
+        If List.Count = 0 Then Return 0
         Do
             i = i + 1
             If LCase(Me.Item(i).name) = LCase(index) Then tmem = i
@@ -100,7 +101,7 @@ Public Class VELLATRO_SOLAIRES_SYSTEMS
         For i = 0 To Nodes.Count - 1
 
             Me.List.Add(New VELLATRO_SOLAIRE_SYSTEM)
-            Me.Item(i + 1).FromXML(CType(Nodes.Item(i + 1), CX_node))
+            Me.Item(Me.List.Count).FromXML(CType(Nodes.Item(i + 1), CX_node))
         Next
     End Sub
 
