@@ -220,11 +220,11 @@ Public Class VELLATRO_SOLAIRE_STOCKAGE
         c_Appoint_integre = Val(node.Fieldnode("Appoint_integre").value)
         c_Calcul_Faux = Val(node.Fieldnode("Calcul_faux").value)
         c_Faux = Val(Replace(node.Fieldnode("Faux").value, ",", "."))
-        c_Vap = Val(node.Fieldnode("Vap").value)
+        c_Vap = Val(Replace(node.Fieldnode("Vap").value, ",", "."))
         c_Ind_VC_HVC = Val(node.Fieldnode("Ind_VC_HVC").value)
         c_usage = Val(node.Fieldnode("Usage").value)
-        c_Lsatot = Val(node.Fieldnode("Lsatot").value)
-        c_Lsahvc = Val(node.Fieldnode("Lsahvc").value)
+        c_Lsatot = Val(Replace(node.Fieldnode("Lsatot").value, ",", "."))
+        c_Lsahvc = Val(Replace(node.Fieldnode("Lsahvc").value, ",", "."))
     End Sub
 
     Friend Sub m_Init()
