@@ -652,7 +652,7 @@ Public Class VELLATRO_SOLAIRE_SYSTEM
                                 ElseIf .Appoint_integre = 2 Then
                                     .fI_Qgw_part_appoint = .Vn * .fT_Cr * 45 * fI_NjOcc(mois)
                                 End If
-                                .fI_Qgw_part_appoint = .Vn * .fT_Cr * 45 * fI_NjOcc(mois)
+                                If .Appoint_integre <> 0 Then .fI_Qgw_part_appoint = .Vn * .fT_Cr * 45 * fI_NjOcc(mois)
 
                             Case 3, 4 'collectif par réseau
                                 If .Appoint_integre = 0 Then ' dans le cas ou le stockage n'est pas un appoint 
