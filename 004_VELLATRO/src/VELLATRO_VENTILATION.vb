@@ -1281,13 +1281,11 @@ Public Class VELLATRO_VENTILATION
 
                     'Tolerance parameter
                     If (Math.Abs(b) > 0.1) Then
-                        ' Int truncates toward zero, so with NSIG = 2 (EPS2 = 0.01) TOL stays 0
-                        ' until |b| reaches 100. For example, b = 250 gives TOL = 2, and |b| <=
-                        ' 0.1 always gives TOL = 0. With TOL at 0, the search stops only on |f(b)|
-                        ' <= EPS or after Maxfn evaluations.
-                        TOL = Int(EPS2 * Math.Abs(b))
+                        ' TOL is relative to b. With NSIG = 2 (EPS2 = 0.01), b = 250 gives
+                        ' TOL = 2.5, and |b| <= 0.1 gives TOL = 0.001.
+                        TOL = EPS2 * Math.Abs(b)
                     Else
-                        TOL = Int(EPS2 * 0.1)
+                        TOL = EPS2 * 0.1
                     End If
 
                     'MBIS is half the interval (B,C)
