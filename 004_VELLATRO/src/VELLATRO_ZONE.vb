@@ -854,7 +854,7 @@ Public Class VELLATRO_ZONE
             m_Calcule_duree_hebdo_ecs()
         End If
         ' Outdoor air density from the ideal-gas law for humid air at Tei and Wei.
-        Ro_e = CST.Patm / CST.Rv / (CST.DeltaG + CLIMAT.Wei) / (CLIMAT.Tei + 273.5)
+        Ro_e = CST.Patm / CST.Rv / (CST.DeltaG + CLIMAT.Wei) / (CLIMAT.Tei + 273.15)
         fi_Qw_rec = 0
         For Jg = 1 To Me.c_GROUPES.Count
             ' Groups start from the inner pressure found at the previous step.
@@ -1416,7 +1416,7 @@ Public Class VELLATRO_ZONE
         fI_Wimoyenne = fI_Wimoyenne / fT_volume
         ' Indoor density from the ideal-gas law for humid air, used for outgoing leakage and inlet
         ' flows.
-        Ro_i = CST.Patm / CST.Rv / (CST.DeltaG + fI_Wimoyenne) / (fI_Timoyenne + 273.5)
+        Ro_i = CST.Patm / CST.Rv / (CST.DeltaG + fI_Wimoyenne) / (fI_Timoyenne + 273.15)
     End Sub
 
     '   procedure privee
@@ -1564,7 +1564,7 @@ Public Class VELLATRO_ZONE
                 ElseIf .TypeGroupe = 2 Then 'extraction
                     ' An extraction group receives the net flow its own balance lacks, clipped at
                     ' zero.
-                    .fI_Qmarecu = Max(0, -(.fI_QmaRep + .fI_Qmdefentr + .fI_Qmdefextr + .fI_Qmententr + .fI_Qmentextr) + .fI_QmaSou)
+                    .fI_Qmarecu = Max(0, -(.fI_QmaRep + .fI_Qmdefentr + .fI_Qmdefextr + .fI_Qmententr + .fI_Qmentextr + .fI_QmaSou))
                     SMQArecu = SMQArecu + .fI_Qmarecu
 
                 End If
@@ -1738,9 +1738,9 @@ Public Class VELLATRO_ZONE
                     End If
 
                     If (Abs(b) > 0.1) Then
-                        TOL = Int(PREC * Abs(b))
+                        TOL = PREC * Abs(b)
                     Else
-                        TOL = Int(PREC * 0.1)
+                        TOL = PREC * 0.1
                     End If
                     ctemp = (c - b) * 0.5
                     TSTTOL = False
@@ -1988,23 +1988,29 @@ Public Class VELLATRO_ZONE
 
         Dim jgr, jj, jcta As Short
         Dim TMbRep, WMbRep As Double
-        Dim fi_ChekBidon As Short
+        Dim fi_ChekBidon, fi_NbCle As Short
         '   modifié le 09/06/2017
         For jcta = 1 To c_CTAS.Count
             TMbRep = 0
             WMbRep = 0
             fi_ChekBidon = 0
+            fi_NbCle = 0
             For jgr = 1 To c_GROUPES.Count
                 For jj = 1 To c_GROUPES.Item(jgr).VENTILATIONS.Count
                     If c_CTAS.Item(jcta).id = c_GROUPES.Item(jgr).VENTILATIONS.Item(jj).Id_CTA Then
                         '   modifié le 09/06/2017
                         fi_ChekBidon = fi_ChekBidon + 1
                         If c_GROUPES.Item(jgr).VENTILATIONS.Item(jj).fI_clerep <> 0 Then
+                            If fi_NbCle = 0 Then
+                                TMbRep = 0
+                                WMbRep = 0
+                            End If
+                            fi_NbCle = fi_NbCle + 1
                             ' These are key-weighted sums, so the result is a mean only when the
                             ' keys of one AHU add up to 1.
                             TMbRep = TMbRep + c_GROUPES.Item(jgr).fI_Ti * c_GROUPES.Item(jgr).VENTILATIONS.Item(jj).fI_clerep
                             WMbRep = WMbRep + c_GROUPES.Item(jgr).fI_Wi * c_GROUPES.Item(jgr).VENTILATIONS.Item(jj).fI_clerep
-                        Else
+                        ElseIf fi_NbCle = 0 Then
                             TMbRep = fI_Timoyenne
                             WMbRep = fI_Wimoyenne
                         End If
@@ -2361,12 +2367,14 @@ Public Class VELLATRO_ZONE
             c_CTAS.Item(jcta).fi_QvaSouSpec_inoc = 0
             c_CTAS.Item(jcta).fi_QvaRepSpec_inoc = 0
             For jgr = 1 To c_GROUPES.Count
-                c_GROUPES.Item(jgr).fi_QvaSouffle_mini = 0
-                c_GROUPES.Item(jgr).fi_QvaRepris_mini = 0
-                c_GROUPES.Item(jgr).fi_QvaSouffle_mini_inoc = 0
-                c_GROUPES.Item(jgr).fi_QvaRepris_mini_inoc = 0
-                c_GROUPES.Item(jgr).fi_QvaSouffle_maxi = 0
-                c_GROUPES.Item(jgr).fi_QvaRepris_maxi = 0
+                If jcta = 1 Then
+                    c_GROUPES.Item(jgr).fi_QvaSouffle_mini = 0
+                    c_GROUPES.Item(jgr).fi_QvaRepris_mini = 0
+                    c_GROUPES.Item(jgr).fi_QvaSouffle_mini_inoc = 0
+                    c_GROUPES.Item(jgr).fi_QvaRepris_mini_inoc = 0
+                    c_GROUPES.Item(jgr).fi_QvaSouffle_maxi = 0
+                    c_GROUPES.Item(jgr).fi_QvaRepris_maxi = 0
+                End If
                 With c_GROUPES.Item(jgr)
                     For je = 1 To .VENTILATIONS.Count
                         If .VENTILATIONS.Item(je).Id_CTA = c_CTAS.Item(jcta).id Then
@@ -2767,7 +2775,7 @@ Public Class VELLATRO_ZONE
                     ' Appends to the shared error text instead of stopping.
                     CST.MsgERR = CST.MsgERR & "01- Erreur - GROUPE Les locaux d'entrée d'air doivent être toujours équipés d'un système de chauffage" & vbCrLf
                 End If
-            ElseIf c_GROUPES.Item(jgr).TypeGroupe = 2 Then
+            ElseIf c_GROUPES.Item(jgr).TypeGroupe = 2 And ir_choix > 0 Then
 
 
                 If Not (c_GROUPES.Item(jgr).fT_Flag_Emetteur_froid) Then
@@ -3006,8 +3014,8 @@ Public Class VELLATRO_ZONE
                             End If
                         End If
 
-                        fi_Qmaj = fi_Qmaj + fi_QmaGrCTAs + fi_Qvaj + fi_Qprendssousurplusj
                     Next je
+                    fi_Qmaj = fi_QmaGrCTAs + fi_Qvaj + fi_Qprendssousurplusj
                     For je = 1 To c_GROUPES.Item(jgrv).EMISSIONS.Count
                         If c_GROUPES.Item(jgrv).EMISSIONS.Item(je).id_DAV = CTAS.Item(jctav).id Then
                             ' The flow above the group's supply is shared equally among its
@@ -3016,7 +3024,7 @@ Public Class VELLATRO_ZONE
                             c_GROUPES.Item(jgrv).EMISSIONS.Item(je).fI_QmarecircBatt = (fi_Qmaj - c_GROUPES.Item(jgrv).fI_QmaSou) / fi_nbv
                         End If
                     Next je
-                    fi_QmaCTa = fi_Qmaj
+                    fi_QmaCTa = fi_QmaCTa + fi_Qmaj
                 Next jgrv
                 '   modifié le 17/08/2015
 
