@@ -75,7 +75,7 @@ Public Class VELLATRO_ZONES
         Dim i As Short 'Conta los elementos
         For i = 0 To Nodes.Count - 1
             List.Add(New VELLATRO_ZONE)
-            Item(i + 1).FromXML(Nodes(i + 1))
+            Item(List.Count).FromXML(Nodes(i + 1))
         Next
     End Sub
 End Class
