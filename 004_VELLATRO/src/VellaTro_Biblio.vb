@@ -31,7 +31,7 @@ Module VELLATRO_BIBLIO
         i = 1 : j = 0
         Do
             pos = InStr(i, Chaine, "/")
-            If pos > 1 Then
+            If pos > 0 Then
                 j = j + 1
                 ReDim Preserve XX(j)
                 XX(j) = Trim(Mid(Chaine, i, pos - i))
@@ -42,7 +42,7 @@ Module VELLATRO_BIBLIO
                 XX(j) = Trim(Mid(Chaine, i, Len(Chaine) + 1 - i))
                 i = pos + 1
             End If
-        Loop Until pos <= 1 Or pos = Len(Chaine)
+        Loop Until pos = 0 Or pos = Len(Chaine)
         ' Typed 1 gives Integer, 2 gives Double and anything else gives the trimmed strings. Only
         ' the Double branch turns a comma into a point, so "1,5/2/" gives 1.5 and 2 with Typed 2.
         If Typed = 1 Then
@@ -80,8 +80,8 @@ Module VELLATRO_BIBLIO
         n = 1
         ii = 0
         j = ""
-        ' Chaine is ByRef, so the caller's string also gains this trailing slash.
-        Chaine = Chaine + "/"
+        ' Chaine is ByRef, so the caller's string, when not empty, also gains this trailing slash.
+        If Len(Chaine) > 0 Then Chaine = Chaine + "/"
 
         Do
             i = InStr(n, Chaine, "/")
