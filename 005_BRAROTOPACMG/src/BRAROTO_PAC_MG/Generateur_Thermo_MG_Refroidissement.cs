@@ -321,8 +321,8 @@ namespace BRAROTO_PAC_MG
             }
             Q_cons = Data.Rdim * m_Pgaz_cons_LR;
             Q_fou = Data.Rdim * m_Pfou_LR;
-            // When demand or available power is zero, Q_cons is 0 and this yields NaN.
-            Eta_eff = Q_fou / Q_cons;
+            // When demand or available power is zero, Q_cons is 0, so the efficiency is set to 0.
+            Eta_eff = (Q_cons == 0.0) ? 0.0 : Q_fou / Q_cons;
             Qrest = Data.Rdim * (Qreqact - m_Pfou_LR);
             // Heat rejected equals gas consumed plus heat extracted from the cooled side.
             Phi_Rejet = Q_cons + Q_fou;
