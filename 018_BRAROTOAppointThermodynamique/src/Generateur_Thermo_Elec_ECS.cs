@@ -401,7 +401,7 @@ namespace BRAROTO_Appoint_Thermodynamique
         private void Finalisation_Calcul_Performances_Charge_Partielle()
         {
             // '\\Prise en compte du surplus de besoins Besoin d'ecs en sortie par rapport ch    
-            m_Paux = m_LR * m_Paux_Ecs + IdEcs_Seul * (1 - m_LR) * m_Paux_Ecs;// ' '\\Si besoins ECS supérieurs aux besoins chauffage, cas PAC mixte (Ech_Eau_Ambiant ou glycolé): puissance du reste de l'appoint ajoutée
+            m_Paux = m_LR * m_Paux_Ecs + (IdEcs_Seul == 1 ? 1.0 : 0.0) * (1 - m_LR) * m_Paux_Ecs;// ' '\\Si besoins ECS supérieurs aux besoins chauffage, cas PAC mixte (Ech_Eau_Ambiant ou glycolé): puissance du reste de l'appoint ajoutée
             m_Pabs_LR = m_Pcomp_LR + m_Paux + m_Pcompma;
             // '\\COP de la machine en charge partielle ' RT2012 A6.34
             // '\\Commentaire EEP toujours pas de CCP car il ferait intervenir le Paux qui est toujours > 0
