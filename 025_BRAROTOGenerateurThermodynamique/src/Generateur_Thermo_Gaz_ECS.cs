@@ -202,7 +202,7 @@ namespace BRAROTO_GenerateurThermodynamiqueGazDoubleService
             // Standby auxiliary power is added for the idle share only when the unit serves hot
             // water alone (IdEcs_Seul = 1). For example, at LR 0.25 and IdEcs_Seul 1, the standby
             // share is 0.75 × Paux0.
-            this.m_Paux = this.m_LR * this.m_Paux_pc + this.IdEcs_Seul * (1 - this.m_LR) * this.m_Paux0;
+            this.m_Paux = this.m_LR * this.m_Paux_pc + (this.IdEcs_Seul == 1 ? 1.0 : 0.0) * (1 - this.m_LR) * this.m_Paux0;
             //---------------------------------------------------------------- - 
             this.m_Pgaz_cons_LR = this.m_Pgaz_LR + this.m_Pgaz_ma_LR;
             // On this path gas use is non-zero only when delivered power is non-zero. A zero
