@@ -327,13 +327,13 @@ namespace T5_LORMEVEX_PAC_TS.interne.elementbase
                 // The cooling service adds the delivered cold to the consumed energy. Math.Min
                 // against 0 keeps only non-positive values, so the rejected heat is reported as
                 // zero or negative.
-                Phi_Rejet = Donnees.Rdim * Math.Min(0.0d, Qfou + Paux_fonc_cycl + Q_fou);
+                Phi_Rejet = Donnees.Rdim * Math.Min(0.0d, Qfou + Paux_fonc_cycl + Pac_fonc_part);
             }
             else
             {
                 // Other services subtract the supplied energy instead of adding it. The same
                 // non-positive clamp applies.
-                Phi_Rejet = Donnees.Rdim * Math.Min(0.0d, Qfou + Paux_fonc_cycl - Q_fou);
+                Phi_Rejet = Donnees.Rdim * Math.Min(0.0d, Qfou + Paux_fonc_cycl - Pac_fonc_part);
             }
 
             //Donées utilisées par le réglage
