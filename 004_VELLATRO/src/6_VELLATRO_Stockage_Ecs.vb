@@ -113,7 +113,7 @@ Public Class VELLATRO_STOCKAGES_ECS
         ' Appends to the current list without clearing it. Nodes is a 1-based Collection.
         For i = 0 To Nodes.Count - 1
             List.Add(New VELLATRO_STOCKAGE_ECS)
-            Me(i + 1).FromXML(Nodes(i + 1))
+            Me(List.Count).FromXML(Nodes(i + 1))
         Next
 
     End Sub
