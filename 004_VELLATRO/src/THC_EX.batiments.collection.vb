@@ -87,8 +87,8 @@ Public Class VELLATRO_BATIMENTS
 		Dim iMax As Short = Nodes.Count - 1
 		For i = 0 To iMax
 			List.Add(New VELLATRO_BATIMENT)
-			' Item(i + 1) is the building just added only when the list starts empty.
-			Item(i + 1).FromXML(Nodes.Item(i + 1))
+			' Item(List.Count) is the building just added.
+			Item(List.Count).FromXML(Nodes.Item(i + 1))
 		Next
 	End Sub
 End Class
