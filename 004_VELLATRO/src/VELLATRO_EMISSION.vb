@@ -520,14 +520,14 @@ Public Class VELLATRO_EMISSIONS
         Return res
     End Function
     ''' <summary>
-    ''' Appends to the list without clearing it. Item(i + 1) is the emitter just added only when the
-    ''' list starts empty. Nodes is a 1-based collection.
+    ''' Appends to the list without clearing it. Item(List.Count) is the emitter just added. Nodes
+    ''' is a 1-based collection.
     ''' </summary>
     Friend Sub FromXML(ByVal Nodes As Collection)
         Dim i As Short
         For i = 0 To Nodes.Count - 1
             List.Add(New VELLATRO_EMISSION)
-            Me.Item(i + 1).FromXML(Nodes.Item(i + 1))
+            Me.Item(List.Count).FromXML(Nodes.Item(i + 1))
         Next i
     End Sub
 End Class
