@@ -81,7 +81,7 @@ Public Class VELLATRO_GENERATEURS
         ' Nodes is a 1-based Collection, hence the i + 1.
         For i = 0 To Nodes.Count - 1
             List.Add(New VELLATRO_GENERATEUR)
-            Item(i + 1).FromXML(Nodes.Item(i + 1))
+            Item(List.Count).FromXML(Nodes.Item(i + 1))
         Next
     End Sub
 
