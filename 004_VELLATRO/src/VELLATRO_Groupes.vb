@@ -90,14 +90,13 @@ Public Class VELLATRO_GROUPES
     End Function
 
     ''' <summary>
-    ''' Expects an empty list, because Item(i + 1) addresses the (i + 1)th entry, which is the new
-    ''' one only if nothing was there before.
+    ''' Item(List.Count) is the entry just added.
     ''' </summary>
     Friend Sub FromXML(ByVal Nodes As Collection)
         Dim i As Short
         For i = 0 To Nodes.Count - 1
             List.Add(New VELLATRO_GROUPE)
-            Item(i + 1).FromXML(Nodes.Item(i + 1))
+            Item(List.Count).FromXML(Nodes.Item(i + 1))
         Next
     End Sub
 
