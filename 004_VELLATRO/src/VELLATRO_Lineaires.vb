@@ -85,13 +85,13 @@ Public Class VELLATRO_LINEAIRES
     End Function
 
     ''' <summary>
-    ''' Expects an empty list, because Item(i + 1) must be the entry just added.
+    ''' Item(List.Count) is the entry just added.
     ''' </summary>
     Friend Sub FromXML(ByVal Nodes As Collection)
         Dim i As Short
         For i = 0 To Nodes.Count - 1
             List.Add(New VELLATRO_LINEAIRE)
-            Item(i + 1).FromXML(Nodes.Item(i + 1))
+            Item(List.Count).FromXML(Nodes.Item(i + 1))
         Next
     End Sub
     ''' <summary>
