@@ -92,11 +92,11 @@ Exit_:
 
     Friend Sub FromXML(ByVal Nodes As Collection)
         Dim i As Int16
-        ' Nodes is a 1-based Collection, hence i + 1. Walls are appended, and filling position i +
-        ' 1 reaches the new wall only when the list started empty.
+        ' Nodes is a 1-based Collection, hence i + 1. Walls are appended, and position List.Count
+        ' is the new wall.
         For i = 0 To Nodes.Count - 1
             Me.List.Add(New VELLATRO.VELLATRO_Paroi_opaque)
-            Me.Item(i + 1).FromXML(Nodes.Item(i + 1))
+            Me.Item(List.Count).FromXML(Nodes.Item(i + 1))
         Next i
     End Sub
 
