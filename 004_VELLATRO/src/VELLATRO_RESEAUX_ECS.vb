@@ -97,10 +97,9 @@ Public Class VELLATRO_RESEAUX_ECS
     Friend Sub FromXML(ByVal Nodes As Collection)
 
         For i As Int16 = 0 To CShort(Nodes.Count - 1)
-            ' New networks go at the end. Item(i + 1) points at the network just added only if the
-            ' list was empty beforehand.
+            ' New networks go at the end, so Item(List.Count) is the network just added.
             List.Add(New VELLATRO_RESEAU_ECS)
-            Item(i + 1).FromXML(CType(Nodes.Item(i + 1), CX_node))
+            Item(List.Count).FromXML(CType(Nodes.Item(i + 1), CX_node))
         Next
 
     End Sub
