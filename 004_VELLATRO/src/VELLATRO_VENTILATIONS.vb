@@ -85,8 +85,8 @@ Public Class VELLATRO_VENTILATIONS
 
         For i = 0 To Nodes.Count - 1
             List.Add(New VELLATRO_VENTILATION)
-            ' Position i + 1 is the entry just added only if the list started empty.
-            Item(i + 1).FromXML(Nodes.Item(i + 1))
+            ' Position List.Count is the entry just added.
+            Item(List.Count).FromXML(Nodes.Item(i + 1))
         Next
     End Sub
 
