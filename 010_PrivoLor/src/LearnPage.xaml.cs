@@ -16,8 +16,8 @@ namespace PrivoLor
   {
 
     /// <summary>
-    /// This is a single shared page. Dispose clears it, so the next getInstance builds a fresh
-    /// page.
+    /// This is a single shared page. Dispose releases its WebView2 and clears it, so the next
+    /// getInstance builds a fresh page.
     /// </summary>
     private static LearnPage m_Instance;
 
@@ -38,6 +38,8 @@ namespace PrivoLor
 
     public void Dispose()
     {
+      this.Loaded -= LearnPage_Loaded;
+      webPage?.Dispose();
       m_Instance = null;
     }
 
