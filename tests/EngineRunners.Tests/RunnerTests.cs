@@ -73,6 +73,11 @@ namespace EngineRunners.Tests
             Assert.Equal(168, Heures(o + "RT_Sorties.xml"));
             Assert.True(File.Exists(o + "RT_Entrees.xml"));
             Assert.False(File.Exists(o + "RT2012_computation_error.txt"));
+
+            // A third argument names the error file; the outputs still go to the given folder.
+            string o3 = Temp();
+            Run("RT2012EngineApp.exe", Bin, Sample, o3, o3 + "err.txt");
+            Assert.Equal(168, Heures(o3 + "RT_Sorties.xml"));
         }
 
         [Fact]
@@ -92,6 +97,11 @@ namespace EngineRunners.Tests
             string lErreur = o + "err.txt";
             Run("RE2020EngineApp.exe", Bin, Project(o, "<Inconnu/>"), o, lErreur);
             Assert.Contains("<Inconnu>", File.ReadAllText(lErreur));
+
+            // With the error file named, the outputs still go to the given folder.
+            string o3 = Temp();
+            Run("RE2020EngineApp.exe", Bin, Project(o3, string.Format(TorroTor, 2), Ecs), o3, lErreur);
+            Assert.Equal(3, Heures(o3 + "RT_Sorties.xml"));
         }
 
         [Fact]

@@ -66,6 +66,10 @@ namespace PluginsMultiService.Tests
             Assert.Equal(Rs * hp, h.Val("Q_fou"), 6);
             Assert.Equal(4400 - Rs * hp, h.Val("Qrest"), 6);
             Assert.Equal(Rs, h.Val("Q_cons"), 6); // full load: (Rs - Paux) + Paux, no cycling
+            // Clock 2 (10 h - 18 h): hot water is still produced at 18 h, not at 19 h.
+            XElement s2 = Moteur.Executer(Projet("024_PAC_Heliothermique").Donnee("Type_horloge", 1));
+            Assert.True(s2.Pas(1, "Ecs", 18).Val("Q_fou") > 0);
+            Assert.Equal(0, s2.Pas(1, "Ecs", 19).Val("Q_fou"));
         }
 
         [Fact]

@@ -38,6 +38,8 @@ namespace PluginsMultiService.Tests
             XElement e2 = s.Pas(2, "Ecs", 10);
             Assert.Equal(Gaz(3600) * 0.06, e2.Val("Retour"), 6);
             Assert.Equal(50, e2.Val("Cef_Auxiliaires"));
+            // The hour's auxiliary total keeps the heating auxiliaries and adds the hot-water pump.
+            Assert.Equal(lPaux + 50, e2.Val("Waux_Pro"), 6);
             Assert.True(s.Pas(1, "Fr", 13).Val("Q_fou") == 3500);
         }
     }
@@ -59,6 +61,8 @@ namespace PluginsMultiService.Tests
             // Hour 10, 1500 Wh: below LRcontmin the engine cycles around its 40 % point (Dfou0 2 h, Deq 0.5).
             double lMin = lPfou * 0.4 / lEer, x = 1500 / lPfou / 0.4;
             Assert.Equal(lMin * x + lMin * 0.5 * x * (1 - x) / 2, s.Pas(1, "Fr", 10).Val("Q_cons"), 6);
+            // Hour 0, no cooling need: no gas, and the efficiency is 0, not 0/0.
+            Assert.Equal(0, s.Pas(1, "Fr", 0).Val("Eta_eff"));
         }
 
         [Fact]

@@ -55,7 +55,7 @@ Public Class VellatroTests
 
     <Fact>
     Public Sub Save_WritesTheLoadedModelInXmlHtmlAndXsl()
-        Dim P = Projet()
+        Dim P = Projet("</LINEAIRE>", "<S_op_c>0.03</S_op_c></LINEAIRE>")
         Dim xml = Path.GetTempFileName(), html = Path.GetTempFileName(), xsl = Path.GetTempFileName()
         P.save(xml)
         P.saveHtml(html)
@@ -65,12 +65,21 @@ Public Class VellatroTests
         Assert.Equal("PROJET", relu.Name.LocalName)
         Assert.Equal("Chaudiere gaz BT", relu.Element("GENERATION").Element("GENERATEUR").Element("Name").Value.Trim())
         Assert.Equal("6", relu.Descendants("BAIE").First().Element("Aparoi").Value.Trim())
+        Assert.Equal(0.03, Val(relu.Descendants("LINEAIRE").First().Element("S_op_c").Value), 9)
         Assert.Contains("Fenetre sud", File.ReadAllText(html))
         Assert.Contains("dddStyle.css", File.ReadAllText(html))
         Assert.Contains("<xsl:apply-templates select=""BAIE""/>", File.ReadAllText(xsl))
         For Each f In {xml, html, xsl}
             File.Delete(f)
         Next
+    End Sub
+
+    <Fact>
+    Public Sub XMLLoad_SkipsCommentsAndKeepsWrappedWordsApart()
+        ' A comment before the root, and the project name wrapped onto a tab-indented line.
+        Dim P = Projet("<PROJET>\s*<Name>Maison test", "<!-- saisie -->" & vbLf & "<PROJET><Name>Maison" & vbLf & vbTab & "test")
+        Assert.Equal("Maison test", P.name)
+        Assert.Equal(1, P.GENERATIONS.Count)
     End Sub
 
     <Fact>
