@@ -1,368 +1,580 @@
-using System;
-using System.Runtime.CompilerServices;
-using System.Windows;
-using System.Windows.Controls;
-using System.Windows.Media;
-using resourcesGui;
 using Welvidex.Protection.Managed;
 using Microsoft.Win32;
+using resourcesGui;
+using System;
+using System.Collections.Generic;
+using System.Collections.ObjectModel;
+using System.ComponentModel;
+using System.Linq;
+using System.Threading.Tasks;
+using System.Windows;
+using System.Windows.Controls;
+using System.Windows.Input;
+using System.Windows.Media;
 
 namespace LicenseUtility.GUI
 {
-    public class LicenseListItem : DataContextBase
+    /// <summary>
+    /// View model for the license manager page; the visible list depends on ListType and is rebuilt
+    /// from the license services after every successful change.
+    /// </summary>
+    public class LicenseManagerPageDataContext : NavigatorPageDataContext
     {
-        private ITranslator translator;
-        private string productId;
-        private string productName;
-        private string serialNumber;
-        private string activationKey;
-        private string daysLeft;
-        private string expirationDate;
-        private string licenseType;
-        private LicenseSystem licenseSystem;
-
-        public string ProductId 
-        {
-            get => productId; 
-            set
-            {
-                productId = value;
-                FirePropertyChanged();
-            }
-        }
-        public string ProductName
-        {
-            get => productName;
-            set
-            {
-                productName = value;
-                FirePropertyChanged();
-            }
-        }
-        public string SerialNumber
-        {
-            get => serialNumber;
-            set
-            {
-                serialNumber = value;
-                FirePropertyChanged();
-            }
-        }
-        public string ActivationKey
-        {
-            get => activationKey;
-            set
-            {
-                activationKey = value;
-                FirePropertyChanged();
-            }
-        }
-        public string DaysLeft
-        {
-            get => daysLeft;
-            set
-            {
-                daysLeft = value;
-                FirePropertyChanged();
-            }
-        }
-
+        LicenseListType listType;
+        ObservableCollection<LicenseListItem> licenseList = null;
+        LicenseListItem selectedLicense = null;
         /// <summary>
-        /// False when the date is empty, whitespace or unparseable, such as the translated
-        /// "Lifetime" text. Comparing with DateTime.Now means a date parsed as midnight counts as
-        /// expired from that midnight onward.
+        /// Cached connection state; null means not yet queried, and RefreshConnectionStatus resets
+        /// it to null so the next read asks the service again.
         /// </summary>
-        public bool IsExpired => !string.IsNullOrWhiteSpace(expirationDate) && DateTime.TryParse(expirationDate, out DateTime result) && result < DateTime.Now;
+        bool? isOnline = null;
+        public override string Title { get => NavigatorDataContext.Translator.Translate(TranslatableStringIds.StrLicenseManagerTitle, "License Manager"); }
+        public override bool IsFullBanner { get => true; }
 
-        public string ExpirationDate
+        public MWFFilterProperties MWFFilterProperties { get => mwfFilterProperties; }
+        MWFFilterProperties mwfFilterProperties;
+
+        public LicenseListType ListType
         {
-            get => expirationDate;
+            get => listType;
             set
             {
-                expirationDate = value;
-                // IsExpired and ExpirationDateColor are computed from expirationDate, so their
-                // change notifications must be raised here; the binding would otherwise keep the
-                // old colour after the date changes.
-                FirePropertiesChanged(nameof(IsExpired), nameof(ExpirationDateColor));
-                FirePropertyChanged();
-            }
-        }
-
-        public Brush ExpirationDateColor => IsExpired ? Brushes.Red : Brushes.Green;
-
-        public string LicenseType
-        {
-            get => licenseType;
-            set
-            {
-                licenseType = value;
-                FirePropertyChanged();
-            }
-        }
-        public bool IsFlex => licenseSystem == LicenseSystem.Flex;
-        public bool IsCryptlex => licenseSystem == LicenseSystem.Cryptlex;
-        public bool IsQlm => licenseSystem == LicenseSystem.Qlm;
-        public bool IsNalpeiron => licenseSystem == LicenseSystem.Nalpeiron;
-
-        public LicenseListItem(ITranslator translator, LicenseDataCs licenseData)
-        {
-            this.translator = translator;
-
-            // Only the Cryptlex, Qlm and Nalpeiron data types carry a product id; for any other
-            // type ProductId stays null.
-            if (licenseData is CryptlexLicenseDataCs cryptlexLicenseData)
-            {
-                productId = cryptlexLicenseData.productId;
-            }
-            else if (licenseData is QlmLicenseDataCs qlmLicenseDataCs)
-            {
-                productId = qlmLicenseDataCs.productId;
-            }
-            else if (licenseData is NalpeironLicenseDataCs nalpeironLicenseData)
-            {
-                productId = nalpeironLicenseData.productId;
-            }
-
-            productName = GetProductDisplayName(licenseData);
-            serialNumber = licenseData.serialNumber;
-            activationKey = licenseData.key;
-            var daysLeftValue = licenseData.GetDaysLeft();
-            var isLifetime = daysLeftValue == CryptlexLicenseUtilityManagerCs.GetLifetimeDaysLeft();
-
-            // Lifetime licences show the same translated text in both columns. A Flex licence
-            // whose days-left equals the lifetime value still shows the raw number and date.
-            if (isLifetime && (licenseData.IsCryptlex() || licenseData.IsQlm() || licenseData.IsNalpeiron()))
-            {
-                expirationDate = daysLeft = translator.Translate((TranslatableStringIds)11038, $"Lifetime");
-            }
-            else
-            {
-                daysLeft = daysLeftValue.ToString();
-                expirationDate = licenseData.GetExpirationDate();
-                // Dates that parse are reformatted, for example to "05-Mar-2025". Text that does
-                // not parse is shown exactly as it arrived.
-                if (DateTime.TryParse(expirationDate, out DateTime dateTime))
+                // Assigning the same type does nothing, so the list is not rebuilt and the search
+                // message is kept.
+                if (listType != value)
                 {
-                    expirationDate = dateTime.ToString("dd-MMM-yyyy");
+                    listType = value;
+                    // The list is rebuilt before the change notification, so bindings raised by it
+                    // already see the items for the new type.
+                    UpdateLicenseList();
+                    MWFFilterProperties.SearchLicenseInfo = string.Empty; // Reset the search info on each change
+                    // StrLicensesTitle depends on ListType, so it must be notified together with
+                    // it; OnAnyPropertyChanged also reacts to this name to swap templates.
+                    FirePropertiesChanged(nameof(ListType), nameof(StrLicensesTitle), nameof(MWFFilterProperties.SearchLicenseInfo));
                 }
             }
-
-            licenseType = GetLicenseTypeString(licenseData.licenseMode);
-            // Only one license system is assigned, checked in this order. If no check matches,
-            // licenseSystem keeps its default value.
-            if (licenseData.IsCryptlex()) licenseSystem = LicenseSystem.Cryptlex;
-            else if (licenseData.IsFlex()) licenseSystem = LicenseSystem.Flex;
-            else if (licenseData.IsQlm()) licenseSystem = LicenseSystem.Qlm;
-            else if (licenseData.IsNalpeiron()) licenseSystem = LicenseSystem.Nalpeiron;
         }
-
-        public static string GetProductDisplayName(LicenseDataCs licenseData)
+        public ObservableCollection<LicenseListItem> LicenseList
         {
-            var releaseVersion = licenseData?.releaseVersion ?? string.Empty;
-            // A release version of "0" is displayed as "DTS". With a null licenseData the version
-            // becomes empty rather than throwing at this point.
-            if (releaseVersion == "0")
-            {
-                releaseVersion = "DTS";
-            }
-
-            string productName;
-            if (licenseData is CryptlexLicenseDataCs cryptlexLicenseData)
-            {
-                // Cryptlex names are built from productVersionName, so an empty productVersionName
-                // with an empty version leaves only a single space.
-                productName = $"{cryptlexLicenseData.productVersionName} {releaseVersion}";
-            }
-            else if (licenseData is NalpeironLicenseDataCs nalpeironLicenseData)
-            {
-                // Nalpeiron names are used without the release version.
-                productName = licenseData.productName;
-            }
-            else
-            {
-                productName = $"{licenseData.productName} {releaseVersion}";
-            }
-
-            // The fallback applies only to an inactive named-user licence or an unfetched cloud
-            // floating licence. Any other licence with a blank name stays blank.
-            if (string.IsNullOrWhiteSpace(productName) && ShouldDisplayOnlyProductName(licenseData))
-            {
-                productName = licenseData.productName;
-            }
-
-            return productName;
-        }
-
-        private static bool ShouldDisplayOnlyProductName(LicenseDataCs licenseData)
-        {
-            if (licenseData is NamedUserLicenseDataCs namedUserLicenseData && namedUserLicenseData.active == false)
-            {
-                return true;
-            }
-
-            if (licenseData is CloudFloatingLicenseDataCs cloudFloatingLicenseData && cloudFloatingLicenseData.fetched == false)
-            {
-                return true;
-            }
-
-            return false;
-        }
-
-        /// <summary>
-        /// licenseMode none and any unlisted value are shown as "-", which is not translated.
-        /// </summary>
-        private string GetLicenseTypeString(LicenseModeCs licenseType)
-        {
-            switch (licenseType)
-            {
-                case LicenseModeCs.demo: return translator.Translate((TranslatableStringIds)5068, "Demo");
-                case LicenseModeCs.evaluation: return translator.Translate((TranslatableStringIds)5072, "Evaluation");
-                case LicenseModeCs.education: return translator.Translate((TranslatableStringIds)5069, "Educational");
-                case LicenseModeCs.commercial: return translator.Translate((TranslatableStringIds)5067, "Commercial");
-                case LicenseModeCs.reseller: return translator.Translate((TranslatableStringIds)5070, "Reseller");
-                case LicenseModeCs.internalUse: return translator.Translate((TranslatableStringIds)5071, "Internal");
-                case LicenseModeCs.homeUse: return translator.Translate((TranslatableStringIds)5073, "Home Use");
-                case LicenseModeCs.none:
-                default: return "-";
-            }
-        }
-    }
-
-    public class NamedUserLicenseListItem : LicenseListItem
-    {
-        bool active;
-
-        private LicenseManagerPageDataContext parent;
-
-        /// <summary>
-        /// The stored state changes only after the parent reports a successful activation or
-        /// deactivation. With no parent, or on failure, the value stays as it was and no change is
-        /// announced.
-        /// </summary>
-        public bool Active
-        {
-            get => active;
+            get => licenseList;
             set
             {
-                // Setting the current value again makes no call to the parent.
-                if (active != value)
+                licenseList = value;
+                FirePropertyChanged(nameof(LicenseList));
+            }
+        }
+        public LicenseListItem SelectedLicense
+        {
+            get => selectedLicense;
+            set
+            {
+                selectedLicense = value;
+                FirePropertyChanged(nameof(SelectedLicense));
+            }
+        }
+        public CryptlexLicenseUtilityManagerCs CryptlexService => NavigatorDataContext.GetService<CryptlexLicenseUtilityManagerCs>();
+
+        /// <summary>
+        /// Each read of the property builds a new command object; the command expects the row's
+        /// LicenseListItem as its parameter and ignores anything else.
+        /// </summary>
+        public ICommand DeactivateLicenseOfflineCommand { get => new MVVMCommand(parameter =>
+        {
+            LicenseListItem licenseItem = parameter as LicenseListItem;
+            if (licenseItem == null)
+            {
+                return;
+            }
+            if (parameter is QlmLicenseListItem) // Disable offline deactivation for QLM for now
+            {
+                return;
+            }
+            // The list is only reloaded when the child window reports success; a cancelled or
+            // failed offline deactivation leaves it as it is.
+            if (NavigatorDataContext.ShowChildNavigator(new OfflineDeactivationPageGenerator(licenseItem), out NavigatorWindow navigatorWindow) == true)
+            {
+                UpdateLicenseList();
+            }
+        }); }
+
+        public ICommand DeactivateLicenseOnlineCommand
+        {
+            get => new MVVMCommand(parameter =>
+            {
+                LicenseListItem licenseItem = parameter as LicenseListItem;
+                if (licenseItem == null)
                 {
-                    var success = false;
-                    if (value == true)
+                    return;
+                }
+                // Cloud floating items are released rather than deactivated, so they get a
+                // different confirmation text.
+                string strDeactivationConfirmation = parameter is CloudFloatingLicenseListItem ? StrLicenseReleaseConfirmation : StrLicenseDeactivationConfirmation;
+                if (MessageBox.Show(strDeactivationConfirmation, StrWarning, MessageBoxButton.OKCancel, MessageBoxImage.Exclamation) != MessageBoxResult.OK)
+                {
+                    return;
+                }
+                string message = string.Empty;
+                bool ret = false;
+                // The flags are tested in this order and only the first match is used; an item
+                // that sets none of them leaves ret false and shows the generic failure message.
+                if (licenseItem.IsFlex)
+                {
+                    FlexLicenseUtilityManagerCs flexService = NavigatorDataContext.GetService<FlexLicenseUtilityManagerCs>();
+                    ret = flexService.DeactivateOnline(licenseItem.ActivationKey, ref message);
+                }
+                else if (licenseItem.IsCryptlex)
+                {
+                    CryptlexLicenseUtilityManagerCs cryptlexService = NavigatorDataContext.GetService<CryptlexLicenseUtilityManagerCs>();
+                    ret = cryptlexService.Deactivate(licenseItem.ProductId, ref message);
+                }
+                else if (licenseItem.IsQlm)
+                {
+                    QlmLicenseUtilityManagerCs qlmService = NavigatorDataContext.GetService<QlmLicenseUtilityManagerCs>();
+                    // When the QLM service is missing or the item is not a QlmLicenseListItem, no
+                    // call is made and the failure path runs with an empty message.
+                    if (qlmService != null && licenseItem is QlmLicenseListItem qlmLicenseItem)
                     {
-                        success = parent?.ActivateNamedUserLicense(this) ?? false;
+                        ret = qlmService.Deactivate(qlmLicenseItem.ProductId, qlmLicenseItem.Major, qlmLicenseItem.Minor, qlmLicenseItem.ActivationKey, ref message);
+                    }
+                }
+                else if (licenseItem.IsNalpeiron)
+                {
+                    NalpeironLicenseUtilityManagerCs nalpeironService = NavigatorDataContext.GetService<NalpeironLicenseUtilityManagerCs>();
+                    if (nalpeironService != null)
+                    {
+                        ret = nalpeironService.Deactivate(licenseItem.ProductId, ref message);
+                    }
+                }
+                if (ret)
+                {
+                    UpdateLicenseList();
+                }
+                else
+                {
+                    ShowDeactivationFailureMessage(message);
+                }
+            });
+        }
+        public ICommand BackCommand
+        {
+            get => new MVVMCommand(parameter => NavigatorDataContext.GoBack());
+        }
+        public ICommand RefreshConnectionStatusCommand
+        {
+            get => new MVVMCommand(parameter => RefreshConnectionStatus());
+        }
+
+        public ICommand RefreshActiveCloudFloatingCommand
+        {
+            get => new MVVMCommand(parameter => Refresh());
+        }
+
+        public ICommand SignOutOfAllDevicesCommand
+        {
+            get => new MVVMCommand(parameter =>
+            {
+                var cryptlexLicenseUtilityManager = CryptlexService;
+                if (cryptlexLicenseUtilityManager == null)
+                {
+                    return;
+                }
+                // Only a known offline state blocks the action; IsOnline reads as true when no
+                // Cryptlex service exists.
+                if (IsOnline == false)
+                {
+                    string strOffline = NavigatorDataContext.Translator.Translate(TranslatableStringIds.StrSignInOutNotPossibleOffline, "Sign-in or sign-out is not possible while offline.");
+                    MessageBox.Show(strOffline, string.Empty, MessageBoxButton.OK, MessageBoxImage.Hand);
+                    return;
+                }
+                // 90 is the fallback shown to the user if the service does not overwrite the
+                // interval.
+                int days = 90;
+                cryptlexLicenseUtilityManager.GetFlushDevicesInterval(ref days);
+                string strFlushAllDevices = string.Format(NavigatorDataContext.Translator.Translate(TranslatableStringIds.StrFlushAllDevices, "You can only perform this action once every {0} days. Are you sure you want to continue?"), days);
+                // Only an explicit No cancels; closing the dialog in any other way continues with
+                // the sign-out.
+                if (MessageBox.Show(strFlushAllDevices, string.Empty, MessageBoxButton.YesNo, MessageBoxImage.Exclamation) == MessageBoxResult.No)
+                {
+                    return;
+                }
+                // Both values are filled by the service on failure, so the message can show the
+                // interval and the days still to wait.
+                int daysLeft = 0;
+                if (!cryptlexLicenseUtilityManager.FlushAllDevices(ref days, ref daysLeft))
+                {
+                    strFlushAllDevices = string.Format(NavigatorDataContext.Translator.Translate(TranslatableStringIds.StrFlushAllDevicesFailure, "Sign out from all devices failed. You can only do this once every {0} days. {1} days remain until you can try again."), days, daysLeft);
+                    MessageBox.Show(strFlushAllDevices, StrError, MessageBoxButton.OK, MessageBoxImage.Hand);
+                    return;
+                }
+                UpdateLicenseList();
+            });
+        }
+
+        public ICommand ApplyMWFLicensesInterval
+        {
+            get => new MVVMCommand(parameter =>
+            {
+                // Set on the calling thread before the background task starts, so the busy state
+                // shows at once; every exit path inside the task clears it again.
+                mwfFilterProperties.IsSearchingForMWFLicenses = true;
+                Task.Run(() =>
+                {
+                    // Both year bounds are required; if either is empty nothing is written and the
+                    // error text is shown.
+                    if (string.IsNullOrEmpty(mwfFilterProperties.MinYearMWFLicenses) || string.IsNullOrEmpty(mwfFilterProperties.MaxYearMWFLicenses))
+                    {
+                        mwfFilterProperties.SearchLicenseInfo = mwfFilterProperties.StrFetchErrorAdditionalMWFLicenses;
+                        mwfFilterProperties.IsSearchingForMWFLicenses = false;
+                        return;
+                    }
+
+                    try
+                    {
+                        RegistryKey currUserKey = Registry.CurrentUser;
+                        // Opens the key writable, or creates it when it does not exist yet; both
+                        // year values are stored as strings exactly as entered.
+                        RegistryKey softSubKey = currUserKey.OpenSubKey("Software\\Welvidex\\License Manager", true) ?? currUserKey.CreateSubKey("Software\\Welvidex\\License Manager");
+                        if (softSubKey == null)
+                        {
+                            mwfFilterProperties.SearchLicenseInfo = mwfFilterProperties.StrFetchErrorAdditionalMWFLicenses;
+                            mwfFilterProperties.IsSearchingForMWFLicenses = false;
+                            return;
+                        }
+                        softSubKey.SetValue("minYearMWFLicense", mwfFilterProperties.MinYearMWFLicenses);
+                        softSubKey.SetValue("maxYearMWFLicense", mwfFilterProperties.MaxYearMWFLicenses);
+                    }
+                    catch (Exception)
+                    {
+                        mwfFilterProperties.SearchLicenseInfo = mwfFilterProperties.StrFetchErrorAdditionalMWFLicenses;
+                        mwfFilterProperties.IsSearchingForMWFLicenses = false;
+                        return;
+                    }
+
+                    QlmLicenseUtilityManagerCs qlmService = NavigatorDataContext.GetService<QlmLicenseUtilityManagerCs>();
+                    bool ret = false;
+                    if (qlmService != null)
+                    {
+                        // The QLM service is expected to read the year range just written, so the
+                        // registry write has to come first.
+                        ret = qlmService.ApplyMWFInterval();
+                    }
+
+                    // The list is reloaded even when no extra licenses were found, so it always
+                    // reflects the saved range.
+                    UpdateLicenseList();                   
+
+                    if (ret)
+                    {
+                        mwfFilterProperties.SearchLicenseInfo = mwfFilterProperties.StrAdditionalMWFLicensesFound;
                     }
                     else
                     {
-                        success = parent?.DeactivateNamedUserLicense(this) ?? false;
+                        mwfFilterProperties.SearchLicenseInfo = mwfFilterProperties.StrNoAdditionalMWFLicensesFound;
                     }
+                    mwfFilterProperties.IsSearchingForMWFLicenses = false;
+                });
+            });
+        }
 
-                    if (success)
-                    {
-                        active = value;
-                        FirePropertyChanged();
-                    }
+        public bool IsOnline
+        {
+            get
+            {
+                if (isOnline == null)
+                {
+                    // True unless the service reports offline; with no Cryptlex service the state
+                    // counts as online.
+                    isOnline = CryptlexService?.IsOffline() != true;
                 }
+                return isOnline.GetValueOrDefault(true);
+            }
+        }
+        public string StrConnectionStatus
+        {
+            get
+            {
+                if (IsOnline)
+                {
+                    return NavigatorDataContext.Translator.Translate(TranslatableStringIds.StrOnline, "Online");
+                }
+                // Offline with grace time left shows whole days only; e.g. 200000 seconds is 2
+                // days 7 hours and is shown as 2 days.
+                long secondsLeft = CryptlexService?.GetNamedUserGraceSeconds() ?? 0;
+                // Zero, negative or missing grace time shows plain "Offline".
+                if (secondsLeft <= 0)
+                {
+                    return NavigatorDataContext.Translator.Translate(TranslatableStringIds.StrOffline, "Offline");
+                }
+                TimeSpan timeLeft = TimeSpan.FromSeconds(secondsLeft);
+                return string.Format(NavigatorDataContext.Translator.Translate(TranslatableStringIds.StrOfflineAccessEnabled, "Offline Access: You have {0} days remaining."), timeLeft.Days);
             }
         }
 
-        public NamedUserLicenseListItem(ITranslator translator, NamedUserLicenseDataCs licenseData, LicenseManagerPageDataContext parent) : base(translator, licenseData)
+        public Brush ConnectionStatusColor
         {
-            // A null licenseData starts the item as inactive; the base constructor still receives
-            // that null.
-            active = licenseData?.active ?? false;
-            this.parent = parent;
+            get => IsOnline ? Brushes.Green : Brushes.Red;
         }
-    }
-    public class CloudFloatingLicenseListItem : LicenseListItem
-    {
-        bool active;
+
+        public string StrClickToRefresh
+        {
+            get => NavigatorDataContext.Translator.Translate(TranslatableStringIds.StrClickToRefreshConnectionStatus, "Click here to refresh connection status.");
+        }
+
+        public string StrSignOutOfAllDevices
+        {
+            get => NavigatorDataContext.Translator.Translate(TranslatableStringIds.StrSignOutOfAllDevices, "Sign out of all devices");
+        }
+
+        public string StrSignOutOfAllDevicesToolip
+        {
+            get
+            {
+                // If the interval cannot be read, the tooltip falls back to the plain button text
+                // instead of showing the default of 90.
+                int days = 90;
+                if (CryptlexService?.GetFlushDevicesInterval(ref days) == true)
+                {
+                    return string.Format(NavigatorDataContext.Translator.Translate(TranslatableStringIds.StrSignOutOfAllDevicesToolip, "Click here to sign out from all devices. You can do this only once every {0} days."), days);
+                }
+                return StrSignOutOfAllDevices;
+            }
+        }
+
+        public string StrLicensesTitle
+        {
+            get
+            {
+                // Named user and cloud floating lists show licenses that can be taken; every other
+                // type shows the ones already active.
+                return ListType switch
+                {
+                    LicenseListType.NamedUser or LicenseListType.CloudFloating => NavigatorDataContext.Translator.Translate(TranslatableStringIds.StrAvailableLicenses, "Available Licenses"),
+                    _ => NavigatorDataContext.Translator.Translate(TranslatableStringIds.StrActiveLicenses, "Active Licenses"),
+                };
+            }
+        }
+        public string StrActivateOnline { get => NavigatorDataContext.Translator.Translate(TranslatableStringIds.StrOnlineActivation, "Online Activation"); }
+
+        public string StrProductName { get => NavigatorDataContext.Translator.Translate(TranslatableStringIds.StrProductName, "Product Name"); }
+        public string StrSerialNumber { get => NavigatorDataContext.Translator.Translate(TranslatableStringIds.StrSerialNumber, "Serial Number"); }
+        public string StrActivationKey { get => NavigatorDataContext.Translator.Translate(TranslatableStringIds.StrActivationCode, "Activation Code"); }
+        public string StrType { get => NavigatorDataContext.Translator.Translate(TranslatableStringIds.StrType, "Type"); }
+        public string StrDaysLeft { get => NavigatorDataContext.Translator.Translate(TranslatableStringIds.StrDaysLeft, "Days Left"); }
+        public string StrExpirationDate { get => NavigatorDataContext.Translator.Translate(TranslatableStringIds.StrExpirationDate, "Expiration Date"); }
+        public string StrActivateOffline { get => NavigatorDataContext.Translator.Translate(TranslatableStringIds.StrOfflineActivation, "Offline Activation"); }
+        public string StrOfflineDeactivation { get => NavigatorDataContext.Translator.Translate(TranslatableStringIds.StrOfflineDeactivation, "Offline Deactivation"); }
+        public string StrReturn { get => NavigatorDataContext.Translator.Translate(TranslatableStringIds.StrReturn, "Return"); }
+        public string StrRelease { get => NavigatorDataContext.Translator.Translate(TranslatableStringIds.StrRelease, "Release"); }
+        public string StrOnlineDeactivation { get => NavigatorDataContext.Translator.Translate(TranslatableStringIds.StrOnlineDeactivation, "Online Deactivation"); }
+        public string StrLicenseDeactivationConfirmation { get => NavigatorDataContext.Translator.Translate(TranslatableStringIds.StrLicenseDeactivationConfirmation, "Are you sure you want this license deactivated?"); }
+        public string StrLicenseReleaseConfirmation { get => NavigatorDataContext.Translator.Translate(TranslatableStringIds.StrLicenseReleaseConfirmation, "Are you sure you want to release this license?"); }
+        public string StrActivationFailed { get => NavigatorDataContext.Translator.Translate(TranslatableStringIds.StrActivationFailed, "Activation failed!"); }
+        public string StrDeactivationFailed { get => NavigatorDataContext.Translator.Translate(TranslatableStringIds.StrDeactivationFailed, "Deactivation failed!"); }
+        public string StrActivationFailedFollowingError { get => NavigatorDataContext.Translator.Translate(TranslatableStringIds.StrActivationFailedFollowingError, "Activation failed with the following error:"); }
+        public string StrDeactivationFailedFollowingError { get => NavigatorDataContext.Translator.Translate(TranslatableStringIds.StrDeactivationFailedFollowingError, "Deactivation failed with the following error:"); }
+        public string StrWarning { get => NavigatorDataContext.Translator.Translate(TranslatableStringIds.StrWarning, "Warning"); }
+        public string StrError { get => NavigatorDataContext.Translator.Translate(TranslatableStringIds.StrError, "Error"); }
+        public string StrActive { get => NavigatorDataContext.Translator.Translate(TranslatableStringIds.StrActive, "Active"); }
+        public string StrStandardLicenses { get => NavigatorDataContext.Translator.Translate(TranslatableStringIds.StrStandardLicenses, "Standard Licenses"); }
+        public string StrNamedUserLicenses { get => NavigatorDataContext.Translator.Translate(TranslatableStringIds.StrNamedUserLicenses, "Named User Licenses"); }
+        public string StrCloudFloatingLicenses { get => NavigatorDataContext.Translator.Translate(TranslatableStringIds.StrCloudFloatingLicenses, "Cloud Floating Licenses"); }
+
+        public override string StrBack => "<<< " + base.StrBack;
         /// <summary>
-        /// Starts as true, so only CloudFloatingLicenseDataCs input can mark the item as unfetched.
+        /// The list is loaded before the handler is attached and before the filter properties
+        /// exist, so this first load sends no template refresh.
         /// </summary>
-        bool fetched = true;
+        public LicenseManagerPageDataContext(NavigatorDataContext navigatorDataContext, UserControl parentControl) : base(navigatorDataContext, parentControl)
+        {
+            UpdateLicenseList();
+            PropertyChanged += OnAnyPropertyChanged;
+            mwfFilterProperties = new MWFFilterProperties(this);
+        }
+
+        private void OnAnyPropertyChanged(object sender, PropertyChangedEventArgs e)
+        {
+            if (e.PropertyName == nameof(ListType))
+            {
+                RefreshContentTemplateSelector();
+            }
+        }
 
         /// <summary>
-        /// Enabled is always the inverse of active.
+        /// Clearing and setting the selector makes WPF choose the template again, because assigning
+        /// the same instance would not trigger a new selection.
         /// </summary>
-        public bool Enabled => !active;
-
-        public bool Active
+        private void RefreshContentTemplateSelector()
         {
-            get => active;
-            set
+            foreach (var contentControl in GetContentControls())
             {
-                FirePropertyChanged();
+                // force DataTemplateSelector refresh in LicenseManagerPageControl.xaml
+                var selector = contentControl.ContentTemplateSelector;
+                contentControl.ContentTemplateSelector = null;
+                contentControl.ContentTemplateSelector = selector;
             }
         }
 
-        public bool IsFetched => fetched;
-
-        public CloudFloatingLicenseListItem(ITranslator translator, LicenseDataCs licenseData) : base(translator, licenseData)
+        private IEnumerable<ContentControl> GetContentControls()
         {
-            if (licenseData is CloudFloatingLicenseDataCs cloudFloatingLicenseData)
+            // Yields nothing when the page is hosted in any other control, so the refresh becomes
+            // a no-op.
+            if (ParentControl is LicenseManagerPageControl licenseManagerPageControl)
             {
-                active = cloudFloatingLicenseData.active;
-                fetched = cloudFloatingLicenseData.fetched;
-            }
-            else if (licenseData is NalpeironLicenseDataCs nalpeironLicenseData)
-            {
-                active = nalpeironLicenseData.active;
+                yield return licenseManagerPageControl.headerContentControl;
+                yield return licenseManagerPageControl.listViewContentControl;
             }
         }
-    }
-
-    public class QlmLicenseListItem : LicenseListItem
-    {
-        int major;
-        int minor;
-
-        public int Major => major;
-        public int Minor => minor;
-
-        public QlmLicenseListItem(ITranslator translator, QlmLicenseDataCs licenseData) : base(translator, licenseData)
-        {
-            // A null licenseData gives version 0.0.
-            major = licenseData?.majorVersion ?? 0;
-            minor = licenseData?.minorVersion ?? 0;
-        }
-    }
-
-    public class ListTypeTemplateSelector : DataTemplateSelector
-    {
-        public DataTemplate DefaultTemplate { get; set; }
-        public DataTemplate NamedUserTemplate { get; set; }
-        public DataTemplate CloudFloatingTemplate { get; set; }
 
         /// <summary>
-        /// Templates are chosen from the page's ListType, not from the individual row, so item must
-        /// be the page data context; any other object gets no template.
+        /// Always builds a new collection and replaces the old one, so the selection bound to the
+        /// old items is lost.
         /// </summary>
-        public override DataTemplate SelectTemplate(object item, DependencyObject container)
+        private void UpdateLicenseList()
         {
-            var dataContext = item as LicenseManagerPageDataContext;
-            if (dataContext == null)
-            {
-                return null;
-            }
-
-            DataTemplate template = null;
-            switch (dataContext.ListType)
+            List<LicenseListItem> licenseListItems = new List<LicenseListItem>();
+            switch (listType)
             {
                 case LicenseListType.NamedUser:
-                    template = NamedUserTemplate;
+                    List<NamedUserLicenseDataCs> namedUserLicenses = CryptlexService?.GetNamedUserLicenses();
+                    if (namedUserLicenses != null)
+                    {
+                        // Named user licenses come only from the Cryptlex service; when it is
+                        // missing the list stays empty.
+                        licenseListItems.AddRange(namedUserLicenses.Select(GenerateLicenseListItem));
+                    }
                     break;
                 case LicenseListType.CloudFloating:
-                    template = CloudFloatingTemplate;
+                    foreach (LicenseUtilityManagerCs licenseUtilityManagerCs in NavigatorDataContext.GetServices<LicenseUtilityManagerCs>())
+                    {
+                        List<LicenseDataCs> cloudFloatingLicenses = licenseUtilityManagerCs.GetCloudFloatingLicenses();
+                        if (cloudFloatingLicenses != null && cloudFloatingLicenses.Count > 0)
+                        {
+                            licenseListItems.AddRange(cloudFloatingLicenses.Select(GenerateLicenseListItem));
+                        }
+                    }
                     break;
+                case LicenseListType.Standard:
                 default:
-                    template = null;
+                    foreach (LicenseUtilityManagerCs licenseUtilityManagerCs in NavigatorDataContext.GetServices<LicenseUtilityManagerCs>())
+                    {
+                        // Every registered license service contributes its active licenses, in the
+                        // order GetServices returns them.
+                        licenseListItems.AddRange(licenseUtilityManagerCs.GetAllActiveLicenses().Select(GenerateLicenseListItem));
+                    }
                     break;
             }
+            // LicenseList raises its own change notification, so the view updates even when this
+            // runs from the background task.
+            LicenseList = new ObservableCollection<LicenseListItem>(licenseListItems);
+        }
 
-            // Any list type without its own template, or whose template property is unset, falls
-            // back to DefaultTemplate, which may itself be null.
-            return template ?? DefaultTemplate;
+        /// <summary>
+        /// Checks go from most specific to least: named user, then cloud floating (including
+        /// Nalpeiron licenses flagged as cloud floating), then QLM, else a plain item.
+        /// </summary>
+        private LicenseListItem GenerateLicenseListItem(LicenseDataCs license)
+        {
+            if (license is NamedUserLicenseDataCs namedUserLicense)
+            {
+                return new NamedUserLicenseListItem(NavigatorDataContext.Translator, namedUserLicense, this);
+            }
+            if (license is CloudFloatingLicenseDataCs || ((license as NalpeironLicenseDataCs) is NalpeironLicenseDataCs nalpeironLicense && nalpeironLicense.cloudFloating))
+            {
+                return new CloudFloatingLicenseListItem(NavigatorDataContext.Translator, license);
+            }
+            if (license is QlmLicenseDataCs qlmLicense)
+            {
+                return new QlmLicenseListItem(NavigatorDataContext.Translator, qlmLicense);
+            }
+            return new LicenseListItem(NavigatorDataContext.Translator, license);
+        }
+
+        /// <summary>
+        /// Returns false without any message when the item or its product id is null or empty.
+        /// </summary>
+        public bool ActivateNamedUserLicense(NamedUserLicenseListItem namedUserLicenseItem)
+        {
+            if (!string.IsNullOrEmpty(namedUserLicenseItem?.ProductId))
+            {
+                string message = string.Empty;
+                // A missing Cryptlex service counts as failure and shows the generic activation
+                // error.
+                bool success = CryptlexService?.ActivateNamedUserLicense(namedUserLicenseItem.ProductId, ref message) == true;
+                if (success)
+                {
+                    UpdateLicenseList();
+                }
+                else
+                {
+                    ShowActivationFailureMessage(message);
+                }
+                return success;
+            }
+            return false;
+        }
+
+        public bool DeactivateNamedUserLicense(NamedUserLicenseListItem namedUserLicenseItem)
+        {
+            if (!string.IsNullOrEmpty(namedUserLicenseItem?.ProductId))
+            {
+                string message = string.Empty;
+                bool success = CryptlexService?.DeactivateNamedUserLicense(namedUserLicenseItem.ProductId, ref message) == true;
+                if (success)
+                {
+                    UpdateLicenseList();
+                }
+                else
+                {
+                    ShowDeactivationFailureMessage(message);
+                }
+                return success;
+            }
+            return false;
+        }
+
+        private void ShowActivationFailureMessage(string errorMessage)
+        {
+            // A blank service message falls back to the short text; otherwise the service text
+            // follows on a new line.
+            MessageBox.Show(!string.IsNullOrWhiteSpace(errorMessage) ? StrActivationFailedFollowingError + Environment.NewLine + errorMessage : StrActivationFailed, StrError, MessageBoxButton.OK, MessageBoxImage.Hand);
+        }
+
+        private void ShowDeactivationFailureMessage(string errorMessage)
+        {
+            MessageBox.Show(!string.IsNullOrWhiteSpace(errorMessage) ? StrDeactivationFailedFollowingError + Environment.NewLine + errorMessage : StrDeactivationFailed, StrError, MessageBoxButton.OK, MessageBoxImage.Hand);
+        }
+
+        /// <summary>
+        /// F5 and the refresh command land here; the standard list type has no refresh and does
+        /// nothing.
+        /// </summary>
+        public void Refresh()
+        {
+            switch (listType)
+            {
+                case LicenseListType.NamedUser:
+                    RefreshConnectionStatus();
+                    break;
+                case LicenseListType.CloudFloating:
+                    UpdateLicenseList();
+                    break;
+            }
+        }
+
+        private void RefreshConnectionStatus()
+        {
+            var cryptlexLicenseUtilityManager = CryptlexService;
+            if (cryptlexLicenseUtilityManager != null)
+            {
+                // The service refreshes first, so the list and the connection state that follow
+                // read fresh data.
+                cryptlexLicenseUtilityManager.Refresh();
+                UpdateLicenseList();
+                isOnline = null;
+                // IsOnline has no setter, so these three names are notified by hand after the
+                // cache is cleared.
+                FirePropertiesChanged(nameof(IsOnline), nameof(StrConnectionStatus), nameof(ConnectionStatusColor));
+            }
         }
     }
 }
