@@ -1,4 +1,4 @@
-// Issue 12: the add-in's commands that write analysis results and elements into the model, each run as the host
+// The add-in's commands that write analysis results and elements into the model, each run as the host
 // stand-in presses its button on a small hand-made model after start-up, and checked on the model afterwards.
 using System;
 using System.Collections.Generic;

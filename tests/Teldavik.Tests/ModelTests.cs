@@ -1,4 +1,4 @@
-// Issue 13: the model handed to the viewer as a node tree, the analysis results files, the dialogs and the
+// The model handed to the viewer as a node tree, the analysis results files, the dialogs and the
 // shared parameters, through the add-in's own classes as the host stand-in drives them.
 using System;
 using System.Collections.Generic;

@@ -1,4 +1,4 @@
-// Issue 10: the add-in's start-up as the host stand-in drives it (manifest, OnStartup, a model, commands, OnShutdown).
+// The add-in's start-up as the host stand-in drives it (manifest, OnStartup, a model, commands, OnShutdown).
 using System;
 using System.IO;
 using System.Linq;

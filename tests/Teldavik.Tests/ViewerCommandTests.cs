@@ -1,4 +1,4 @@
-// Issue 11: the add-in's commands that drive the viewer, run as the host stand-in presses their buttons on a model,
+// The add-in's commands that drive the viewer, run as the host stand-in presses their buttons on a model,
 // through the viewer link (033) to the viewer stand-in; and the ribbon refresh from the viewer's state.
 using System.Linq;
 using Autodesk.Revit.UI;
