@@ -162,12 +162,12 @@ Public Class VELLATRO_PV
 
         ' If the climate zone is not one of PV1 to PV5, HHOR and FT both stay 0, so Epv is 0.
         m_Search_PV(HHOR, FT)
-        Dim FT_cle_bat As Double
+        Dim FT_HHOR As Double
 
         ' Example: zone PV1, tilt 30 and orientation 3 give FT 1.15 and HHOR 1500, so 1725. With
         ' fi_P0 0.0015 and RP 0.8, Epv = 1725 * 0.0015 * 0.8 * 1000 = 2070.
-        FT_cle_bat = FT * HHOR
-        fi_Epv = FT_cle_bat * fi_P0 * c_RP * 1000
+        FT_HHOR = FT * HHOR
+        fi_Epv = FT_HHOR * fi_P0 * c_RP * 1000
 
     End Sub
     Private Sub m_Search_PV(ByRef HHOR As Double, ByRef FT As Double)
