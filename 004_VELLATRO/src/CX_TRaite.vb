@@ -57,21 +57,18 @@ Public Class CX_TRaite
     End Sub
     Private Sub RemoveDeclaration()
         ' retire les sections <!-- --> puis les sections <! > (doctype)
-        Dim D As Integer
+        RemoveSections("<!--", "-->")
+        RemoveSections("<!", ">")
+    End Sub
+    Private Sub RemoveSections(ByVal Ouverture As String, ByVal Fermeture As String)
+        ' An opening left without its closing stays in the buffer.
+        Dim D As Integer = InStr(1, c_Buffer, Ouverture, vbBinaryCompare)
         Dim F As Integer
-        D = InStr(1, c_Buffer, "<!--", vbBinaryCompare)
         Do While D > 0
-            F = InStr(D + 4, c_Buffer, "-->", vbBinaryCompare)
+            F = InStr(D + Len(Ouverture), c_Buffer, Fermeture, vbBinaryCompare)
             If F = 0 Then Exit Do
-            c_Buffer = Left$(c_Buffer, D - 1) & Mid$(c_Buffer, F + 3)
-            D = InStr(D, c_Buffer, "<!--", vbBinaryCompare)
-        Loop
-        D = InStr(1, c_Buffer, "<!", vbBinaryCompare)
-        Do While D > 0
-            F = InStr(D + 2, c_Buffer, ">", vbBinaryCompare)
-            If F = 0 Then Exit Do
-            c_Buffer = Left$(c_Buffer, D - 1) & Mid$(c_Buffer, F + 1)
-            D = InStr(D, c_Buffer, "<!", vbBinaryCompare)
+            c_Buffer = Left$(c_Buffer, D - 1) & Mid$(c_Buffer, F + Len(Fermeture))
+            D = InStr(D, c_Buffer, Ouverture, vbBinaryCompare)
         Loop
     End Sub
     Private Sub RemoveTabul()
