@@ -95,6 +95,8 @@ namespace teldavik
 				ATLogger.Error("closed == false");
 				return null;
 			}
+			if (vertexies[vertexies.Count - 1].DistanceTo(vertexies[0]) >= _concertingCatter)
+				_curves.Add(Line.CreateBound(vertexies[vertexies.Count - 1], vertexies[0]));
 			return Create(doc, type, referenceUniqueId, CurveLoop.Create(_curves), normal, transparency, shapeColor);
 		}
 

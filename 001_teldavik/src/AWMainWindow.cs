@@ -714,13 +714,13 @@ namespace teldavik
             PresentationSource source = PresentationSource.FromVisual(visual);
             if (source != null)
             {
-                matrix = source.CompositionTarget.TransformFromDevice;
+                matrix = source.CompositionTarget.TransformToDevice;
             }
             else
             {
                 using (HwndSource src = new HwndSource(new HwndSourceParameters()))
                 {
-                    matrix = src.CompositionTarget.TransformFromDevice;
+                    matrix = src.CompositionTarget.TransformToDevice;
                 }
             }
             Width = (int)(matrix.M11 * wPx);

@@ -292,7 +292,7 @@ namespace teldavik
                 bool isWindow = (elementCategory == BuiltInCategory.OST_Windows && windowFrames);
                 bool isDoor = (elementCategory == BuiltInCategory.OST_Doors && doorFrames);
 
-                GetPerimCoords(geomElem, element, transform, transform, references, solarMapData,
+                GetPerimCoords(geomElem, element, transform, Transform.Identity, references, solarMapData,
                                 positions, normals, doc, ref points, precision, elementCategory, isWindow, isDoor);
 
                 Aw_Application._global_progress_bar.Update();

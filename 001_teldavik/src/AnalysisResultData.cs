@@ -748,7 +748,7 @@ namespace teldavik
             rangeColors[9] = " ";
             rangeColors[10] = colors.MaxColor.Blue.ToString();
 
-            sb.Append(string.Concat(rangeColors));
+            sb.Append(" " + string.Concat(rangeColors));
 
             foreach (AnalysisDisplayColorEntry entry in colors.GetIntermediateColors())
             {

@@ -546,7 +546,7 @@ namespace teldavik
                         continue;
                     }
                     var uvBBox = tempFace.GetBoundingBox();
-                    if (tempFace.Evaluate(uvBBox.Max - uvBBox.Min).Z >= 0.0)
+                    if (tempFace.ComputeNormal(uvBBox.Max - uvBBox.Min).Z <= 0.0)
                     {
                         continue;
                     }

@@ -57,7 +57,7 @@ namespace teldavik
                 {
                     AwFader.UnregisterEventListener(AW_transfer_class);
 
-                    string aw_selection = _aw_selection; bool lockTaken = false;
+                    object aw_selection = _aw_selection_lock; bool lockTaken = false;
                     try {System.Threading.Monitor.Enter(aw_selection, ref lockTaken);
                         _aw_selection = ""; _aw_add_selection = false;
                     } finally {if (lockTaken) System.Threading.Monitor.Exit(aw_selection);}
@@ -381,7 +381,7 @@ namespace teldavik
             AwFader.SetSourceSelection();
             AwFader.UpdateAzureAW();
 
-            string aw_selection = _aw_selection; bool lockTaken = false;
+            object aw_selection = _aw_selection_lock; bool lockTaken = false;
             try
             {
                 System.Threading.Monitor.Enter(aw_selection, ref lockTaken);

@@ -357,70 +357,81 @@ namespace teldavik
 
                     parameter_index = -1;
 
+                    ++parameter_index;
                     updated_parameter = el.get_Parameter(_guid_opening_composition_parameter);
                     if (updated_parameter != null)
                     {
-                        updated_parameter.Set(opening_composition_key_array[++parameter_index]);
+                        updated_parameter.Set(opening_composition_key_array[parameter_index]);
                     }
 
+                    ++parameter_index;
                     updated_parameter = el.get_Parameter(_guid_opening_ubb_parameter);
                     if (updated_parameter != null)
                     {
-                        updated_parameter.Set(opening_composition_key_array[++parameter_index]);
+                        updated_parameter.Set(opening_composition_key_array[parameter_index]);
                     }
 
+                    ++parameter_index;
                     updated_parameter = el.get_Parameter(_guid_opening_sw_parameter);
                     if (updated_parameter != null)
                     {
-                        updated_parameter.Set(opening_composition_key_array[++parameter_index]);
+                        updated_parameter.Set(opening_composition_key_array[parameter_index]);
                     }
 
+                    ++parameter_index;
                     updated_parameter = el.get_Parameter(_guid_opening_tlw_parameter);
                     if (updated_parameter != null)
                     {
-                        updated_parameter.Set(opening_composition_key_array[++parameter_index]);
+                        updated_parameter.Set(opening_composition_key_array[parameter_index]);
                     }
 
+                    ++parameter_index;
                     updated_parameter = el.get_Parameter(_guid_opening_vitrage_parameter);
                     if (updated_parameter != null)
                     {
-                        updated_parameter.Set(opening_composition_key_array[++parameter_index]);
+                        updated_parameter.Set(opening_composition_key_array[parameter_index]);
                     }
 
+                    ++parameter_index;
                     updated_parameter = el.get_Parameter(_guid_opening_ug_parameter);
                     if (updated_parameter != null)
                     {
-                        updated_parameter.Set(opening_composition_key_array[++parameter_index]);
+                        updated_parameter.Set(opening_composition_key_array[parameter_index]);
                     }
 
+                    ++parameter_index;
                     updated_parameter = el.get_Parameter(_guid_opening_sg_parameter);
                     if (updated_parameter != null)
                     {
-                        updated_parameter.Set(opening_composition_key_array[++parameter_index]);
+                        updated_parameter.Set(opening_composition_key_array[parameter_index]);
                     }
 
+                    ++parameter_index;
                     updated_parameter = el.get_Parameter(_guid_opening_tlg_parameter);
                     if (updated_parameter != null)
                     {
-                        updated_parameter.Set(opening_composition_key_array[++parameter_index]);
+                        updated_parameter.Set(opening_composition_key_array[parameter_index]);
                     }
 
+                    ++parameter_index;
                     updated_parameter = el.get_Parameter(_guid_opening_cadre_parameter);
                     if (updated_parameter != null)
                     {
-                        updated_parameter.Set(opening_composition_key_array[++parameter_index]);
+                        updated_parameter.Set(opening_composition_key_array[parameter_index]);
                     }
 
+                    ++parameter_index;
                     updated_parameter = el.get_Parameter(_guid_opening_uf_parameter);
                     if (updated_parameter != null)
                     {
-                        updated_parameter.Set(opening_composition_key_array[++parameter_index]);
+                        updated_parameter.Set(opening_composition_key_array[parameter_index]);
                     }
 
+                    ++parameter_index;
                     updated_parameter = el.get_Parameter(_guid_opening_protection_parameter);
                     if (updated_parameter != null)
                     {
-                        updated_parameter.Set(opening_composition_key_array[++parameter_index]);
+                        updated_parameter.Set(opening_composition_key_array[parameter_index]);
                     }
                 }
 

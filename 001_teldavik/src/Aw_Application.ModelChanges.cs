@@ -146,6 +146,8 @@ namespace teldavik
 											thermal_asset.Density = lambda_value;
 										}
 									}
+
+									property_set_element.SetThermalAsset(thermal_asset);
 								}
 							}
 						}

@@ -23,7 +23,7 @@ namespace teldavik
             }
             catch
             {
-                application.CreateRibbonTab(tab);
+                // the tab already exists (another add-in or a reload made it): the panels go into it
             }
             ribbonTab = ComponentManager.Ribbon.FindTab(tab);
 

@@ -72,7 +72,10 @@ namespace teldavik
                 }
                 finally
                 {
-                    transaction.Commit();
+                    if (transaction.GetStatus() == TransactionStatus.Started)
+                    {
+                        transaction.Commit();
+                    }
                 }
             }
 

@@ -60,7 +60,7 @@ public partial class Aw_Application : Autodesk.Revit.UI.IExternalApplication
 
             proc.StartInfo.FileName = qtconfguiprocess_file;
             proc.StartInfo.WorkingDirectory = app_datapath;
-            proc.StartInfo.Arguments = "qtguiprocess.exe -random --c -l --o C:\\ProgramData\\DalreVia\\TeldaVik3\\qtconf/qt_conf.txt --i C:\\ProgramData\\DalreVia\\TeldaVik3\\qtconf/qt_conf.rcc";
+            proc.StartInfo.Arguments = "qtguiprocess.exe -random --c -l --o \"" + qt_conf_path + "\" --i \"" + qt_conf_txt_path + "\"";
             proc.StartInfo.UseShellExecute = false;
 
             proc.Start();
@@ -337,7 +337,7 @@ public partial class Aw_Application : Autodesk.Revit.UI.IExternalApplication
     //------------------------------------------------------------------------------
     public static void UpdateSelection(string selection, bool add_selection)
     {
-        lock (_aw_selection)
+        lock (_aw_selection_lock)
         {
             if (_aw_selection == "f3dmodelviewer")
                 _aw_add_selection = false;

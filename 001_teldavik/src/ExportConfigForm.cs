@@ -185,7 +185,7 @@ namespace teldavik
             {
                 temp_index = comboBox_view3D.FindStringExact(temp_view3d_name);
             }
-            if (temp_index < 0)
+            if (temp_index < 0 && comboBox_view3D.Items.Count > 0)
             {
                 temp_index = 0;
             }

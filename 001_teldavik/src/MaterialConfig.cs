@@ -294,7 +294,7 @@ namespace teldavik
 				newThermalAsset.Permeability = thermalMaterial_thermal_layer.get_permeability();
 				int num = 0;
 				PropertySetElement val4 = null;
-				while (val4 == null)
+				for (int attempt = 0; val4 == null && attempt < 100; attempt++)
 				{
 					try
 					{

@@ -278,7 +278,7 @@ namespace teldavik
             // cbxBehavior
             // 
             this.cbxBehavior.DropDownStyle = System.Windows.Forms.ComboBoxStyle.DropDownList;
-            this.cbxBehavior.Enabled = false;
+            this.cbxBehavior.Enabled = true;
             this.cbxBehavior.FormattingEnabled = true;
             this.cbxBehavior.Items.AddRange(new object[] {
             "Homogeneous (Air gaps)",

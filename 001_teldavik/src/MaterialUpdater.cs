@@ -113,19 +113,19 @@ namespace teldavik
 
                                 // Density
                                 Aw_Application.AW_transfer_class.Request_Single_Info
-                                    ("material_update_g_value", "mat_update_thermal_resistance", ref valueStr, material.Id);
+                                    ("material_update_g_value", "mat_update_density", ref valueStr, material.Id);
 
                                 // Skip null or empty string values
                                 if (!string.IsNullOrEmpty(valueStr) && double.TryParse(valueStr, System.Globalization.NumberStyles.Any, Aw_Application.revit_number_format, out updateValue))
                                 {
-                                    updateValue = Math.Round(updateValue, Aw_Application.thermal_resistance_dec_place);
+                                    updateValue = Math.Round(updateValue, Aw_Application.density_dec_place);
 
                                     if (Math.Abs(updateValue - thermalAsset.Density) >= 0.0001f)
                                     {
-                                        updateValue = Math.Round(thermalAsset.Density, Aw_Application.thermal_resistance_dec_place);
+                                        updateValue = Math.Round(thermalAsset.Density, Aw_Application.density_dec_place);
 
                                         Aw_Application.AW_transfer_class.Transfer_Single_Info
-                                            ("material_update_g_value", "mat_update_thermal_resistance", 
+                                            ("material_update_g_value", "mat_update_density", 
                                             updateValue.ToString(Aw_Application.revit_number_format), material.Id);
                                     }
                                 }

@@ -159,8 +159,8 @@ namespace teldavik
                     document, 
                     name, symbolName, id, uid, 
                     transform.OfPoint(new XYZ(bx, by, bz)), 
-                    transform.OfPoint(new XYZ(sw, sh, sd)), 
-                    transform.OfPoint(new XYZ(nx, ny, nz))
+                    transform.OfVector(new XYZ(sw, sh, sd)), 
+                    transform.OfVector(new XYZ(nx, ny, nz))
                 );
                 return true;
             }

@@ -563,7 +563,7 @@ namespace teldavik
                                     f.GridColumnWidth = 1.5 * f.GridColumnWidth;
                                     if (f.ColumnHeading.EndsWith(" *"))
                                     {
-                                        f.ColumnHeading = f.ColumnHeading.Substring(0, 2);
+                                        f.ColumnHeading = f.ColumnHeading.Substring(0, f.ColumnHeading.Length - 2);
                                     }
 
                                     ScheduleSortGroupField sortField = new ScheduleSortGroupField(f.FieldId);
@@ -580,7 +580,7 @@ namespace teldavik
                                     ScheduleField f = def.AddField(fromroom_field);
                                     if (f.ColumnHeading.EndsWith(" *"))
                                     {
-                                        f.ColumnHeading = f.ColumnHeading.Substring(0, 2);
+                                        f.ColumnHeading = f.ColumnHeading.Substring(0, f.ColumnHeading.Length - 2);
                                     }
                                     f.GridColumnWidth = 1.5 * f.GridColumnWidth;
 
@@ -597,7 +597,7 @@ namespace teldavik
                                     ScheduleField f = def.AddField(toroom_field);
                                     if (f.ColumnHeading.EndsWith(" *"))
                                     {
-                                        f.ColumnHeading = f.ColumnHeading.Substring(0, 2);
+                                        f.ColumnHeading = f.ColumnHeading.Substring(0, f.ColumnHeading.Length - 2);
                                     }
                                     f.GridColumnWidth = 1.5 * f.GridColumnWidth;
                                 }

@@ -55,7 +55,7 @@ namespace teldavik
                         }
                         else
                         {
-                            BoundingBoxXYZ cur_bounding = new BoundingBoxXYZ();
+                            BoundingBoxXYZ cur_bounding = currentView.GetSectionBox();
                             if (cur_bounding != null)
                             {
                                 currentView.SetSectionBox(cur_bounding);

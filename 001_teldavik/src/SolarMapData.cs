@@ -53,7 +53,7 @@ namespace teldavik
             colorSettings.MinColor = minColor;
             for (int i = 0; i < colors.Count; i++)
             {
-                values.Add(new AnalysisDisplayColorEntry(colors[i], (valuesList[i] / rangeValue) * multiRange * multiplier));
+                values.Add(new AnalysisDisplayColorEntry(colors[i], (minValue + (valuesList[i] - minValueFinal) / rangeValue * multiRange) * multiplier));
             }
             colorSettings.MaxColor = maxColor;
             colorSettings.SetIntermediateColors(values);

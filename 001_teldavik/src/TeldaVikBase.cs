@@ -452,7 +452,7 @@ namespace teldavik
 
           var currentStyle = segment._style;
           var parts = segment._text.Split(new[] { token }, StringSplitOptions.RemoveEmptyEntries);
-          var toggled = segment._text.EndsWith(token);
+          var toggled = segment._text.StartsWith(token);
           for (int i = 0; i < parts.Length; i++)
           {
             var hasStyle = (currentStyle & style) != 0;
@@ -481,7 +481,7 @@ namespace teldavik
           }
 
           var parts = segment._text.Split(new[] { tag, StringLookup.Lookup("", 58794) }, StringSplitOptions.RemoveEmptyEntries);
-          var colored = segment._text.EndsWith(tag);
+          var colored = segment._text.StartsWith(tag);
           var color = Colors.Black;
           var colorText = "";
           for (int i = 0; i < parts.Length; i++)

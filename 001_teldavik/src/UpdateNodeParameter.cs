@@ -133,6 +133,9 @@ namespace teldavik
                         Temporary_State.Clear();
 
                         t.RollBack();
+
+                        UpdaterBatchEnd.j(LightMapEventSource.j());
+                        UpdaterBatchEnd.j(NodeEventSource.j());
                     }
                 }
             }

@@ -565,7 +565,7 @@ namespace teldavik
 				else
 				{
 					aw_parameter param = new aw_parameter( child_node.Name );
-					param._value = child_node.FirstChild.Value;
+					param._value = child_node.FirstChild?.Value ?? "";
 
 					if ( child_node.Attributes != null )
 					{

@@ -291,7 +291,7 @@ namespace teldavik
                 if (link_instance != null)
                 {
                     Document revit_link_doc = TeldaVik_RevitLinkInstance.get_revit_link_document(link_instance);
-                    if (revit_link_doc != null)
+                    if (revit_link_doc != null && !view_transform_list.ContainsKey(revit_link_doc))
                     {
                         IList<Element> elements_link_current_view = new FilteredElementCollector(revit_link_doc).WhereElementIsNotElementType().ToElements();
                         total_elements.AddRange(elements_link_current_view);

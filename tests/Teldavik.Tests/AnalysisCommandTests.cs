@@ -107,6 +107,23 @@ shared guid={Aw_Application._guid_luminous_autonomy_room_parameter} name=AWLumin
                 Assert.Equal(points, uvs.Count(uv => uv != null));
                 Assert.Equal(refs.Count, uvs.Count(uv => uv == null));
                 Assert.Null(uvs.Last());
+
+                // A project turned 90° from true north: each point is turned once, (x, y) -> (-y, x); written "{y,x,z"
+                // (z followed by the "0 " of each skipped point, the same in both runs).
+                var turned = new System.Text.StringBuilder();
+                int turnedPoints = 0;
+                AddSolarMap.GetSolarMapPoints(Transform.CreateRotation(XYZ.BasisZ, Math.PI / 2), new List<Reference>(), new List<UV>(), turned, new System.Text.StringBuilder(), s.Document, walls, ref turnedPoints, 1, false, false);
+                var plain = pos.ToString().Split('{').Where(p => p.Contains(',')).Select(p => p.Split(',')).ToList();
+                var rotated = turned.ToString().Split('{').Where(p => p.Contains(',')).Select(p => p.Split(',')).ToList();
+                Assert.NotEmpty(plain);
+                Assert.Equal(plain.Count, rotated.Count);
+                Func<string, double> number = x => double.Parse(x, System.Globalization.CultureInfo.InvariantCulture);
+                for (int i = 0; i < plain.Count; i++)
+                {
+                    Assert.Equal(number(plain[i][1]), number(rotated[i][0]), 6);
+                    Assert.Equal(-number(plain[i][0]), number(rotated[i][1]), 6);
+                    Assert.Equal(plain[i][2], rotated[i][2]);
+                }
             }
         }
 
@@ -125,6 +142,11 @@ shared guid={Aw_Application._guid_luminous_autonomy_room_parameter} name=AWLumin
             var middle = colours.GetIntermediateColors().Single();
             Assert.Equal(255, middle.Color.Green);
             Assert.Equal(500, middle.Value, 6);
+
+            // A range that does not start at zero: the middle stop sits half-way between its ends.
+            colours = new AnalysisDisplayColorSettings();
+            SolarMapData.ApplyGradient("[100,500]", "[0,0,0,255,50,0,255,0,100,255,0,0]", 2, colours);
+            Assert.Equal(600, colours.GetIntermediateColors().Single().Value, 6);
         }
 
         // ---- room analysis ----
@@ -152,8 +174,8 @@ shared guid={Aw_Application._guid_luminous_autonomy_room_parameter} name=AWLumin
                     Assert.True(room.get_Parameter(Aw_Application._guid_luminous_autonomy_room_parameter).Set(room.Name == "Kitchen" ? 40.0 : 70.0));
                 t.Commit();
             }
-            // The heat maps lie on the slab's underside: the code takes the floor shape's face lying below zero.
-            foreach (var (room, id, colour, contour) in new[] { ("Kitchen", "11", "RGB0.50 - 0.25 - 1.00", "0 0 -0.2;3 0 -0.2;3 4 -0.2;0 4 -0.2;0 0 -0.2"), ("Bedroom", "12", "RGB1.00 - 0.00 - 0.00", "3 0 -0.2;6 0 -0.2;6 4 -0.2;3 4 -0.2;3 0 -0.2") })
+            // The heat maps lie on the rooms' floor: the code colours the floor shape's upward face.
+            foreach (var (room, id, colour, contour) in new[] { ("Kitchen", "11", "RGB0.50 - 0.25 - 1.00", "0 0 0;3 0 0;3 4 0;0 4 0;0 0 0"), ("Bedroom", "12", "RGB1.00 - 0.00 - 0.00", "3 0 0;6 0 0;6 4 0;3 4 0;3 0 0") })
             {
                 v.Write(Aw_Application.AnalysisString, Aw_Application.CategoryHeader, room, room);
                 v.Write(Aw_Application.AnalysisString, Aw_Application.ResultIDHeader, id, room);
@@ -286,6 +308,37 @@ shared guid={Aw_Application._guid_luminous_autonomy_room_parameter} name=AWLumin
             }
         }
 
+        [Fact]
+        public void A_shape_made_from_a_polygon_s_vertices_closes_the_polygon_back_to_its_first_vertex()
+        {
+            using (var s = Booted())
+            using (var t = new Transaction(s.Document, "shape"))
+            {
+                t.Start();
+                var square = new List<XYZ> { XYZ.Zero, new XYZ(0, 3, 0), new XYZ(3, 3, 0), new XYZ(3, 0, 0) };
+                var shape = AWGenericModel.Create(s.Document, AWGenericModelType.RoomFloor, "K", square, XYZ.BasisZ);
+                var solid = shape.get_Geometry(new Options()).OfType<Solid>().Single();
+                Assert.Equal(9 * s.Document.Application.ShortCurveTolerance, solid.Volume, 9);
+                t.Commit();
+            }
+        }
+
+        // ---- openings ----
+
+        [Fact]
+        public void Opening_rows_turn_their_size_and_normal_with_the_link_but_only_move_their_base()
+        {
+            using (var s = Booted())
+            {
+                Assert.True(OpeningData.Create(s.Document, Transform.CreateTranslation(new XYZ(10, 0, 0)), new[] { "G~1~uid~1000~0~500~1.2~1.4~0.2~0~-1~0" }, out var openings));
+                var opening = openings.Single();
+                Assert.Equal(10 + UnitUtils.ConvertToInternalUnits(1000, UnitTypeId.Millimeters), opening.Base.X, 6);
+                Assert.Equal(1.2, opening.Size.X, 6);
+                Assert.Equal(0, opening.Normal.X, 6);
+                Assert.Equal(-1, opening.Normal.Y, 6);
+            }
+        }
+
         // ---- materials ----
 
         [Fact]
@@ -356,6 +409,8 @@ shared guid={Aw_Application._guid_luminous_autonomy_room_parameter} name=AWLumin
                 var kitchen = (Room)Named(s.Document, "Kitchen");
                 var concrete = (Material)Named(s.Document, "Concrete");
                 s.Viewer.Write("material_update_g_value", "mat_update_conductivity", "1.75", concrete.Id.ToString());
+                s.Viewer.Write("material_update_g_value", "mat_update_density", "2400", concrete.Id.ToString());
+                s.Viewer.Write("material_update_g_value", "mat_update_thermal_resistance", "0.5", concrete.Id.ToString());
                 using (var t = new Transaction(s.Document, "edit"))
                 {
                     t.Start();
@@ -363,6 +418,7 @@ shared guid={Aw_Application._guid_luminous_autonomy_room_parameter} name=AWLumin
                     var assetElement = (PropertySetElement)s.Document.GetElement(concrete.ThermalAssetId);
                     var asset = assetElement.GetThermalAsset();
                     asset.ThermalConductivity = UnitUtils.ConvertToInternalUnits(2.0, UnitTypeId.WattsPerMeterKelvin);
+                    asset.Density = UnitUtils.ConvertToInternalUnits(2000, UnitTypeId.KilogramsPerCubicMeter);
                     assetElement.SetThermalAsset(asset);
                     s.Document.ActiveProjectLocation.GetSiteLocation().Latitude = 0.5;
                     s.Document.ActiveProjectLocation.SetProjectPosition(XYZ.Zero, new ProjectPosition(0, 0, 0, 0.1));
@@ -372,8 +428,21 @@ shared guid={Aw_Application._guid_luminous_autonomy_room_parameter} name=AWLumin
                 }
                 Assert.Equal("Cuisine", s.Viewer.ReadByKey("update_data", "update_room_name", kitchen.Id.ToString()));
                 Assert.NotEqual("1.75", s.Viewer.ReadByKey("material_update_g_value", "mat_update_conductivity", concrete.Id.ToString()));
+                Assert.NotEqual("2400", s.Viewer.ReadByKey("material_update_g_value", "mat_update_density", concrete.Id.ToString()));
+                Assert.Equal("0.5", s.Viewer.ReadByKey("material_update_g_value", "mat_update_thermal_resistance", concrete.Id.ToString()));
                 Assert.True(Aw_Application._project_location_changed);
                 Assert.NotNull(SectionBoxUpdateListener.Copypaste.Box);
+
+                // A view whose section box is on keeps its own box when it changes while another view is active (nothing copied yet).
+                SectionBoxUpdateListener.Copypaste.Box = null;
+                var other = All<View3D>(s.Document).Single(v => v.Name == "Other");
+                using (var t = new Transaction(s.Document, "section box"))
+                {
+                    t.Start();
+                    other.SetSectionBox(new BoundingBoxXYZ { Min = XYZ.Zero, Max = new XYZ(2, 2, 2) });
+                    t.Commit();
+                }
+                Assert.Equal(2, other.GetSectionBox().Max.Z, 6);
             }
         }
     }

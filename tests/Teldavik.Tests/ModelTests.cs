@@ -193,6 +193,7 @@ namespace Teldavik.Tests
                 var concrete = materials.Single(m => m.Name == "Concrete");
                 using (new Answer<MaterialThermalLayer>(f =>
                 {
+                    Assert.True(Find<ComboBox>(f, "cbxBehavior").Enabled);   // a composite envelope's behaviour can be picked
                     Find<TextBox>(f, "txtConductivity").Text = "0.5";
                     Find<TextBox>(f, "txtSpecificHeat").Text = "1000";
                     Find<TextBox>(f, "txtDensity").Text = "1200";
@@ -214,6 +215,37 @@ namespace Teldavik.Tests
                 Assert.Equal(3, concrete.get_Parameter(Aw_Application._guid_material_category_parameter).AsInteger());
             }
             Directory.Delete(Path.GetDirectoryName(path), true);
+        }
+
+        [Fact]
+        public void The_export_dialog_opens_for_a_model_whose_3D_views_were_deleted()
+        {
+            var path = Export(Sample.Replace("view3d name=\"{3D}\" active=1", "plan id=P0 level=L0 name=\"Level 0\" active=1"));
+            using (var s = new AddinSession())
+            {
+                var doc = s.Open(path).Document;
+                using (var t = new Transaction(doc, "delete the 3D views"))
+                {
+                    t.Start();
+                    doc.Delete(new FilteredElementCollector(doc).OfClass(typeof(View3D)).ToElementIds());
+                    t.Commit();
+                }
+                using (var answer = new Answer<ExportConfigForm>(f => f.DialogResult = DialogResult.OK))
+                {
+                    new aw_translator().open_aw_config(doc);
+                    Assert.Equal(1, answer.Count);
+                }
+            }
+            Directory.Delete(Path.GetDirectoryName(path), true);
+        }
+
+        [Fact]
+        public void A_node_tree_with_a_parameter_of_empty_value_reads_back()
+        {
+            var node = aw_node.Create("<ROOT_ELEMENT_NAME><node id=\"ROOT_NODE_ID\" type=\"Material\"><_name></_name><_density>2400</_density></node></ROOT_ELEMENT_NAME>");
+            Assert.NotNull(node);
+            Assert.Equal("", node.get_parameter("_name")._value);
+            Assert.Equal("2400", node.get_parameter("_density")._value);
         }
 
         [Fact]

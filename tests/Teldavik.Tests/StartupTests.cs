@@ -36,6 +36,17 @@ namespace Teldavik.Tests
         }
 
         [Fact]
+        public void Startup_puts_its_panels_into_an_aw_tab_that_already_exists()
+        {
+            using (var s = new AddinSession(start: false))
+            {
+                s.Host.UIControlledApplication.CreateRibbonTab("aw");   // another add-in, or an earlier load, made it
+                Assert.Equal(Result.Succeeded, s.Start());
+                Assert.Equal(13, s.Host.Panels("aw").Count);
+            }
+        }
+
+        [Fact]
         public void A_command_creates_the_viewer_link_whose_startup_event_reaches_the_add_in_and_no_edition_is_licensed()
         {
             using (var s = new AddinSession())

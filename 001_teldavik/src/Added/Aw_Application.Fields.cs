@@ -16,6 +16,8 @@ namespace teldavik
         public static string _model_path;
         public static string _model_title;
         public static string _aw_selection;
+        /// <summary>Guards _aw_selection and _aw_add_selection: the viewer sets them from its thread, the idle and closing handlers read and clear them.</summary>
+        public static readonly object _aw_selection_lock = new object();
         public static string dll_path;
         public static string qtconf_rcc_file;
         /// <summary>The add-in's application data folder, handed to the viewer when the link starts (InitAppData creates it).</summary>
@@ -164,6 +166,7 @@ namespace teldavik
         public static int conductivity_dec_place = 3;
         public static int heat_capacity_dec_place = 0;
         public static int thermal_resistance_dec_place = 2;
+        public static int density_dec_place = 2;
 
         // Keyboard / mouse hook state
         private static List<PaneInfo> parameterBindings = new List<PaneInfo>();
