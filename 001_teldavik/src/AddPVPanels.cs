@@ -278,7 +278,7 @@ namespace teldavik
             }
             else
             {
-                panel2 = doc.Create.NewFamilyInstance(reference, panel.Start, new XYZ(0.0, 0.0, 0.0), pvPanel);
+                panel2 = doc.Create.NewFamilyInstance(reference, panel.Start, new XYZ(0.0, 0.0, 1.0), pvPanel);
             }
             if (panel2 == null)
             {

@@ -550,7 +550,7 @@ namespace teldavik
                 {
                     //read type, subtype and view from the file name
                     string fileName = files[i].Substring(files[i].LastIndexOf(StringLookup.Lookup("", 63140)));
-                    fileName = fileName.Substring(0, fileName.Length - 4);
+                    fileName = fileName.Substring(0, fileName.Length - 5);
                     nameParts = fileName.Split('_');
 
                     if (nameParts.Length != 4 || !int.TryParse(nameParts[1], out typeValue) || !int.TryParse(nameParts[2], out subType))

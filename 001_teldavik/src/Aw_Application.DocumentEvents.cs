@@ -297,7 +297,7 @@ namespace teldavik
                 }
             }
 
-            _section_box_step.Enabled = _section_box_toggle_button.IsChecked && args.CurrentActiveView is View3D;
+            _section_box_step.Enabled = _section_box_toggle_button.IsChecked && args.NewActiveView is View3D;
         }
 
         /// <summary>

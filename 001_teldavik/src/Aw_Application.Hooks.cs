@@ -310,9 +310,10 @@ namespace teldavik
 		private static void StartMouseHook(CancellationToken token)
 		{
 			mouseHookHandle = SetWindowsHookEx(HookType.WH_MOUSE_LL, ExceptionDescriber, moduleHandle, 0);
-			token.Register(() => System.Windows.Forms.Application.ExitThread());
+			var hook_context = new System.Windows.Forms.ApplicationContext();
+			token.Register(() => hook_context.ExitThread());
 			if (!token.IsCancellationRequested)
-				System.Windows.Forms.Application.Run();
+				System.Windows.Forms.Application.Run(hook_context);
 		}
 
 		private int HandleMouseHook(int scode, IntPtr wParam, IntPtr lParam)

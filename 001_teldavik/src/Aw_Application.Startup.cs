@@ -388,7 +388,10 @@ namespace teldavik
             }
             finally
             {
-                transaction.Commit();
+                if (transaction.GetStatus() == TransactionStatus.Started)
+                {
+                    transaction.Commit();
+                }
             }
         }
 

@@ -292,7 +292,7 @@ public partial class Aw_Application : Autodesk.Revit.UI.IExternalApplication
             }
         }
 
-        if (System.IO.Directory.Exists(AW_file))
+        if (deleteVariants && System.IO.Directory.Exists(AW_file))
         {
             System.IO.DirectoryInfo[] name_AW_dirs = new System.IO.DirectoryInfo(AW_file).GetDirectories();
 

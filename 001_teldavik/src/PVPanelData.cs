@@ -157,7 +157,7 @@ public partial class PVPanelData
 			sizeY = UnitUtils.ConvertToInternalUnits(sizeY, UnitTypeId.Meters);
 			sizeZ = UnitUtils.ConvertToInternalUnits(sizeZ, UnitTypeId.Meters);
 			distance = UnitUtils.ConvertToInternalUnits(distance, UnitTypeId.Meters);
-			data = new PVPanelData(doc, name, symbolName, tr.OfPoint(new XYZ(baseX, baseY, baseZ)), tr.OfPoint(new XYZ(sizeX, sizeY, sizeZ)), tr.OfPoint(new XYZ(normalX, normalY, normalZ)), rotation, distance, id, uid);
+			data = new PVPanelData(doc, name, symbolName, tr.OfPoint(new XYZ(baseX, baseY, baseZ)), tr.OfVector(new XYZ(sizeX, sizeY, sizeZ)), tr.OfVector(new XYZ(normalX, normalY, normalZ)), rotation, distance, id, uid);
 			return true;
 		}
 		catch (FormatException)

@@ -375,14 +375,14 @@ namespace teldavik
                 node._vertices.push(p);
                 if (inverse)
                 {
-                    if (Bounds[0] > v.Y) Bounds[0] = p.Y;
-                    if (Bounds[3] < v.Y) Bounds[3] = p.Y;
+                    if (Bounds[0] > p.Y) Bounds[0] = p.Y;
+                    if (Bounds[3] < p.Y) Bounds[3] = p.Y;
 
-                    if (Bounds[1] > v.X) Bounds[1] = p.X;
-                    if (Bounds[4] < v.X) Bounds[4] = p.X;
+                    if (Bounds[1] > p.X) Bounds[1] = p.X;
+                    if (Bounds[4] < p.X) Bounds[4] = p.X;
 
-                    if (Bounds[2] > v.Z) Bounds[2] = p.Z;
-                    if (Bounds[5] < v.Z) Bounds[5] = p.Z;
+                    if (Bounds[2] > p.Z) Bounds[2] = p.Z;
+                    if (Bounds[5] < p.Z) Bounds[5] = p.Z;
                 }
             }
             if (node._triangles == null)

@@ -756,10 +756,9 @@ Public Class VELLATRO_GENERATEUR
                             Next j
                         Next i
 
-                        ' Assigning one array to another shares the same storage rather than
-                        ' copying it. From here on, writes through fi_puis_a_fournir_DRV_fr_z
-                        ' reach fI_puis_a_fournir_fr_z as well.
-                        fi_puis_a_fournir_DRV_fr_z = fI_puis_a_fournir_fr_z
+                        ' A copy, not the same array, so that later writes through
+                        ' fi_puis_a_fournir_DRV_fr_z leave fI_puis_a_fournir_fr_z untouched.
+                        fi_puis_a_fournir_DRV_fr_z = fI_puis_a_fournir_fr_z.Clone
 
                         ' Mode 2 reads the DRV arrays filled just above, so it must stay after
                         ' them.
@@ -788,9 +787,8 @@ Public Class VELLATRO_GENERATEUR
                                 fi_puis_a_fournir_DRV_fr_z(i, j) = fI_puis_a_fournir_fr_z(i, j) * part_ch
                             Next j
                         Next i
-                        ' The same sharing applies here: after this line
-                        ' fi_puis_a_fournir_DRV_ch_z and fi_puis_a_fournir_ch_z name one array.
-                        fi_puis_a_fournir_DRV_ch_z = fi_puis_a_fournir_ch_z
+                        ' A copy here too, so fi_puis_a_fournir_ch_z keeps the real demand.
+                        fi_puis_a_fournir_DRV_ch_z = fi_puis_a_fournir_ch_z.Clone
                         m_Consommation_Thermodyn(2)
                         m_Consommation_auxiliaire_Thermodyn(cle_bat_ch, cle_bat_fr, fI_puis_a_fournir_ch - reste_fournit_fr)
                     End If

@@ -81,7 +81,7 @@ namespace PrivoLor
       }
       else
       {
-        InitLearnPage(); // this will set the link to the correct language, but the page will not be loaded until the WebView is ready
+        // nothing is set yet: InitializeWebView sets the link in the current language once the WebView is ready
       }
     }
 

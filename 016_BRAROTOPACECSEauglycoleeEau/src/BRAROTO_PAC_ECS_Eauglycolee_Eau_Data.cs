@@ -173,7 +173,7 @@ namespace BRAROTO_PAC_ECS_Eauglycolee_Eau
         public double Theta_Min_Am { get; set; }
 
         [XmlIgnore]
-        public RT_Id_Fl_Amont Id_Fl_Amont { get { return RT_Id_Fl_Amont.Air_exterieur; } }
+        public RT_Id_Fl_Amont Id_Fl_Amont { get { return RT_Id_Fl_Amont.Fl_Eau_Glycole; } }
 
         /// <summary>
         /// A new array is built on each read, so a caller that changes it does not affect later

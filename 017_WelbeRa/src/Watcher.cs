@@ -73,7 +73,7 @@ public partial class Watcher
 		process.Start();
 
 		// Read the logon parameters (user id, sid and uuid) that the reloader reports
-		var parameters = process.StandardOutput.ReadLine().Trim()
+		var parameters = process.StandardOutput.ReadLine()?.Trim()
 			?.Split(';');
 
 		process.WaitForExit();

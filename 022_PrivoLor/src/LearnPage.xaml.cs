@@ -77,7 +77,8 @@ namespace PrivoLor
             }
             else
             {
-                InitLearnPage();
+                // Source stays unset until InitializeWebView has applied the custom environment; it
+                // then sets the link in the current language.
             }
         }
 

@@ -682,7 +682,7 @@ namespace BRAROTO_UAT
         {
             // m_Qm_air_extrait is the one computed earlier in Run, so the return and rejected-air
             // flows must already be set.
-            m_C_air_rejete = m_Ca * m_Qm_air_extrait;
+            m_C_air_rejete = m_Ca * Math.Abs(m_Qm_air_extrait);
             m_C_air_neuf = m_Ca * m_Qm_air_neuf;
             m_C = Math.Min(m_C_air_neuf, m_C_air_rejete) / Math.Max(m_C_air_neuf, m_C_air_rejete);
             m_NUT = pData.UA / Math.Min(m_C_air_neuf, m_C_air_rejete);
@@ -699,7 +699,7 @@ namespace BRAROTO_UAT
             }
             else {
 
-                m_Epsilon_h = (1f - Math.Exp(-m_NUT / (1f - m_C))) / (1f - m_C * Math.Exp(-m_NUT / (1f - m_C)));
+                m_Epsilon_h = (1f - Math.Exp(-m_NUT * (1f - m_C))) / (1f - m_C * Math.Exp(-m_NUT * (1f - m_C)));
             }
             // Rescales the effectiveness from Cmin to the fresh-air side. It is unchanged when
             // fresh air is the smaller capacity.
@@ -709,7 +709,7 @@ namespace BRAROTO_UAT
         private void Calcul_Epsilon_Echangeur_Courants_Parallèles()
         {
             Calcul_Donnees_Echangeur_Detaille();
-            m_Epsilon_h = (1 - Math.Exp(-m_NUT / (1f + m_C))) / (1f + m_C);
+            m_Epsilon_h = (1 - Math.Exp(-m_NUT * (1f + m_C))) / (1f + m_C);
             m_Epsilon_h *= Math.Min(m_C_air_neuf, m_C_air_rejete) / m_C_air_neuf;
         }
         //Cf. NF XP Guide UT Version 0.0 Juillet 2016 GARTARA Page 26

@@ -63,6 +63,16 @@ namespace PluginsAirAndStorage.Tests
             p.Root.Element("Ventilation").Element("Reprise").AddAfterSelf(new XElement(p.Root.Element("Ventilation").Element("Reprise")));
             Assert.Equal(5.7431, Moteur.Executer(p).Pas("Ventilation", 22).Val("T_Extrait"), 4);
 
+            // Detailed counter-flow exchanger, UA 600 W/K, at 22 h: fresh air 0.5 x 1.22315 = 0.61157 kg/s (615.24 W/K),
+            // rejected 1 - 0.61157 = 0.38843 kg/s (390.76 W/K): C = 0.63512, NUT = 600 / 390.76 = 1.53549,
+            // eps = (1 - e^(-NUT (1 - C))) / (1 - C e^(-NUT (1 - C))) = 0.67305, x C on the fresh-air side = 0.42747;
+            // exhaust 20.7157 - 0.42747 x 24.7157 = 10.1505 °C. Parallel flows (supply 1.22697 kg/m3): C = 0.63003,
+            // NUT = 1.54308, eps = (1 - e^(-NUT (1 + C))) / (1 + C) x C = 0.35527, exhaust 11.9350 °C.
+            p = Moteur.Projet("UAT").Donnee(Balise, "Type_Echangeur", 1).Donnee(Balise, "UA", 600).Donnee(Balise, "Type_Echangeur_Detaille", 1);
+            Assert.Equal(10.1505, Moteur.Executer(p).Pas("Ventilation", 22).Val("T_Extrait"), 4);
+            p.Donnee(Balise, "Type_Echangeur_Detaille", 2);
+            Assert.Equal(11.9350, Moteur.Executer(p).Pas("Ventilation", 22).Val("T_Extrait"), 4);
+
             // Two dampers: no exchanger, no rejected air.
             XElement d = Moteur.Executer(Moteur.Projet("UAT").Donnee(Balise, "Id_Type_UT_DF", 0));
             Assert.Equal(-99, d.Pas("Ventilation", 0).Val("T_Extrait"));

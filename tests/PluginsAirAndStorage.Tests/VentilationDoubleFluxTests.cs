@@ -65,6 +65,20 @@ namespace PluginsAirAndStorage.Tests
         }
 
         [Fact]
+        public void Le_recyclage_avec_deux_bouches_de_reprise_compte_le_debit_de_chacune()
+        {
+            // Heating by recycling too, and a second extract outlet of 60 m3/h: at 0 h (heating) and 14 h (cooling)
+            // the extract is 1.2 x (120 + 60) / 3600 = 0.06 kg/s.
+            XDocument p = Moteur.Projet("VMC_DoubleFlux").Donnee(Balise, "Id_mode_CH", 2).Donnee(Balise, "Qrecycle_CH", 200);
+            XElement r = new XElement(p.Root.Element("Ventilation").Element("Reprise"));
+            r.SetAttributeValue("Qv", 60);
+            p.Root.Element("Ventilation").Element("Reprise").AddAfterSelf(r);
+            XElement s = Moteur.Executer(p);
+            Assert.Equal(-0.06, s.Pas("Ventilation", 0).Val("Qm_Air_Extrait"), 9);
+            Assert.Equal(-0.06, s.Pas("Ventilation", 14).Val("Qm_Air_Extrait"), 9);
+        }
+
+        [Fact]
         public void Un_debit_de_boost_sous_le_debit_de_base_ou_des_bouches_sans_debit_sont_des_erreurs()
         {
             Exception e = Assert.ThrowsAny<Exception>(() => Moteur.Executer(Moteur.Projet("VMC_DoubleFlux").Donnee(Balise, "Qsouf_modeCH_dep_saisi", 100)));

@@ -27,13 +27,13 @@ namespace PluginsMultiService.Tests
             Assert.Equal(6000, c.Val("Q_fou"), 6);
             Assert.Equal(Gaz(6000), c.Val("Q_cons"), 6);
             Assert.Equal(6000 / (Pgaz * GUE), c.Val("Taux_Charge"), 9);
-            // Main energy and auxiliaries (0.12 kW standby rising to full-load auxiliaries with the load).
-            Assert.Equal(Gaz(6000), c.Val("Cef_Electricite"), 6);
+            // Main energy, gas, and auxiliaries (0.12 kW standby rising to full-load auxiliaries with the load).
+            Assert.Equal(Gaz(6000), c.Val("Cef_Gaz"), 6);
             Assert.Equal(Math.Min(Paux_pc, 120 + (Paux_pc - 120) * 6000 / (Pgaz * GUE)), c.Val("Cef_Auxiliaires"), 6);
             // The engine with hot water: 3600 Wh of heating, then hot water from 0.5 x 0.12 (pivot 0.8 x 0.15) of its gas.
             XElement c2 = s.Pas(2, "Ch", 10);
             double lPaux = Math.Min(Paux_pc, 120 + (Paux_pc - 120) * 3600 / (Pgaz * GUE));
-            Assert.Equal(Gaz(3600), c2.Val("Cef_Electricite"), 6);
+            Assert.Equal(Gaz(3600), c2.Val("Cef_Gaz"), 6);
             Assert.Equal(lPaux, c2.Val("Cef_Auxiliaires"), 6);
             XElement e2 = s.Pas(2, "Ecs", 10);
             Assert.Equal(Gaz(3600) * 0.06, e2.Val("Retour"), 6);
@@ -74,6 +74,19 @@ namespace PluginsMultiService.Tests
             Assert.True(lPlein > 0);
             Assert.Equal(lPlein / 2, Recup(65), 6);
             Assert.Equal(0, Recup(71));
+        }
+
+        [Fact]
+        public void ECS_recuperee_en_froid_a_la_plus_basse_temperature_amont()
+        {
+            // The engine with hot water cools instead of heating (27 °C; condenser air 5 °C, the first upstream column):
+            // default cooling efficiency 0.8 x 0.5 = 0.4 copied into every cell, so hot water gets 0.4 of the gas.
+            XDocument p = Projet("005_PAC_Moteur_Gaz");
+            p.Root.Elements("Besoins").Single(b => (string)b.Attribute("Generateur") == "2" && (string)b.Attribute("Service") == "Ch").SetAttributeValue("Service", "Fr");
+            XElement s = Moteur.Executer(p.Besoin("Fr", "Theta_aval", 27, 2).Besoin("Fr", "Theta_amont", 5, 2));
+            double lGaz = s.Pas(2, "Fr", 10).Val("Q_cons");
+            Assert.True(lGaz > 0);
+            Assert.Equal(0.4 * lGaz, s.Pas(2, "Ecs", 10).Val("Retour"), 6);
         }
 
         [Fact]

@@ -30,6 +30,8 @@ namespace PluginsMultiService.Tests
             XElement f = s.Pas(1, "Fr", 14);
             Assert.Equal(1500, f.Val("Q_fou"), 6);
             Assert.True(f.Val("Q_cons") > 0 && f.Val("Cef_Electricite") == f.Val("Q_cons"));
+            // Heat rejected: the cold delivered plus the consumption, less the cooling share (1 - R_fonctecs) of the auxiliaries.
+            Assert.Equal(1500 + f.Val("Q_cons") - (1 - f.Val("R_fonctecs")) * Paux, f.Val("Phi_Rejet"), 6);
         }
     }
 }

@@ -443,6 +443,12 @@ shared guid={Aw_Application._guid_luminous_autonomy_room_parameter} name=AWLumin
                     t.Commit();
                 }
                 Assert.Equal(2, other.GetSectionBox().Max.Z, 6);
+
+                // The section-box step follows the view being opened: off in a plan, on again back in a 3D view.
+                s.ActiveUIDocument.ActiveView = All<ViewPlan>(s.Document)[0];
+                Assert.False(Aw_Application._section_box_step.Enabled);
+                s.ActiveUIDocument.ActiveView = other;
+                Assert.True(Aw_Application._section_box_step.Enabled);
             }
         }
     }

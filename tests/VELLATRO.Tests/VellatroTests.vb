@@ -10,9 +10,12 @@ Public Class VellatroTests
 
     Private Shared ReadOnly Dossier As String = AppDomain.CurrentDomain.BaseDirectory
 
-    Private Shared Function Projet(Optional ByVal ancien As String = Nothing, Optional ByVal nouveau As String = "") As VELLATRO_PROJET
+    ' Pairs of (pattern, replacement); a lone last pattern is replaced by "".
+    Private Shared Function Projet(ParamArray remplacements() As String) As VELLATRO_PROJET
         Dim texte = File.ReadAllText(Path.Combine(Dossier, "projet.xml"))
-        If ancien IsNot Nothing Then texte = Text.RegularExpressions.Regex.Replace(texte, ancien, nouveau, Text.RegularExpressions.RegexOptions.Singleline)
+        For i = 0 To remplacements.Length - 1 Step 2
+            texte = Text.RegularExpressions.Regex.Replace(texte, remplacements(i), If(i + 1 < remplacements.Length, remplacements(i + 1), ""), Text.RegularExpressions.RegexOptions.Singleline)
+        Next
         Dim entree = Path.GetTempFileName()
         File.WriteAllText(entree, texte)
         Dim P As New VELLATRO_PROJET
@@ -37,6 +40,24 @@ Public Class VellatroTests
         Assert.Contains("07- Alerte", rapport)
         Assert.Contains("09- Alerte", rapport)
         File.Delete(sortie)
+    End Sub
+
+    <Fact>
+    Public Sub Run_DrvKeepsTheZoneDemandWhateverBranchAnHourTakes()
+        ' A DRV heat pump (17/13) heats and cools the dwelling and a copy of it as an office with
+        ' 60 W/m² of gains: hours alternate between reject covering the heating and not.
+        ' Delivered energy is the full zone demand, summed hour by hour as the required energies.
+        Dim P = Projet("<Type_Generateur>203.*?<Mode_production>4", "<Type_Generateur>901</Type_Generateur><Compression_Chaud>17</Compression_Chaud><Compression_Froid>13</Compression_Froid><COP_nom>3</COP_nom><EER_nom>3</EER_nom><COP_m7_degiv>-1</COP_m7_degiv><Pnom_fr>40</Pnom_fr><Regulation_fr>1</Regulation_fr><Energie_ch>1</Energie_ch><Mode_production>3",
+                       ">0(</Type_emetteur_fr>.*?)>0(</Ratio_emission_fr>.*?)>0</ID_generation_fr>", ">1$1>1$2>1</ID_generation_fr>",
+                       "(<ZONE>.*?)<Usage>1(.*?)-1(</Apports_internes>.*</ZONE>)", "$1<Usage>1$2-1$3$1<Usage>3${2}60$3",
+                       ">0</faisabilite>", ">1</faisabilite>")
+        Dim sortie = Path.GetTempFileName()
+        P.RUN(sortie)
+        File.Delete(sortie)
+        Dim G = P.GENERATIONS(1).GENERATEURS(1), O = VELLATRO_BIBLIO.OUT
+        Assert.True(G.fi_COP_EF_an > 0 And G.fi_EER_EF_an > 0)
+        Assert.Equal(O.Getvalue_c_EX_Energies_requises_Z(1, 0, O.p_chauffage), G.fi_COP_EF_an, 6)
+        Assert.Equal(O.Getvalue_c_EX_Energies_requises_Z(1, 0, O.p_Refroid), G.fi_EER_EF_an, 6)
     End Sub
 
     <Fact>

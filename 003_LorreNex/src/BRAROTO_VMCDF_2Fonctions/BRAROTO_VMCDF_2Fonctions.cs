@@ -590,11 +590,11 @@ namespace BRAROTO_VMCDF_2Fonctions
                 levapeqvc = levapeqvc + 3600 * v.Qv_rep * v.Temp_Int;
                 lqv_veqvc = lqv_veqvc + 3600 * v.Qv_rep;
                 lqv_fuite_conduit = lqv_fuite_conduit + 3600 * (v.Qv_rep_cond - v.Qv_rep);
-                lqv_cond = 3600 * v.Qv_rep_cond;
             }
 
             foreach (var v in m_Ventil_Specifique_Repris_Collection)
             {
+                lqv_cond = 3600 * v.Qv_rep_cond;
                 double A = (1 - v.Ratfuitevc) * v.A_cond_rep;
                 double H = A / (v.R_rep + lh1_cond_repris);
                 double Tair_mur = (1 - m_b) * v.Temp_Int + m_b * Theta_ext.Valeur;
@@ -851,11 +851,11 @@ namespace BRAROTO_VMCDF_2Fonctions
                 levapeqvc = levapeqvc + 3600 * v.Qv_rep * v.Temp_Int;
                 lqv_veqvc = lqv_veqvc + 3600 * v.Qv_rep;
                 lqv_fuite_conduit = lqv_fuite_conduit + 3600 * (v.Qv_rep_cond - v.Qv_rep);
-                lqv_cond = 3600 * v.Qv_rep_cond;
             }
 
             foreach (var v in m_Ventil_Specifique_Repris_Collection)
             {
+                lqv_cond = 3600 * v.Qv_rep_cond;
                 double A = (1 - v.Ratfuitevc) * v.A_cond_rep;
                 double H = A / (v.R_rep + lh1_cond_repris);
                 double Tair_mur = (1 - m_b) * v.Temp_Int + m_b * Theta_ext.Valeur;

@@ -485,12 +485,7 @@ namespace BRAROTO_PAC_MG
             #region Calcul du reste des valeurs pour les autres températures amont
             for (int lk = 0; lk < lNb_Temp_Aval; lk++)
             {
-                // Column 0 is tested before column 1 is filled, so a row whose column 1 is still
-                // zero gets zero in column 0.
-                if (Matrice_Eff_ECS[lk, 0] == 0)
-                {
-                    Matrice_Eff_ECS[lk, 0] = Matrice_Eff_ECS[lk, 1] * lPente_Amont__Faible;
-                }
+                // Column 1 is filled before column 0 because column 0 is derived from column 1.
                 if (Matrice_Eff_ECS[lk, 1] == 0)
                 {
                     Matrice_Eff_ECS[lk, 1] = Matrice_Eff_ECS[lk, 3] * lPente_Amont__Moyen;
@@ -502,6 +497,10 @@ namespace BRAROTO_PAC_MG
                 if (Matrice_Eff_ECS[lk, 4] == 0)
                 {
                     Matrice_Eff_ECS[lk, 4] = Matrice_Eff_ECS[lk, 3] * lPente_Amont__TresElevee;
+                }
+                if (Matrice_Eff_ECS[lk, 0] == 0)
+                {
+                    Matrice_Eff_ECS[lk, 0] = Matrice_Eff_ECS[lk, 1] * lPente_Amont__Faible;
                 }
             }
             #endregion //Calcul du reste des valeurs pour les autres températures amont

@@ -39,7 +39,7 @@ namespace BRAROTO_PAC_MG
         public RT_Types_Energies Id_En_Gen {
             // This is fixed regardless of input. The other generator identity properties below are
             // fixed constants in the same way.
-            get { return RT_Types_Energies.Electrique; }
+            get { return RT_Types_Energies.Gaz; }
         }
         // Identifiant fonctionnement Générateur
         // 5 : Chauffage et refroidissement

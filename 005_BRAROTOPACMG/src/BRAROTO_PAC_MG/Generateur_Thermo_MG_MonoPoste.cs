@@ -272,7 +272,7 @@ namespace BRAROTO_PAC_MG
         public ICOMETH_Data_Generateur Data { get; set; }
         public double Theta_amb { get; set; }
 
-        public RT_Types_Energies Id_En_Gen { get { return RT_Types_Energies.Electricite; } }
+        public RT_Types_Energies Id_En_Gen { get { return RT_Types_Energies.Gaz; } }
         public double Phi_Rejet { get; protected set; }
         public double Qrest { get; protected set; }
         public double Phi_vc { get; protected set; }

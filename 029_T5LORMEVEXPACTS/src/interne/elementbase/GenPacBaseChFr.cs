@@ -324,15 +324,15 @@ namespace T5_LORMEVEX_PAC_TS.interne.elementbase
             //Chaleur rejetee dans les tests de certification EN 14511
             if (this is IMoteur_Service_Refroidissement)
             {
-                // The cooling service adds the delivered cold to the consumed energy. Math.Min
-                // against 0 keeps only non-positive values, so the rejected heat is reported as
-                // zero or negative.
-                Phi_Rejet = Donnees.Rdim * Math.Min(0.0d, Qfou + Paux_fonc_cycl + Pac_fonc_part);
+                // The cooling service adds the delivered cold to the consumed energy. Math.Max
+                // against 0 keeps only non-negative values, so the rejected heat is reported as
+                // zero or positive.
+                Phi_Rejet = Donnees.Rdim * Math.Max(0.0d, Qfou + Paux_fonc_cycl + Pac_fonc_part);
             }
             else
             {
-                // Other services subtract the supplied energy instead of adding it. The same
-                // non-positive clamp applies.
+                // Other services subtract the supplied energy instead of adding it. Math.Min
+                // against 0 keeps only non-positive values, the heat drawn from the source.
                 Phi_Rejet = Donnees.Rdim * Math.Min(0.0d, Qfou + Paux_fonc_cycl - Pac_fonc_part);
             }
 
