@@ -154,10 +154,9 @@ namespace teldavik
             //Still has to be different...
             string selectedUUID = "";
             int selectedIndex = _comboBox.SelectedIndex;
-            if( _zones.Count > 0 && selectedIndex >= 0 && selectedIndex < _zones.Count )
+            if( _comboBox.SelectedItem is ZoneUID selectedUid )
             {
-                ZoneUID uid = _zones[selectedIndex];
-                selectedUUID = uid.UUID;
+                selectedUUID = selectedUid.UUID;
             }
 
             selectedIndex = 0;

@@ -75,6 +75,8 @@ namespace teldavik
 				}
 				
 				double _dist = vertexies[i - 1].DistanceTo(vertexies[i]);
+				if (_dist == 0)
+					continue;
 				if (_dist < _concertingCatter)
 				{
 					int ivalue = i;

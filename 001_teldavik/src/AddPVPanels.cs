@@ -226,7 +226,7 @@ namespace teldavik
                 }
                 else
                 {
-                    AW_Functions.InformUser("GES oluşturma işlemi iptal edildi.\nGES Ölçeğinde Hata: ");
+                    AW_Functions.InformUser("GES oluşturma işlemi tamamlandı.");
                 }
                 return Result.Succeeded;
             }

@@ -453,7 +453,7 @@ namespace teldavik
             if (!savingBesideDocument)
             {
                 //Store the cached results under the key of the new location
-                string newDocUID = originalPath + "_" + Path.GetFileNameWithoutExtension(pathName);
+                string newDocUID = originalPath + "\"==\"" + Path.GetFileNameWithoutExtension(originalPath);
                 m_resultData.Remove(docUID);
                 m_resultData.Add(newDocUID, results);
             }

@@ -397,7 +397,7 @@ namespace teldavik
                 AnalysisResultData resultData = UpdateExistingAnalysisResults(
                     this.doc,
                     this.resultType,
-                    this.doc.ActiveView.Id,
+                    this.view.Id,
                     reference.ConvertToStableRepresentation(this.doc),
                     this.subType,
                     resultSchema.Name,

@@ -510,9 +510,9 @@ namespace teldavik
                 };
 
                 compositionSpWorker(BuiltInCategory.OST_Walls, AwCaptions.DataCaptionComposition, _guid_composition_wall_parameter);
-                compositionSpWorker(BuiltInCategory.OST_Floors, AwCaptions.DataCaptionComposition, _guid_composition_floor_parameter);
-                compositionSpWorker(BuiltInCategory.OST_Ceilings, AwCaptions.DataCaptionComposition, _guid_composition_ceiling_parameter);
-                compositionSpWorker(BuiltInCategory.OST_Roofs, AwCaptions.DataCaptionComposition, _guid_composition_roof_parameter);
+                compositionSpWorker(BuiltInCategory.OST_Floors, AwCaptions.DataCaptionCompositionFloor, _guid_composition_floor_parameter);
+                compositionSpWorker(BuiltInCategory.OST_Ceilings, AwCaptions.DataCaptionCompositionCeiling, _guid_composition_ceiling_parameter);
+                compositionSpWorker(BuiltInCategory.OST_Roofs, AwCaptions.DataCaptionCompositionRoof, _guid_composition_roof_parameter);
 
                 #endregion
 

@@ -246,9 +246,9 @@ namespace teldavik
                 }
 
                 FamilySymbol newopeningtypeSymbol;
-                using (Transaction transaction = new Transaction(doc))
+                using (Transaction transaction = inTransaction ? null : new Transaction(doc))
                 {
-                    transaction.Start("Set Opening Symbol parameters");
+                    transaction?.Start("Set Opening Symbol parameters");
 
                     newopeningtypeSymbol = openingSymbol.Duplicate(data.SymbolName) as FamilySymbol;
 
@@ -258,7 +258,7 @@ namespace teldavik
                         parameters.Set(UnitUtils.ConvertToInternalUnits(data.Size.X, UnitTypeId.Millimeters));
                     }
                     newopeningtypeSymbol.get_Parameter(BuiltInParameter.FAMILY_HEIGHT_PARAM).Set(UnitUtils.ConvertToInternalUnits(data.Size.Y, UnitTypeId.Millimeters));
-                    transaction.Commit();
+                    transaction?.Commit();
                 }
                 openings.Add(newopeningtypeSymbol);
             }

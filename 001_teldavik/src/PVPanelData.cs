@@ -230,9 +230,9 @@ public partial class PVPanelData
 				}
 			}
 			FamilySymbol duplicate;
-			using (Transaction transaction2 = new Transaction(doc))
+			using (Transaction transaction2 = inTransaction ? null : new Transaction(doc))
 			{
-				transaction2.Start("UpdateDimension");
+				transaction2?.Start("UpdateDimension");
 				duplicate = result.Duplicate(panelData.SymbolName) as FamilySymbol;
 				Parameter nominateWidthParam = duplicate.LookupParameter("AWP Nominal Width (m)");
 				Parameter nominateHeightParam = duplicate.LookupParameter("AWP Nominal Height (m)");
@@ -249,7 +249,7 @@ public partial class PVPanelData
 				{
 					nominateDepthParam.Set(panelData.Distance);
 				}
-				transaction2.Commit();
+				transaction2?.Commit();
 			}
 			pvPanels.Add(duplicate);
 		}

@@ -30,7 +30,7 @@ namespace teldavik
         {
             get
             {
-                if (_thermalBridgeFolder == null || _thermalBridgeFolder.Length == 0)
+                if (_thermalBridgeFolder == null || _thermalBridgeFolder.Length == 0 || Path.GetFileName(_thermalBridgeFolder) != Aw_Application._current_document.DisplayName)
                 {
                     object thermalBridgeToolsFolderDirectory = TeldaVik_2025_Application.GetThermalBridgeFolderDirectory();
 
@@ -46,7 +46,7 @@ namespace teldavik
         {
             get
             {
-                if (_horizontalThermalBridgePath == null)
+                if (_horizontalThermalBridgePath == null || Path.GetDirectoryName(_horizontalThermalBridgePath) != ThermalBridgeFolder)
                     _horizontalThermalBridgePath = Path.Combine(ThermalBridgeFolder, HorizontalThermalBridgeName) + ThermalBridgeFamilyExtension;
 
                 return _horizontalThermalBridgePath;
@@ -57,7 +57,7 @@ namespace teldavik
         {
             get
             {
-                if (_verticalThermalBridgePath == null)
+                if (_verticalThermalBridgePath == null || Path.GetDirectoryName(_verticalThermalBridgePath) != ThermalBridgeFolder)
                     _verticalThermalBridgePath = Path.Combine(ThermalBridgeFolder, VerticalThermalBridgeName) + ThermalBridgeFamilyExtension;
 
                 return _verticalThermalBridgePath;

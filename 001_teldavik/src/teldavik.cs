@@ -87,10 +87,9 @@ namespace teldavik
             }
             string str = "";
             int nSelected = _comboBox.SelectedIndex;
-            if (_zones.Count > 0 && nSelected >= 0 && nSelected < _zones.Count)
+            if (_comboBox.SelectedItem is ZoneUID selectedZone)
             {
-                var zone = _zones[nSelected];
-                str = zone.UUID;
+                str = selectedZone.UUID;
             }
             nSelected = 0;
             _zones = vs;

@@ -508,7 +508,7 @@ namespace T5_Elvilio_TELDATIA_CET
 			Cnnav_COP = new double[7] {1.8, 1.6, 1.4, 1.2, 1, .8, .6};
 			Cnnam_COP = new double[4] {.9, 1, 1.1, 1.2};
 			Cnnav_Pabs = new double[7] {1.4, 1.3, 1.2, 1.1, 1, .9, .8};
-			Cnnam_Pabs = new double[4] {.95, 1, 1.05, .9};
+			Cnnam_Pabs = new double[4] {.95, 1, 1.05, 1.1};
 			// récupération des limites de sollicitation de la pompe
 			Theta_Max_Av = _Data.Theta_Max_Av_Ecs;
 			Theta_Min_Am = _Data.Theta_Min_Am_Ecs;

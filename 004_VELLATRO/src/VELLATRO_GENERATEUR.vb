@@ -2219,6 +2219,9 @@ Public Class VELLATRO_GENERATEUR
     End Sub
 
     Public Sub m_mode_production()
+        Me.fT_is_CH = False
+        Me.fT_is_FR = False
+        Me.fT_is_ECS = False
         Select Case Me.Mode_production
             Case 1
                 Me.fT_is_CH = True
@@ -2243,7 +2246,7 @@ Public Class VELLATRO_GENERATEUR
         Me.fi_EER_CONSO_an = 0
         Me.fi_EER_EF_an = 0
         Me.fi_COP_EF_an = 0
-        ' This only ever sets flags to True. Flags already True from an earlier run stay True.
+        ' The flags follow the current Mode_production; those of an earlier mode are cleared.
         m_mode_production()
         ' An unset cooling energy of 0 becomes 1 through the property, which also changes the
         ' persisted value.
@@ -2722,7 +2725,6 @@ Public Class VELLATRO_GENERATEUR
         Me.fT_Pn = 0
         Me.fT_Pn_fr = 0
         Me.fT_Pcirg = 0
-        Me.c_Nb_identique = 0
         Me.fT_Type_generateur = 0
         Me.fT_Spe_Type_Generateur = 0
         Me.fT_Twhg = 0

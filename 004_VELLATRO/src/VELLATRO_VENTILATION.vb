@@ -1255,7 +1255,7 @@ Public Class VELLATRO_VENTILATION
 
         If (fa * fb > 0) Then
             ' When both end values give the same sign, no iteration runs. IER becomes 130, and a
-            ' and b keep their starting values. The caller then reads b as the result.
+            ' and b keep their starting values. The caller then reports error 31.
             Indic1 = True
         End If
 
@@ -1573,6 +1573,10 @@ Public Class VELLATRO_VENTILATION
 
         'resolution de l'equation par ZBRENFVNAT
         ZBRENFVNAT(precA, Precision, Cond_A, Cond_B, iIter, iErr)
+        ' 129 (no convergence) or 130 (no root between -1000 and 1000) leaves no duct flow.
+        If iErr <> 0 And VELLATRO_BIBLIO.CST.MsgERR = "" Then
+            VELLATRO_BIBLIO.CST.MsgERR = "31- Erreur - VENTILATION Le débit du conduit n'a pas pu être calculé" & vbCrLf
+        End If
 
         ' resultat
         a0 = Cond_B

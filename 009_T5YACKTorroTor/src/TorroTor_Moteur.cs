@@ -202,8 +202,8 @@ namespace T5_YACK_TorroTor
             // to W; with pivot COP 3 and 1.5 kW absorbed this gives 4500 W.
             Pn_Gen_Ecs = TableauPabs[2, 2] * 1000 * TableauPerformance[2, 2];
 
-            // Set to the heat delivered in this step, not to the available maximum.
-            Pmax = actqfou;
+            // Full-load output available in this step, per unit like Pn_Gen_Ecs.
+            Pmax = actPouMax;
 
             #endregion
 

@@ -563,7 +563,7 @@ namespace BRAROTO_PAC_ECS_Eauglycolee_Eau
         /// </summary>
         private void Calcul_Rat_Fonct_ECS()
         {
-            Rat_Fonct_ECS = Q_fou / Pmax;
+            Rat_Fonct_ECS = Pmax == 0.0 ? 0.0 : Q_fou / (Data.Rdim * Pmax);
         }
 
         /// <summary>

@@ -175,7 +175,7 @@ public partial class Watcher
 				PipeDirection.InOut,                      // Communication direction
 				1,                                        // Maximum number of server instances
 				PipeTransmissionMode.Byte,                // Transmission mode
-				PipeOptions.None,                         // Pipe options
+				PipeOptions.Asynchronous,                 // Pipe options
 				1024,                                     // Input buffer size
 				1024,                                     // Output buffer size
 				security,                                 // Pipe security
@@ -184,7 +184,7 @@ public partial class Watcher
 
 			try
 			{
-				server.WaitForConnection();
+				server.WaitForConnectionAsync(stoppingToken).Wait();
 
 				using var reader = new StreamReader(server);
 				var message = HandlePipeMessage(reader.ReadLine() ?? string.Empty);
@@ -245,7 +245,7 @@ public partial class Watcher
 				}
 
 				// Wait for tick interval.
-				Thread.Sleep(tick);
+				stoppingToken.WaitHandle.WaitOne(tick);
 				synchCount = synchCount + tick;
 			}
 		}

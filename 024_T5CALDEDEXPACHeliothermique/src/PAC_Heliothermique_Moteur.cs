@@ -554,7 +554,7 @@ namespace T5_CALDEDEX_PAC_Heliothermique
             // pivot point. The Pabs table already carries the factor 1000.
             Pn_Gen_Ecs = this.TableauPabs_Ecs[4, 2] * this.TableauPerformance_Ecs[4, 2];
 
-            this.Pmax = Q_fou;
+            this.Pmax = _Pu_fou_pivo_max;
             return Q_fou;
         }
 

@@ -44,6 +44,16 @@ namespace PluginsHotWater.Tests
             Assert.Equal(aRest, h.Val("Qrest"), 6);
         }
 
+        [Theory]
+        // the "or" limit stops the pump: nothing given, ratio 0
+        [InlineData("Lim_Theta=2;Theta_Min_Am=2", 0)]
+        // two pumps share 2730 Wh: each at a quarter of its 5460 W
+        [InlineData("Rdim=2", 0.25)]
+        public void Taux_de_fonctionnement_ECS(string aDonnees, double aTaux)
+        {
+            Assert.Equal(aTaux, Moteur.Projet("P016").Donnees(1, aDonnees).Executer().Pas(1, "Ecs", 7).Val("R_fonctecs"), 9);
+        }
+
         [Fact]
         public void Temperature_de_source_hors_table_tenue_au_bord()
         {

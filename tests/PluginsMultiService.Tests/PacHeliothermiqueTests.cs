@@ -83,6 +83,7 @@ namespace PluginsMultiService.Tests
             XElement e = s.Pas(1, "Ecs", 12);
             Assert.Equal(600, e.Val("Q_fou"), 6);
             Assert.Equal(Rs * t + 24 + Rs * 0.5 * t * (1 - t) / 26, e.Val("Q_cons"), 6);
+            Assert.Equal(Rs * hp, e.Val("Pmax"), 6); // the full-load output, not the 600 W given
             e = s.Pas(1, "Ecs", 19); // 19 h: after the clock
             Assert.Equal(0, e.Val("Q_fou"));
             Assert.Equal(0, e.Val("Qrest"));

@@ -69,6 +69,14 @@ namespace PluginsMultiService.Tests
         }
 
         [Fact]
+        public void Pleine_charge_a_l_amont_le_plus_chaud()
+        {
+            // No emitter drop: upstream 35 °C, the last column: COP x1.2, Pabs rises on to x1.1.
+            XElement e = Moteur.Executer(Projet("002_Elvilio_CET").Donnee("Delta_Theta_Em_Dim_Ch", 0).Besoin("Ecs", "Q", 5000)).Pas(1, "Ecs", 6);
+            Assert.Equal(3 * 0.8 * 1.2 * 0.9 * 1.1 * 1000, e.Val("Q_fou"), 6);
+        }
+
+        [Fact]
         public void Donnees_refusees()
         {
             Assert.Contains("ne peut être nulle", Erreur(Projet("002_Elvilio_CET").Donnee("Val_Pabs_Ecs", 0)).Message);

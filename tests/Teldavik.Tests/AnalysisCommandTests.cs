@@ -252,6 +252,11 @@ shared guid={Aw_Application._guid_luminous_autonomy_room_parameter} name=AWLumin
 
                 Assert.Equal(Result.Succeeded, s.Run("RemoveThermalBridge"));
                 Assert.DoesNotContain(All<FamilyInstance>(s.Document), f => f.Symbol.FamilyName == ThermalBridgeData.HorizontalThermalBridgeName);
+
+                // Another model's bridge families are looked for in that model's own folder.
+                File.Copy(Path.Combine(Dir, "box.model"), Path.Combine(Dir, "other.model"));
+                s.Open(Path.Combine(Dir, "other.model"));
+                Assert.Equal("other", Path.GetFileName(Path.GetDirectoryName(ThermalBridgeData.VerticalThermalBridgePath)));
             }
         }
 

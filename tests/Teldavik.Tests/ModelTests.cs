@@ -160,6 +160,7 @@ namespace Teldavik.Tests
                 s.Idle();   // the viewer's start (VisuStartup) creates the module parameters
                 Assert.NotNull(doc.ProjectInformation.get_Parameter(Aw_Application._guid_ignored_categories_parameter));
                 Assert.NotNull(doc.ProjectInformation.get_Parameter(Aw_Application._guid_meteo_info_parameter));
+                Assert.NotNull(SharedParameterElement.Lookup(doc, Aw_Application._guid_composition_roof_parameter));
 
                 Assert.Null(SharedParameterElement.Lookup(doc, Aw_Application._guid_analytical_surface_room_parameter));
                 s.Run("PreviewEnergyModel");

@@ -84,6 +84,7 @@ namespace TorroTor.Tests
             Assert.Equal(aPart * 1500 * 2, m.Waux_Pro, 9);
             Assert.Equal(m.Waux_Pro, m.Q_cons, 9);
             Assert.Equal(4500, m.Pn_Gen_Ecs, 9);
+            Assert.Equal(4500, m.Pmax, 9);
         }
 
         [Fact]

@@ -61,6 +61,32 @@ Public Class VellatroTests
     End Sub
 
     <Fact>
+    Public Sub Run_AfterClearFollowsTheGeneratorAsNowEntered()
+        ' The sample's boiler, heating and hot water, turned to heating only between two runs.
+        Dim P = Projet(), Q = Projet("<Mode_production>4", "<Mode_production>1"), sortie = Path.GetTempFileName()
+        Dim G = P.GENERATIONS(1).GENERATEURS(1), H = Q.GENERATIONS(1).GENERATEURS(1)
+        P.RUN(sortie)
+        P.Clear()
+        G.Mode_production = 1
+        P.RUN(sortie)
+        Q.RUN(sortie)
+        File.Delete(sortie)
+        Assert.Equal(0.0, G.fI_Energie_Primaire_ecs_an)
+        Assert.Equal(H.fI_Energie_Primaire_ch_an, G.fI_Energie_Primaire_ch_an, 6)
+    End Sub
+
+    <Fact>
+    Public Sub Run_ReportsADuctFlowThatTheSearchCannotFind()
+        ' A 0.2 m² natural duct 19 m high with air inlets draws more than the 1000 m³/h where the
+        ' search stops.
+        Dim P = Projet(">5</type_ventilation>", ">7</type_ventilation><CextRef>-0.3/-0.2/0</CextRef><VitesseConduit>0/2/4</VitesseConduit><AireCond>0.2</AireCond><PerimetreCond>1.6</PerimetreCond><NbConduit>1</NbConduit><HMOT>-1</HMOT><LHE>20</LHE><LHP>18</LHP><VeRef>4</VeRef>",
+                       "<Meagr_v>0", "<Meagr_v>45")
+        Dim sortie = Path.GetTempFileName()
+        Assert.StartsWith("31- Erreur", P.RUN(sortie))
+        File.Delete(sortie)
+    End Sub
+
+    <Fact>
     Public Sub Cancel_StopsTheRunWithoutReport()
         Dim P = Projet()
         Dim plusHaut As Short = 0

@@ -3,6 +3,7 @@ using System.Collections.Generic;
 using System.IO;
 using System.Reflection;
 using System.Runtime.CompilerServices;
+using System.Threading;
 using System.Threading.Tasks;
 using WelbeRa;
 using Xunit;
@@ -51,6 +52,16 @@ namespace WelbeRa.Tests
 			Assert.Null(Handle(w, "Sync"));
 			Assert.True(Get<bool>(w, "synchNeeded"));
 			NamedUserServiceClient.Destroy();
+		}
+
+		[Fact]
+		public async Task ProcessWatcherStopsWhenCancelled()
+		{
+			var w = (Watcher)RuntimeHelpers.GetUninitializedObject(typeof(Watcher));
+			typeof(Watcher).GetField("welvidexNamedUserProcessIds", Private).SetValue(w, new HashSet<int>());
+			using var cts = new CancellationTokenSource(100);
+			var run = Task.Run(() => typeof(Watcher).GetMethod("StartProcessWatcher", Private).Invoke(w, new object[] { cts.Token }));
+			Assert.Same(run, await Task.WhenAny(run, Task.Delay(5000)));
 		}
 
 		[Fact]

@@ -12,6 +12,9 @@ namespace teldavik
         public const string DataCaptionCentralLightTransmission = "AW Central Light Transmission";
         public const string DataCaptionCentralSolarFactor = "AW Central Solar Factor";
         public const string DataCaptionComposition = "AW Composition";
+        public const string DataCaptionCompositionCeiling = "AW Composition Ceiling";
+        public const string DataCaptionCompositionFloor = "AW Composition Floor";
+        public const string DataCaptionCompositionRoof = "AW Composition Roof";
         public const string DataCaptionEn12831NominalThermicLoad = "AW En12831 Nominal Thermic Load";
         public const string DataCaptionEn12831TransmissionHeatLossCoefficient = "AW En12831 Transmission Heat Loss Coefficient";
         public const string DataCaptionEn12831WindExpositionFactor = "AW En12831 Wind Exposition Factor";
