@@ -525,6 +525,7 @@ namespace teldavik
                 {
                     m_resultData.Remove(docUID);
                     m_resultData.Add(docUID, results);
+                    m_latestAccessedResult = null;
                 }
                 else if (!m_resultData.TryGetValue(docUID, out results))
                 {

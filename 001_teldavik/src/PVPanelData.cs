@@ -55,7 +55,7 @@ public partial class PVPanelData
 				object folder = Aw_Application.AWDataFolder;
 				if (folder != null)
 				{
-					_cachedPVPanelFolder = Path.Combine(folder.ToString(), "80 x 120 x 6 cm.rfa" + Aw_Application._current_document.Application.VersionNumber);
+					_cachedPVPanelFolder = Path.Combine(folder.ToString(), Aw_Application._current_document.Application.VersionNumber);
 				}
 			}
 			return _cachedPVPanelFolder;
@@ -68,7 +68,7 @@ public partial class PVPanelData
 		{
 			if (_pvPanelPath == null)
 			{
-				_pvPanelPath = Path.Combine(PVPanelFolder, PVPanelName) + "";
+				_pvPanelPath = Path.Combine(PVPanelFolder, PVPanelName) + FAMILY_FILE_EXTENSION;
 			}
 			return _pvPanelPath;
 		}
@@ -139,17 +139,17 @@ public partial class PVPanelData
 		try
 		{
 			string name = strings[index++];
-			double baseX = UnitUtils.ConvertToInternalUnits(double.Parse(strings[index++], NumberStyles.Any, CultureInfo.CurrentCulture), UnitTypeId.Meters);
-			double baseY = UnitUtils.ConvertToInternalUnits(double.Parse(strings[index++], NumberStyles.Any, CultureInfo.CurrentCulture), UnitTypeId.Meters);
-			double baseZ = UnitUtils.ConvertToInternalUnits(double.Parse(strings[index++], NumberStyles.Any, CultureInfo.CurrentCulture), UnitTypeId.Meters);
-			double sizeX = double.Parse(strings[index++], NumberStyles.Any, CultureInfo.CurrentCulture);
-			double sizeY = double.Parse(strings[index++], NumberStyles.Any, CultureInfo.CurrentCulture);
-			double sizeZ = double.Parse(strings[index++], NumberStyles.Any, CultureInfo.CurrentCulture);
-			double normalX = double.Parse(strings[index++], NumberStyles.Any, CultureInfo.CurrentCulture);
-			double normalY = double.Parse(strings[index++], NumberStyles.Any, CultureInfo.CurrentCulture);
-			double normalZ = double.Parse(strings[index++], NumberStyles.Any, CultureInfo.CurrentCulture);
-			double rotation = double.Parse(strings[index++], NumberStyles.Any, CultureInfo.CurrentCulture);
-			double distance = double.Parse(strings[index++], NumberStyles.Any, CultureInfo.CurrentCulture);
+			double baseX = UnitUtils.ConvertToInternalUnits(double.Parse(strings[index++], NumberStyles.Any, CultureInfo.InvariantCulture), UnitTypeId.Meters);
+			double baseY = UnitUtils.ConvertToInternalUnits(double.Parse(strings[index++], NumberStyles.Any, CultureInfo.InvariantCulture), UnitTypeId.Meters);
+			double baseZ = UnitUtils.ConvertToInternalUnits(double.Parse(strings[index++], NumberStyles.Any, CultureInfo.InvariantCulture), UnitTypeId.Meters);
+			double sizeX = double.Parse(strings[index++], NumberStyles.Any, CultureInfo.InvariantCulture);
+			double sizeY = double.Parse(strings[index++], NumberStyles.Any, CultureInfo.InvariantCulture);
+			double sizeZ = double.Parse(strings[index++], NumberStyles.Any, CultureInfo.InvariantCulture);
+			double normalX = double.Parse(strings[index++], NumberStyles.Any, CultureInfo.InvariantCulture);
+			double normalY = double.Parse(strings[index++], NumberStyles.Any, CultureInfo.InvariantCulture);
+			double normalZ = double.Parse(strings[index++], NumberStyles.Any, CultureInfo.InvariantCulture);
+			double rotation = double.Parse(strings[index++], NumberStyles.Any, CultureInfo.InvariantCulture);
+			double distance = double.Parse(strings[index++], NumberStyles.Any, CultureInfo.InvariantCulture);
 			string id = strings[index++];
 			string uid = strings[index++];
 			string symbolName = $"{(int)(sizeX * 100.0)}{(int)(sizeY * 100.0)}{(int)(distance * 100.0)}";
@@ -220,6 +220,7 @@ public partial class PVPanelData
 					doc.LoadFamilySymbol(PVPanelPath, PVPanelSymbolName, out result);
 					transaction.Commit();
 				}
+				family = result?.Family;
 			}
 			else
 			{
@@ -228,6 +229,10 @@ public partial class PVPanelData
 					result = doc.GetElement(current) as FamilySymbol;
 					break;
 				}
+			}
+			if (result == null)
+			{
+				continue;
 			}
 			FamilySymbol duplicate;
 			using (Transaction transaction2 = inTransaction ? null : new Transaction(doc))

@@ -689,6 +689,10 @@ namespace teldavik
 
                 DockingManager dm = Autodesk.Windows.ComponentManager.DockablePaneProviderManager.GetDockingManager(acts.FirstOrDefault(c => object.Equals(c.DataContext, target))) as DockingManager;
                 LayoutDocumentPaneGroup ldoc_pg = GetLayoutDocumentPaneGroup(dm.Layout);
+                if (ldoc_pg == null)
+                {
+                    return Result.Succeeded;
+                }
                 ldoc_pg.Children.Clear();
                 LayoutDocumentPane ldoc_p = new LayoutDocumentPane(target);
                 LayoutDocumentPaneGroup ldoc_pg_h = new LayoutDocumentPaneGroup();

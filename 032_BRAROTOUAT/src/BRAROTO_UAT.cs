@@ -814,9 +814,7 @@ namespace BRAROTO_UAT
                             RhoQv_spec += RhoQv;
                         }
                         else { RhoQv_spec += RhoQv - A_souf_fuites; }
-                        // RhoQv_spec is a running total, so each outlet's Qv_souf holds the
-                        // cumulative specific flow up to that outlet, not its own share.
-                        item.Qv_souf = RhoQv_spec / item.Rho_Souff;
+                        item.Qv_souf = (RhoQv < Math.Pow(10, -5) ? RhoQv : RhoQv - A_souf_fuites) / item.Rho_Souff;
                     }
                 }
                 else
@@ -836,7 +834,7 @@ namespace BRAROTO_UAT
                         }
                         else { RhoQv_spec += RhoQv - A_souf_fuites; }
 
-                        item.Qv_souf = RhoQv_spec / item.Rho_Souff;
+                        item.Qv_souf = (RhoQv < Math.Pow(10, -5) ? RhoQv : RhoQv - A_souf_fuites) / item.Rho_Souff;
                     }
                 }
             }
@@ -856,7 +854,7 @@ namespace BRAROTO_UAT
                         RhoQv_spec += RhoQv;
                     }
                     else { RhoQv_spec += RhoQv - A_souf_fuites; }
-                    item.Qv_souf = RhoQv_spec / item.Rho_Souff;
+                    item.Qv_souf = (RhoQv < Math.Pow(10, -5) ? RhoQv : RhoQv - A_souf_fuites) / item.Rho_Souff;
                 }
             }
             m_Qm_souf_cond = Qm_tot;
@@ -964,7 +962,7 @@ namespace BRAROTO_UAT
                         }
                         else { RhoQv_spec += RhoQv - A_rep_fuites; }
 
-                        item.Qv_rep = RhoQv_spec / item.Rho_Int;
+                        item.Qv_rep = (RhoQv > -Math.Pow(10, -5) ? RhoQv : RhoQv - A_rep_fuites) / item.Rho_Int;
                     }
                 }
                 else
@@ -988,7 +986,7 @@ namespace BRAROTO_UAT
                         }
                         else { RhoQv_spec += RhoQv - A_rep_fuites; }
 
-                        item.Qv_rep = RhoQv_spec / item.Rho_Int;
+                        item.Qv_rep = (RhoQv > -Math.Pow(10, -5) ? RhoQv : RhoQv - A_rep_fuites) / item.Rho_Int;
                     }
                 }
             }
@@ -1013,7 +1011,7 @@ namespace BRAROTO_UAT
                     }
                     else { RhoQv_spec += RhoQv - A_rep_fuites; }
 
-                    item.Qv_rep = RhoQv_spec / item.Rho_Int;
+                    item.Qv_rep = (RhoQv > -Math.Pow(10, -5) ? RhoQv : RhoQv - A_rep_fuites) / item.Rho_Int;
                 }
             }
             m_Qm_rep_cond = Qm_tot;
@@ -1241,7 +1239,7 @@ namespace BRAROTO_UAT
                 }
                 else { RhoQv_spec += RhoQv - A_souf_fuites; }
 
-                item.Qv_souf = RhoQv_spec / item.Rho_Souff;
+                item.Qv_souf = (RhoQv < Math.Pow(10, -5) ? RhoQv : RhoQv - A_souf_fuites) / item.Rho_Souff;
             }
 
             m_Qm_souf_cond = Qm_tot;
@@ -1266,7 +1264,7 @@ namespace BRAROTO_UAT
                     RhoQv_spec += RhoQv;
                 }
                 else { RhoQv_spec += RhoQv - A_rep_fuites; }
-                item.Qv_rep = RhoQv_spec / item.Rho_Int;
+                item.Qv_rep = (RhoQv > -Math.Pow(10, -5) ? RhoQv : RhoQv - A_rep_fuites) / item.Rho_Int;
             }
             m_Qm_rep_cond = Qm_tot;
             m_Qm_rep_spec = RhoQv_spec;

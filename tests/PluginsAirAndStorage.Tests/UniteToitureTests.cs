@@ -61,7 +61,20 @@ namespace PluginsAirAndStorage.Tests
             // 20 + 0.8 x 900 / (1006 x 2) = 20.3579 °C, exhaust 20.3579 - 0.6 x 24.3579 = 5.7431 °C at 22 h.
             p = Moteur.Projet("UAT");
             p.Root.Element("Ventilation").Element("Reprise").AddAfterSelf(new XElement(p.Root.Element("Ventilation").Element("Reprise")));
-            Assert.Equal(5.7431, Moteur.Executer(p).Pas("Ventilation", 22).Val("T_Extrait"), 4);
+            XElement x = Moteur.Executer(p).Pas("Ventilation", 22);
+            Assert.Equal(5.7431, x.Val("T_Extrait"), 4);
+            // Each outlet extracts its own 3000 m3/h, not the running total of the outlets before it.
+            foreach (XElement b in x.Elements("Reprise")) Assert.Equal(-3000 / 3600.0, b.Val("Qv_rep"), 9);
+
+            // Two supply outlets: each supplies its own 1 m3/s and takes half of the fans' energy.
+            p = Moteur.Projet("UAT");
+            p.Root.Element("Ventilation").Element("Soufflage").AddAfterSelf(new XElement(p.Root.Element("Ventilation").Element("Soufflage")));
+            x = Moteur.Executer(p).Pas("Ventilation", 22);
+            foreach (XElement b in x.Elements("Soufflage"))
+            {
+                Assert.Equal(1, b.Val("Qv_souf"), 9);
+                Assert.Equal(x.Val("C_Vent") / 2, b.Val("C_vent_Qv"), 9);
+            }
 
             // Detailed counter-flow exchanger, UA 600 W/K, at 22 h: fresh air 0.5 x 1.22315 = 0.61157 kg/s (615.24 W/K),
             // rejected 1 - 0.61157 = 0.38843 kg/s (390.76 W/K): C = 0.63512, NUT = 600 / 390.76 = 1.53549,

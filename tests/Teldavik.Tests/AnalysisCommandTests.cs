@@ -218,6 +218,12 @@ shared guid={Aw_Application._guid_luminous_autonomy_room_parameter} name=AWLumin
                 Assert.True(File.Exists(file));
                 Assert.Equal(result.Primitives.Count, AnalysisResultXml.Load(file).Faces.Length);
 
+                // Loading the results folder again (as on a document open) starts a new list: an analysis run after
+                // it lands in that list.
+                AnalysisResultData.LoadResults(doc, Dir);
+                Assert.Equal(Result.Succeeded, s.Run("AddRoomAnalysis"));
+                Assert.Equal(result.Primitives.Count, AnalysisResultData.GetResults(doc).Single().Primitives.Count);
+
                 doc.Close(false);
                 Assert.Empty(AnalysisResultData.GetResults(doc));
             }
